@@ -347,7 +347,7 @@ Public Class ProgressMonitor
 
 #End Region
 
-    Public ReadOnly Property IsShowing() As Boolean
+    Public ReadOnly Property IsShowing() As Boolean Implements IProgressUI.IsShowing
         Get
             Return Me.MyIsShowing
         End Get

@@ -104,6 +104,13 @@ Public Module WinAPI
         USEFILEATTRIBUTES = &H10
     End Enum
 
+    Public Enum FileInfoFlags As Integer
+        SHGFI_ICON = ShellFileInfo.ICON
+        SHGFI_DISPLAYNAME = ShellFileInfo.DISPLAYNAME
+        SHGFI_SMALLICON = ShellFileInfo.SMALLICON
+        SHGFI_SHELLICONSIZE = ShellFileInfo.SHELLICONSIZE
+    End Enum
+
     Public Enum LoadResourceEnum As Integer
         DefaultColor = 0
         Monochrome = 1
@@ -177,6 +184,10 @@ Public Module WinAPI
         NOACTIVATE = &H8000000
     End Enum
 
+    Public Enum ExstyleEnum As Integer
+        WS_EX_COMPOSITED = WsExEnum.COMPOSITED
+    End Enum
+
     Public Enum SwpEnum As Integer
         NOSIZE = 1
         NOMOVE = 2
@@ -197,6 +208,11 @@ Public Module WinAPI
         NOREPOSITION = 512
         DEFERERASE = 8192
         ASYNCWINDOWPOS = 16384
+        SWP_NOSIZE = NOSIZE
+        SWP_NOMOVE = NOMOVE
+        SWP_SHOWWINDOW = SHOWWINDOW
+        SWP_NOOWNERZORDER = NOOWNERZORDER
+        SWP_ASYNCWINDOWPOS = ASYNCWINDOWPOS
     End Enum
 
     Public Enum GwlEnum As Integer
@@ -733,6 +749,20 @@ Public Module WinAPI
 
     Public Const SW_SHOWMAXIMIZED As Integer = 3
     Public Const SW_RESTORE As Integer = 9
+
+    Public Enum WFuncEnum As Integer
+        FO_DELETE = WinAPI.FO_DELETE
+    End Enum
+
+    Public Enum MinEnum As Integer
+        SW_SHOWMINIMIZED = WinAPI.SW_SHOWMINIMIZED
+        SW_SHOWMAXIMIZED = WinAPI.SW_SHOWMAXIMIZED
+    End Enum
+
+    Public Enum ShowWindowEnum As Integer
+        Restore = SW_RESTORE
+        ShowMaximized = SW_SHOWMAXIMIZED
+    End Enum
 
     Private Const STATUS_WAIT_0 As Short = 0
 

@@ -1,7 +1,7 @@
 Option Strict Off
 Option Explicit On 
 
-Module SystemInfo
+Public Module SystemInfo
 
     ' File:SysInfo.bas
     ' Memory API functions

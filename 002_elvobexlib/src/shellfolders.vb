@@ -52,6 +52,14 @@ Public Module ShellFolders
     Public Const CSIDL_SYSTEMX86 As Integer = 41
     Public Const CSIDL_TEMPLATES As Integer = 21
 
+    Public Enum SpecialFolders As Integer
+        SendTo = CSIDL_SENDTO
+    End Enum
+
+    Public Enum CSIDL As Integer
+        APPDATA = CSIDL_APPDATA
+    End Enum
+
     Public Const CSIDL_PROFILE As Integer = 40
 
     Public Const CSIDL_COMMON_ALTSTARTUP As Integer = 30

@@ -10,12 +10,12 @@ Namespace languages
     ''' Shared lookup of localized texts. Initialize must run before any lookup, because every
     ''' lookup goes through the one shared ResourceManager.
     ''' </summary>
-    Public Class Languages
+    Public Module Languages
 
 #Region " Member "
 
         ''' <summary>Globaler Ressource-Pool für alle DLLs, die als API zugänglich gemacht worden sind</summary>
-        Friend Shared rmStrings As ResourceManager
+        Friend rmStrings As ResourceManager
 
 #End Region
 
@@ -24,7 +24,7 @@ Namespace languages
         ''' <summary>
         ''' Replaces the shared ResourceManager for every caller in the process. The last call wins.
         ''' </summary>
-        Public Shared Sub Initialize(ByVal rm As ResourceManager)
+        Public Sub Initialize(ByVal rm As ResourceManager)
             rmStrings = rm
         End Sub
 
@@ -33,7 +33,7 @@ Namespace languages
         ''' <summary>
         ''' Numeric ids are looked up as "str" plus the number, so 4 becomes "str4".
         ''' </summary>
-        Public Shared Function GetString(ByRef ResID As Integer, _
+        Public Function GetString(ByRef ResID As Integer, _
                                          ByVal ParamArray params() As Object) As String
 
             Dim convert As String
@@ -52,7 +52,7 @@ Namespace languages
         ''' <summary>
         ''' The id is used exactly as given, with no "str" prefix.
         ''' </summary>
-        Public Shared Function GetString(ByRef idStr As String, _
+        Public Function GetString(ByRef idStr As String, _
                                  ByVal ParamArray params() As Object) As String
 
             Dim convert As String
@@ -65,7 +65,7 @@ Namespace languages
         ''' <summary>
         ''' Declared As Object, but the value returned is always a trimmed String.
         ''' </summary>
-        Public Shared Function GetString2(ByRef idStr As String, _
+        Public Function GetString2(ByRef idStr As String, _
                                           ByVal toLowerCase As Boolean, _
                                           ByVal toPluralForm As Boolean, _
                                           ByVal ParamArray params() As Object) As Object
@@ -81,7 +81,7 @@ Namespace languages
         ''' Lookup errors are swallowed. A missing or empty text returns the id itself, and params
         ''' are then not applied. Positional params go in before the %name references are resolved.
         ''' </summary>
-        Private Shared Sub DoConvertAll(ByRef convert As String, _
+        Private Sub DoConvertAll(ByRef convert As String, _
                                         ByVal toLowerCase As Boolean, _
                                         ByVal toPluralForm As Boolean, _
                                         ByRef ResID As String, _
@@ -116,7 +116,7 @@ Namespace languages
         ''' Replaces %0, %1 and so on in index order. An empty ParamArray has UBound -1, so nothing
         ''' is replaced.
         ''' </summary>
-        Private Shared Sub DoConvertParams(ByRef s As String, _
+        Private Sub DoConvertParams(ByRef s As String, _
                                            ByRef ResID As String, _
                                            ByRef params As Object())
 
@@ -137,7 +137,7 @@ Namespace languages
         ''' Treats each token that starts with '%' as a resource id and replaces it with that text.
         ''' A token ends only at LF, CR, tab or space, so "%item." looks up "item.".
         ''' </summary>
-        Private Shared Sub DoConvertReferences(ByRef convert As String, _
+        Private Sub DoConvertReferences(ByRef convert As String, _
                                         ByVal toLowerCase As Boolean, _
                                         ByVal toPluralForm As Boolean, _
                                         ByRef ResID As String, _
@@ -194,7 +194,7 @@ Namespace languages
         ''' Uses the same "str" prefix as the numeric GetString. Any lookup error counts as not
         ''' present.
         ''' </summary>
-        Public Shared Function HasString(ByVal idStr As String) As Boolean
+        Public Function HasString(ByVal idStr As String) As Boolean
             Dim res As String
 
             Try
@@ -208,7 +208,7 @@ Namespace languages
         ''' <summary>
         ''' This is the installed OS UI culture, not the current thread's culture.
         ''' </summary>
-        Public Shared Function GetSystemCulture() As CultureInfo
+        Public Function GetSystemCulture() As CultureInfo
             GetSystemCulture = CultureInfo.InstalledUICulture
         End Function
 
@@ -217,11 +217,11 @@ Namespace languages
 #Region " Private Methods "
 
         <NonGuiThread()> _
-        Private Shared Function InternalGetString(ByVal resId As String) As Object
+        Private Function InternalGetString(ByVal resId As String) As Object
             Return Util.OptimizedGetStringResource(rmStrings, resId)
         End Function
 
 #End Region
 
-    End Class
+    End Module
 End Namespace

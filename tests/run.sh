@@ -1,0 +1,24 @@
+#!/usr/bin/env bash
+# Builds the solution, then runs every test assembly with the xunit console runner under Mono
+# inside Xvfb. The last line it prints is "N passed, N failed".
+set -u
+cd "$(dirname "$0")/.."
+dotnet build elvobex.sln -nologo -v q || { echo "0 passed, 1 failed"; exit 1; }
+packages=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: *//')
+runner="$packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
+passed=0
+failed=0
+for dll in tests/*/bin/Debug/net48/*.Tests.dll; do
+    out=$(MONO_IOMAP=all xvfb-run -a mono "$runner" "$dll" -noshadow 2>&1)
+    echo "$out"
+    summary=$(echo "$out" | grep -E 'Total: [0-9]+, Errors: [0-9]+, Failed: [0-9]+, Skipped: [0-9]+' | tail -1)
+    if [ -z "$summary" ]; then
+        failed=$((failed + 1))
+        continue
+    fi
+    read -r total errors fails skipped <<<"$(echo "$summary" | sed -E 's/.*Total: ([0-9]+), Errors: ([0-9]+), Failed: ([0-9]+), Skipped: ([0-9]+).*/\1 \2 \3 \4/')"
+    passed=$((passed + total - fails - skipped))
+    failed=$((failed + fails + errors))
+done
+echo "$passed passed, $failed failed"
+[ "$failed" -eq 0 ]
