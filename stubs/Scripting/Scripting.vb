@@ -1,7 +1,6 @@
-' Stand-in for the Scripting runtime (scrrun.dll): FileSystemObject and Drive over System.IO.
-' A drive is a mounted file system; a remote one is a network mount, and its share name is the
-' source that /proc/mounts gives for it.
-
+' Stand-in for the Scripting runtime (scrrun.dll): FileSystemObject, Drive and Folder over
+' System.IO. Paths may use "\" or "/" as separators. A drive is a mounted file system; a remote
+' one is a network mount, and its share name is the source that /proc/mounts gives for it.
 Namespace Scripting
 
     Public Enum DriveTypeConst As Integer
@@ -13,6 +12,34 @@ Namespace Scripting
         RamDisk = 5
     End Enum
 
+    Public Enum SpecialFolderConst As Integer
+        WindowsFolder = 0
+        SystemFolder = 1
+        TemporaryFolder = 2
+    End Enum
+
+    ''' <summary>A key/value store; the program only creates one.</summary>
+    Public Class Dictionary
+    End Class
+
+    Public Class DictionaryClass
+        Inherits Dictionary
+    End Class
+
+    Public Class Folder
+        Private ReadOnly mPath As String
+
+        Friend Sub New(ByVal path As String)
+            mPath = path
+        End Sub
+
+        Public ReadOnly Property Path() As String
+            Get
+                Return mPath
+            End Get
+        End Property
+    End Class
+
     Public Class Drive
         Private ReadOnly info As DriveInfo
 
@@ -23,6 +50,12 @@ Namespace Scripting
         Public ReadOnly Property Path() As String
             Get
                 Return info.Name.TrimEnd("\"c)
+            End Get
+        End Property
+
+        Public ReadOnly Property DriveLetter() As String
+            Get
+                Return If(Path.Length >= 2 AndAlso Path(1) = ":"c, Path.Substring(0, 1), "")
             End Get
         End Property
 
@@ -79,6 +112,59 @@ Namespace Scripting
                 If String.Compare(d.Path, driveSpec.TrimEnd("\"c), True) = 0 Then Return d
             Next
             Throw New IOException("Drive not found: " & driveSpec)
+        End Function
+
+        Private Shared Function LastSeparator(ByVal path As String) As Integer
+            Return path.LastIndexOfAny(New Char() {"\"c, "/"c})
+        End Function
+
+        Public Function BuildPath(ByVal path As String, ByVal name As String) As String
+            If path = "" OrElse path.EndsWith("\") OrElse path.EndsWith("/") Then Return path & name
+            Return path & IO.Path.DirectorySeparatorChar & name
+        End Function
+
+        Public Function GetFileName(ByVal path As String) As String
+            path = path.TrimEnd("\"c, "/"c)
+            Return path.Substring(LastSeparator(path) + 1)
+        End Function
+
+        Public Function GetBaseName(ByVal path As String) As String
+            Dim name As String = GetFileName(path)
+            Dim dot As Integer = name.LastIndexOf("."c)
+            Return If(dot < 0, name, name.Substring(0, dot))
+        End Function
+
+        Public Function GetParentFolderName(ByVal path As String) As String
+            path = path.TrimEnd("\"c, "/"c)
+            Dim pos As Integer = LastSeparator(path)
+            Return If(pos < 0, "", path.Substring(0, pos))
+        End Function
+
+        Public Function FileExists(ByVal fileSpec As String) As Boolean
+            Return File.Exists(fileSpec)
+        End Function
+
+        ''' <summary>Copies a file; a destination ending in a separator is a folder.</summary>
+        Public Sub CopyFile(ByVal source As String, ByVal destination As String, Optional ByVal overWriteFiles As Boolean = True)
+            If destination.EndsWith("\") OrElse destination.EndsWith("/") Then destination = BuildPath(destination, GetFileName(source))
+            File.Copy(source, destination, overWriteFiles)
+        End Sub
+
+        ''' <summary>Deletes a file; with force, a read-only one too.</summary>
+        Public Sub DeleteFile(ByVal fileSpec As String, Optional ByVal force As Boolean = False)
+            If Not File.Exists(fileSpec) Then Throw New FileNotFoundException("File not found", fileSpec)
+            If force Then File.SetAttributes(fileSpec, FileAttributes.Normal)
+            File.Delete(fileSpec)
+        End Sub
+
+        Public Function GetSpecialFolder(ByVal folderSpec As SpecialFolderConst) As Folder
+            Select Case folderSpec
+                Case SpecialFolderConst.TemporaryFolder
+                    Return New Folder(IO.Path.GetTempPath().TrimEnd(IO.Path.DirectorySeparatorChar))
+                Case SpecialFolderConst.SystemFolder
+                    Return New Folder(Environment.SystemDirectory)
+            End Select
+            Return New Folder(Environment.GetFolderPath(Environment.SpecialFolder.Windows))
         End Function
 
         Public Function GetFileVersion(ByVal fileName As String) As String
