@@ -51,6 +51,11 @@ Public MustInherit Class Options
     Public Enum nfIODirEnum
         nfRead
         nfWrite
+        Read = nfRead
+        Write = nfWrite
+        reg_Read = nfRead
+        reg_Write = nfWrite
+        nfIODirWrite = nfWrite
     End Enum
 #End Region
 

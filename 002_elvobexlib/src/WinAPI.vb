@@ -125,6 +125,8 @@ Public Module WinAPI
         CreateDibSection = &H2000
         CopyFromResource = &H4000
         [Shared] = &H8000
+        LR_DEFAULTCOLOR = DefaultColor
+        LR_LOADFROMFILE = LoadFromFile
     End Enum
 
     Public Enum ImgTypeEnum As Integer
@@ -132,6 +134,7 @@ Public Module WinAPI
         Icon = 1
         Cursor = 2
         EnhMetafile = 3
+        IMAGE_ICON = Icon
     End Enum
 
     Public Enum WinResId As Integer

@@ -303,7 +303,7 @@ Public Class HyperlinkList
             A(i) = Me.Item(i).ToHtml
         Next
         If isTo > 0 Then
-            Return "<p>" & Join(A, "</p><p>") & "</p>"
+            Return "<p>" & Strings.Join(A, "</p><p>") & "</p>"
         Else
             Return A(0)
         End If
@@ -323,7 +323,7 @@ Public Class HyperlinkList
         For i As Integer = 0 To isTo
             A(i) = Me.Item(i).ToRtf
         Next
-        ret &= Join(A, "\par")
+        ret &= Strings.Join(A, "\par")
         ret &= "}"
         Return ret
     End Function

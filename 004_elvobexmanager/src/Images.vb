@@ -78,6 +78,12 @@ Public Module Images
 	Public Const IDC_DragNo_Big_Shadow As Short = 118
 	Public Const IDC_DragNo_Small As Short = 119
 	
+	' The shell32 icon indexes that MyLoadShellIcon takes.
+	Private Enum SystemIcons
+		Folder = SI_FOLDER_CLOSED
+		RecycleBin = SI_RECYCLEBIN_EMPTY
+	End Enum
+	
 	
 	Public PicClose As System.Drawing.Bitmap = New System.Drawing.Bitmap(TP, "closeX.ico")
 	Public PicCloseOn As System.Drawing.Bitmap = New System.Drawing.Bitmap(TP, "closeX_1.ico")

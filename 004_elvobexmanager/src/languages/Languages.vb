@@ -7,20 +7,20 @@ Imports elvobex.lib.ex
 
 Namespace languages
 ''' <summary>
-''' Shared lookup of localized texts from the "elvobex.manager.NFStrings" resources. Every public
+''' lookup of localized texts from the "elvobex.manager.NFStrings" resources. Every public
 ''' member locks syncObj, so lookups run one at a time.
 ''' </summary>
-Public Class Languages
+Public Module Languages
 
-    Friend Shared rmStrings As ResourceManager
-    Public Shared ReadOnly syncObj As New Object
+    Friend rmStrings As ResourceManager
+    Public ReadOnly syncObj As New Object
 
 
     ''' <summary>
     ''' Creates the resource manager only on the first call. It must run before any lookup, because
     ''' rmStrings starts as Nothing.
     ''' </summary>
-    Public Shared Sub Initialize()
+    Public Sub Initialize()
         SyncLock syncObj
             If rmStrings Is Nothing Then
                 rmStrings = New ResourceManager("elvobex.manager.NFStrings", System.Reflection.Assembly.GetExecutingAssembly)
@@ -33,7 +33,7 @@ Public Class Languages
     ''' Numeric IDs get the prefix "str", so 42 reads resource "str42". The result is trimmed.
     ''' </summary>
     <NonGuiThread()> _
-    Public Shared Function GetString(ByRef ResID As Integer, ByVal ParamArray params() As Object) As String
+    Public Function GetString(ByRef ResID As Integer, ByVal ParamArray params() As Object) As String
         Dim s As String
         SyncLock syncObj
             Dim bLowerCase As Boolean = False, bPluralForm As Boolean = False
@@ -48,7 +48,7 @@ Public Class Languages
     ''' The ID is used as given, without a prefix, lowercasing or plural form.
     ''' </summary>
     <NonGuiThread()> _
-    Public Shared Function GetString(ByRef idStr As String, ByVal ParamArray params() As Object) As String
+    Public Function GetString(ByRef idStr As String, ByVal ParamArray params() As Object) As String
         Dim s As String
         SyncLock syncObj
             DoConvertAll(s, False, False, idStr, params)
@@ -63,7 +63,7 @@ Public Class Languages
     ''' replaced.
     ''' </summary>
     <NonGuiThread()> _
-    Public Shared Function ReplaceString(ByVal src As String, ByVal match As String, ByRef idStr As String, ByVal ParamArray params() As Object) As String
+    Public Function ReplaceString(ByVal src As String, ByVal match As String, ByRef idStr As String, ByVal ParamArray params() As Object) As String
         Dim s As String
 
         SyncLock syncObj
@@ -83,7 +83,7 @@ Public Class Languages
     ''' main text.
     ''' </summary>
     <NonGuiThread()> _
-    Public Shared Function GetString2(ByRef idStr As String, ByVal toLowerCase As Boolean, ByVal toPluralForm As Boolean, ByVal ParamArray params() As Object)
+    Public Function GetString2(ByRef idStr As String, ByVal toLowerCase As Boolean, ByVal toPluralForm As Boolean, ByVal ParamArray params() As Object)
         Dim s As String
         SyncLock syncObj
             DoConvertAll(s, toLowerCase, toPluralForm, idStr, params)
@@ -94,7 +94,7 @@ Public Class Languages
 
 
     <NonGuiThread()> _
-    Private Shared Function InternalGetString(ByVal resId As String)
+    Private Function InternalGetString(ByVal resId As String)
         Return Util.OptimizedGetStringResource(rmStrings, resId)
     End Function
 
@@ -104,7 +104,7 @@ Public Class Languages
     ''' filled in before references, so a "%" inside a parameter value is then read as a reference.
     ''' </summary>
     <NonGuiThread()> _
-    Private Shared Sub DoConvertAll(ByRef convert As String, ByVal toLowerCase As Boolean, ByVal toPluralForm As Boolean, ByRef ResID As String, ByRef params() As Object)
+    Private Sub DoConvertAll(ByRef convert As String, ByVal toLowerCase As Boolean, ByVal toPluralForm As Boolean, ByRef ResID As String, ByRef params() As Object)
         SyncLock syncObj
             Dim s As String = InternalGetString(ResID)
             If s = "" Then
@@ -130,7 +130,7 @@ Public Class Languages
     ''' so the loop does nothing.
     ''' </summary>
     <NonGuiThread()> _
-    Private Shared Sub DoConvertParams(ByRef s As String, ByRef ResID As String, ByRef params() As Object)
+    Private Sub DoConvertParams(ByRef s As String, ByRef ResID As String, ByRef params() As Object)
         SyncLock syncObj
             Dim i As Integer, ub As Integer, item As Object, placeHolder As String
 
@@ -151,7 +151,7 @@ Public Class Languages
     ''' first one stays part of it, giving "%%name".
     ''' </summary>
     <NonGuiThread()> _
-    Private Shared Sub DoConvertReferences(ByRef convert As String, ByVal toLowerCase As Boolean, ByVal toPluralForm As Boolean, ByRef ResID As String, ByRef params() As Object)
+    Private Sub DoConvertReferences(ByRef convert As String, ByVal toLowerCase As Boolean, ByVal toPluralForm As Boolean, ByRef ResID As String, ByRef params() As Object)
         SyncLock syncObj
             Dim index As Integer, s As String
             Dim InRef As Boolean
@@ -196,7 +196,7 @@ Public Class Languages
     ''' Uses the same "str" prefix as the numeric GetString. A lookup that throws counts as absent.
     ''' </summary>
     <NonGuiThread()> _
-    Public Shared Function HasString(ByVal idStr As String) As Boolean
+    Public Function HasString(ByVal idStr As String) As Boolean
         SyncLock syncObj
 
             Dim s As String
@@ -215,7 +215,7 @@ Public Class Languages
     ''' Returns the currently used UI language of Windows.
     ''' </summary>
     <NonGuiThread()> _
-    Public Shared Function GetSystemCulture() As CultureInfo
+    Public Function GetSystemCulture() As CultureInfo
         ' This is the culture installed with the operating system, so it does not follow the
         ' thread's CurrentUICulture.
         SyncLock syncObj
@@ -223,5 +223,5 @@ Public Class Languages
         End SyncLock
     End Function
 
-End Class
+End Module
 End Namespace
