@@ -36,6 +36,13 @@ Public Class IconStruct
         FlavourShared = 2
         FlavourShortcut = 4
         FlavourSoftlinkChild = 8
+        ' Names the callers use for the members above.
+        Normal = FlavourPlain
+        Small = FlavourPlain
+        Faded = FlavourCut
+        [Shared] = FlavourShared
+        Shortcut = FlavourShortcut
+        SoftlinkChild = FlavourSoftlinkChild
     End Enum
 
     Public Shared Function CreateOverlayImage(ByVal bmp As Image, ByVal overlay As Image) As Bitmap

@@ -112,6 +112,13 @@ Public Module GlobalDeclarations
         None = 0
         Read = 1
         Write = 2
+        ' Names the callers use for the members above.
+        AccessNone = None
+        adLockNone = None
+        AccessRead = Read
+        adLockRead = Read
+        AccessWrite = Write
+        adLockWrite = Write
     End Enum
 
     Public Enum CursorType
@@ -119,6 +126,33 @@ Public Module GlobalDeclarations
         Transaction = 1
         UI = 2
         [Default] = 256
+        ' Names the callers use for the members above.
+        ctReadOnly = [ReadOnly]
+        ctStatic = [ReadOnly]
+        StaticType = [ReadOnly]
+        cursorRead = [ReadOnly]
+        cursorNoLookup = [ReadOnly]
+        ForwardOnly = [ReadOnly]
+        DiscreteCursor = [ReadOnly]
+        ctDynamic = UI
+        Dynamic = UI
+        DynamicType = UI
+        ctDynamicWithWriteAccess = UI
+        ReadWrite = UI
+        keyset = UI
+        cursorWrite = UI
+        ctUpdatable = UI
+        Edit = UI
+        Standard = UI
+        dynaCursor = UI
+        smallCursor = UI
+        ForceRebuild = UI
+        SearchCursor = UI
+        [Static] = UI
+        Transactional = Transaction
+        ctDefault = [Default]
+        ' Meanings no member above has.
+        ComboCursor = 3
     End Enum
 
     ''' <summary>
@@ -136,6 +170,26 @@ Public Module GlobalDeclarations
         AllFeatures = 32767
         DefaultFeatures = 32768
         NoFeatures = 0
+        ' Names the callers use for the members above.
+        Cursor = FireMoveEvents
+        Sync = FireRecordLockEvents
+        DBEvents = FireRecordLockEvents Or FireRecordEditEvents
+        UpdateEvents = FireUpdateEvents
+        FireUpdatedEventOnUpdate = FireUpdateEvents
+        UndoRedo = CreateUndoListObjOnUpdate
+        createUndoEntries = AppendToActionList
+        Everything = AllFeatures
+        InheritFeatures = DefaultFeatures
+        None = NoFeatures
+        [Nothing] = NoFeatures
+        dtNone = NoFeatures
+        NullFeature = NoFeatures
+        dbNodesOnly = NoFeatures
+        dbStructureRec = NoFeatures
+        searchByIndex = NoFeatures
+        OnlyImage = NoFeatures
+        SuppressNodeSecurity = NoFeatures
+        Attach = NoFeatures
     End Enum
 
     ''' <summary>
@@ -167,6 +221,74 @@ Public Module GlobalDeclarations
         DocMapiReport = 139
         DocTrainerModule = 256
         DocJuris = 512
+        ' Names the callers use for the members above.
+        None = DocAny
+        doctypeAttachment = DocAny
+        doctypeNone = DocNone
+        nodoc = DocNone
+        DocTypeNode = DocNone
+        Normal = DocNone
+        AppBar = DocNone
+        Jurafnr = DocNone
+        PDF = DocAcrobat
+        dt_pdf = DocAcrobat
+        DocTypeAcrobat = DocAcrobat
+        DOC = DocWord
+        DocTypeWord = DocWord
+        normword = DocWord
+        DocTypeStructure = DocStructure
+        ntStructure = DocStructure
+        NormfachLink = DocStructure
+        DocAbstract = DocStructure
+        HTML = DocHTML
+        Web = DocHTML
+        url = DocHTML
+        file_url = DocHTML
+        file_fs = DocHTML
+        fm = DocHTML
+        DocTypeWebLink = DocHTML
+        DocHyperlink = DocHTML
+        hyperlink = DocHTML
+        directory = DocFolder
+        DocTypeFolder = DocFolder
+        docTypFolder = DocFolder
+        Folder = DocFolder
+        XLS = DocExcel
+        DocTypeExcel = DocExcel
+        PPT = DocPowerPoint
+        DocTypePowerpoint = DocPowerPoint
+        Unknown = DocUnknown
+        DocType_Unknown = DocUnknown
+        UNKNOWN_DOCTYPE = DocUnknown
+        file = DocUnknown
+        Message = DocMAPI
+        Mail = DocMAPI
+        outlook_message = DocMAPI
+        DocTypeOutlActivity = DocMapiActivity
+        DocTypeAppointment = DocMapiAppointment
+        DocTypeContact = DocMapiContact
+        DocTypeDistributionList = DocMapiDistList
+        DocTypeOutlNote = DocMapiNote
+        DocTypePost = DocMapiPost
+        DocTypeMeeting = DocMapiMeetingRequest
+        DocTypeStickyNote = DocMapiStickyNote
+        DocTypeTask = DocMapiTask
+        DocTypeTaskRequest = DocMapiTaskRequest
+        DocTypeReportItem = DocMapiReport
+        Training = DocTrainerModule
+        DocTypeTrainer = DocTrainerModule
+        Juris = DocJuris
+        JurisLink = DocJuris
+        ' Meanings no member above has.
+        Link = &H3FF
+        docTypLink = 1024
+        docTypVirtual = 1025
+        Embedded = 1026
+        quickview = 1027
+        Rar = 1028
+        zip = 1029
+        zipfile = 1030
+        [Single] = 1031
     End Enum
 
     ''' <summary>
@@ -226,16 +348,95 @@ Public Module GlobalDeclarations
         HasSourceDoc = 66
         PdfViewerInstalled = 64
         AllowNew = 80
+        ' Names the callers use for the members above.
+        reDocument = DbLoaded
+        StructurePresent = DbLoaded
+        reDocumentModifiable = DbWritable
+        reDocumentFullyLoaded = AllowNew
+        reWordAvailable = AddRefLicense
+        reUserCanEdit = EditStructLicense
+        reNode = ActiveRowIsTreeItem
+        reTreeItem = ActiveRowIsTreeItem
+        IsStruct = ActiveRowIsTreeItem
+        reRename = RecordMarkedEditable
+        reTreeUserItem = TreeNodeEditable
+        reTextFocused = RecordActive
+        reMultiUser = MultiUserLicense
+        reAccessServer = SqlServer
+        reNoClipboardFilesOnly = ClipboardHasNfHyperlinks
+        rePasteCatalog = ClipboardInternalOp
+        reClipboardHasNodes = ClipboardHasNodes
+        rePasteNode = ClipboardHasCopyNodes
+        reLinkNodes = ClipboardStructure
+        reNodeSelected = RecordSelected
+        enableReasonNodeSelected = RecordSelected
+        DocInfoPresent = RecordSelected
+        rePrivilleged = DbPrivileged
+        reCanUndo = TextUndo
+        reCanRedo = TextRedo
+        reStructureUndoAvailable = TreeUndo
+        Undo = TreeUndo
+        reStructureRedoAvailable = TreeRedo
+        reExportContext = DocExportAllowed
+        reNavigationBack = TreeBack
+        reNavigationForward = TreeForward
+        reList = ActiveRowIsListItem
+        IsStructureSibling = ActiveRowIsListItem
+        reTreeUserFile = RecordNotLocked
+        toolEnableReasonReadOnly = RecordNotLocked
+        reFile = AttachedDoc
+        reIsManagerNode = IsDbRecord
+        reIsSoftlink = ActiveRecordSoftlink
+        IsSoftLink = ActiveRecordSoftlink
+        reHasOriginal = HasSourceDoc
+        IsHardLink = HasSourceDoc
+        reListFolderUp = FolderCanGoUp
+        ToolEnableExplorerListSubfolder = FolderCanGoUp
+        rePdfViewerAvailable = PdfViewerInstalled
+        reAuthoringAvailable = ModeAuthoring
+        reAuthoringData = ModeAuthoring
+        ShowSharedNodes = ActiveRecordShared
+        JetConnection = JetDbLoaded
+        SqlServerConnection = SqlDbLoaded
+        Detail = DetailsVisible
+        ClipEmpty = ClipboardHasData
+        EditList = EditListLicense
+        ParentList = SiblingList
+        ToolEnableExplorerListFile = NoFolderSelected
+        ' Meanings no member above has.
+        reBackupExists = 29
+        reBackupFolderExists = 30
+        reFileBox = 31
+        reModuleFolderOrProject = 35
+        reTreeUserFileFolder = 36
+        toolEnableReasonLeereFelder = 37
+        IsWordDoc = 39
+        IsEmailDoc = 40
+        NotWriteEnabled = 41
+        HasRows = 43
+        ExactlyOneRow = 44
+        LocEnabled = 47
+        CanDelFile = 49
+        CanEditFiles = 50
+        ToolEnableExplorerList = 51
+        ToolEnableExplorerListSelect = 52
     End Enum
 
     Public Enum ExportFormatEnum
         Html = 0
         Word = 1
+        ' Names the callers use for the members above.
+        ExportToHtml = Html
+        ExportToOfficeWord = Word
+        MSWord = Word
     End Enum
 
     Public Enum ExportTargetEnum
         NewDocument = 0
         ExistingDocument = 1
+        ' Names the callers use for the members above.
+        ExportTargetNewDoc = NewDocument
+        ExportTargetExistingDoc = ExistingDocument
     End Enum
 
     Public Enum ExportToWordPositionEnum
@@ -243,11 +444,21 @@ Public Module GlobalDeclarations
         BeforeBookmark = 1
         ReplaceBookmak = 2
         EndOfDocument = 3
+        ' Names the callers use for the members above.
+        exportAfterBookmark = AfterBookmark
+        exportBeforeBookmark = BeforeBookmark
+        exportReplaceBookmark = ReplaceBookmak
+        ReplaceBookmark = ReplaceBookmak
+        exportAddAtEnd = EndOfDocument
+        EndOfWord = EndOfDocument
     End Enum
 
     Public Enum ExportWhatEnum
         CompeleteStructure = 0
         SelectedNodes = 1
+        ' Names the callers use for the members above.
+        completeStruct = CompeleteStructure
+        CurrentBranch = SelectedNodes
     End Enum
 
     ''' <summary>
@@ -259,18 +470,37 @@ Public Module GlobalDeclarations
         File = 1
         Server = 2
         AskMe = 3
+        ' Names the callers use for the members above.
+        toFile = File
+        toServer = Server
+        SqlServer = Server
+        FileOrServer = AskMe
     End Enum
 
     Public Enum HtmlPasteMethodEnum
         Original = 0
         Normalized = 1
         PlainText = 2
+        ' Names the callers use for the members above.
+        Html = Original
+        htmlPasteKeepFontFormat = Original
+        NormWord = Normalized
+        htmlPasteKeepTextFormat = Normalized
+        [Text] = PlainText
+        htmlPasteNoFormat = PlainText
     End Enum
 
     Public Enum ImportTargetEnum
         NewStructure = 0
         CurrentStructure = 1
         Unknown = 2
+        ' Names the callers use for the members above.
+        NewStruct = NewStructure
+        IntoNewStructure = NewStructure
+        NewFile = NewStructure
+        CurrentStruct = CurrentStructure
+        InsertHere = CurrentStructure
+        NewOrCurrentStruct = Unknown
     End Enum
 
     Public Enum ImportTargetPlaceEnum
@@ -278,12 +508,23 @@ Public Module GlobalDeclarations
         AddBelow = 1
         Replace = 2
         Unknown = 3
+        ' Names the callers use for the members above.
+        AddAsChild = AddAsChildNode
+        child = AddAsChildNode
+        sibling = AddBelow
+        ReplaceSelected = Replace
     End Enum
 
     Public Enum ImportWhatEnum
         CompleteDocument = 0
         SelectedText = 1
         Bookmark = 2
+        ' Names the callers use for the members above.
+        everything = CompleteDocument
+        frmImportRbtnSrcCompeleteDoc = CompleteDocument
+        selected = SelectedText
+        frmImportRbtnSrcSelection = SelectedText
+        frmImportRbtnSrcBookmark = Bookmark
     End Enum
 
     Public Enum OperationTypeEnum
@@ -296,6 +537,25 @@ Public Module GlobalDeclarations
         OpPromote = 6
         OpDemote = 7
         OpPaste = 8
+        ' Names the callers use for the members above.
+        [New] = OpNew
+        AddNewNode = OpNew
+        Empty = OpNew
+        Insert = OpNew
+        Import = OpNew
+        CreateDocRefs = OpNew
+        newDocLink = OpNew
+        Move = OpMove
+        Duplicate = OpCopy
+        Link = OpLink
+        Browse = OpLink
+        Softlink = OpSoftlink
+        Hyperlink = OpHyperlink
+        Promote = OpPromote
+        Demote = OpDemote
+        Paste = OpPaste
+        [Structure] = OpPaste
+        MoveOrCopyStructure = OpPaste
     End Enum
 
     Public Enum ProjectType
@@ -314,6 +574,52 @@ Public Module GlobalDeclarations
         WebDAV = 6
         NfManager = 7
         Unknown = 32
+        ' Names the callers use for the members above.
+        NoProvider = None
+        providerNone = None
+        provNone = None
+        NULL = None
+        Neutral = None
+        ProviderGlobal = None
+        Windows = None
+        Explorer = FileSystem
+        UpperExplorer = FileSystem
+        AnyFile = FileSystem
+        file = FileSystem
+        FileSystemProvider = FileSystem
+        Local = FileSystem
+        Local2 = FileSystem
+        localfile = FileSystem
+        LocalByPath = FileSystem
+        LocalFileWithSubsOrSearch = FileSystem
+        provFileSystem = FileSystem
+        ProvFS = FileSystem
+        ProviderLocalFileSystem = FileSystem
+        providerWindowsDoc = FileSystem
+        providerDefault = FileSystem
+        prov_Acrobat = FileSystem
+        provBrowser = FileSystem
+        main = FileSystem
+        internet = URL
+        ProviderInternet = URL
+        ProvWww = URL
+        providerExternal = URL
+        Out = MAPI
+        Outlook = MAPI
+        OutlookBackwardProvider = MAPI
+        MsgFileProvider = MAPI
+        ProvMapi = MAPI
+        ProviderJuris = Juris
+        Trainer = NfTrainer
+        Remote = NfManager
+        ProviderFolder = NfManager
+        ProvUnknown = Unknown
+        OLE = Unknown
+        Office = Unknown
+        ' Meanings no member above has.
+        zip = 33
+        zipentry = 34
+        SimpleOpener = 35
     End Enum
 
     Public Enum ReadWriteEnum
@@ -321,6 +627,23 @@ Public Module GlobalDeclarations
         Write = 1
         ReadWithUndoableWriteOption = 2
         UndoableWrite = 3
+        ' Names the callers use for the members above.
+        cursorRead = Read
+        modeRead = Read
+        [ReadOnly] = Read
+        rwRead = Read
+        WriteBeforeUpdate = Write
+        ReadWrite = Write
+        cursorWrite = Write
+        Modify = Write
+        rwModify = Write
+        Update = Write
+        Exclusive = Write
+        WriteDeadLock = Write
+        WriteImmediate = UndoableWrite
+        temporary = UndoableWrite
+        rwUndoMove = UndoableWrite
+        ReadWithRestore = ReadWithUndoableWriteOption
     End Enum
 
     Public Enum ReplizierModusEnum
@@ -333,6 +656,17 @@ Public Module GlobalDeclarations
         MSIndexingService = 1
         MSSearch = 2
         DefaultSearch = 3
+        ' Names the callers use for the members above.
+        LuceneNet = LuceneSearch
+        SearchEngineGoolag = LuceneSearch
+        SqlSearch = MSSearch
+        SearchEngineBlekko = MSSearch
+        JetEngine = MSSearch
+        MSSearchServiceAPI = MSIndexingService
+        SearchEngineMS = MSIndexingService
+        SearchEngineDefault = DefaultSearch
+        ' Meanings no member above has.
+        SearchEngineNone = 4
     End Enum
 
     Public Enum SourceType
@@ -340,12 +674,21 @@ Public Module GlobalDeclarations
         Tree = 1
         List = 2
         External = 3
+        ' Names the callers use for the members above.
+        [Structure] = Tree
+        Outlook = External
     End Enum
 
     Public Enum StyleToImportEnum
         None = 0
         Standard = 1
         Bodytext = 2
+        ' Names the callers use for the members above.
+        dontImport = None
+        Header1 = Standard
+        frmImportRbtnImportStandardStyle = Standard
+        OrdinaryText = Bodytext
+        frmImportRbtnImportBodytextStyle = Bodytext
     End Enum
 
     Public Enum TargetTypeEnum
@@ -366,6 +709,44 @@ Public Module GlobalDeclarations
         TargetTypeNamedRangeLocal = 18
         TargetTypeSlideByIndex = 19
         TargetTypeSlideById = 20
+        ' Names the callers use for the members above.
+        None = TargetTypeNone
+        NoTarget = TargetTypeNone
+        NotSet = TargetTypeNone
+        LinkNone = TargetTypeNone
+        tt_NoTarget = TargetTypeNone
+        Unknown = TargetTypeNone
+        Invalid = TargetTypeNone
+        tt_Seite = TargetTypePage
+        TargetTypePid = TargetTypePage
+        WdBookmark = TargetTypeBookmark
+        tt_Ziel = TargetTypeNameDest
+        anker = TargetTypeAnchor
+        Link = TargetTypeAnchor
+        TargetTypeHtmlBookmark = TargetTypeAnchor
+        Fall = TargetTypeCase
+        tt_Annotation = TargetTypeAnnot
+        Softlink = TargetTypeSoftlink
+        Poi = TargetTypeSoftlink
+        Shortcut = TargetTypeSoftlink
+        TargetTypeSoftLinkResolved = TargetTypeSoftlink
+        Hyperlink = TargetTypeHyperlink
+        BrokenLink = TargetTypeBrokenLink
+        TargetTypeSoftLinksBroken = TargetTypeBrokenLink
+        cellrange = TargetTypeCellRange
+        worksheet = TargetTypeWorksheet
+        rangename = TargetTypeNamedRange
+        rangenamelocal = TargetTypeNamedRangeLocal
+        PpTextbySlideIndex = TargetTypeSlideByIndex
+        PpTextbySlideId = TargetTypeSlideById
+        ' Meanings no member above has.
+        Juris = 21
+        Imagelink = 22
+        Container = 23
+        Folder = 24
+        targettypeFileInMail = 25
+        targettypeTarget = 26
+        TargetTypeExporterID = 27
     End Enum
 
     ''' <summary>
@@ -376,35 +757,70 @@ Public Module GlobalDeclarations
         Plain = 0
         Html = 1
         OrigHtml = 2
+        ' Names the callers use for the members above.
+        HtmlFromEdit = Html
+        Original = OrigHtml
+        PlainText = Plain
+        ' Meanings no member above has.
+        Rtf = 3
     End Enum
 
     Public Enum TextFormatEnum
         Html = 0
         OrigHtml = 1
         PlainText = 2
+        ' Names the callers use for the members above.
+        TextHTML = Html
+        HtmlOrig = OrigHtml
+        TextHTMLWithWebPages = OrigHtml
+        Plain = PlainText
+        RichText = Rtf
+        ' Meanings no member above has.
+        Rtf = 3
     End Enum
 
     Public Enum UIContextEnum
         Unknown = 0
         TreeSource = 1
         ListSource = 2
+        ' Names the callers use for the members above.
+        Escape = Unknown
+        [Structure] = TreeSource
+        structureContext = TreeSource
+        StructureTree = TreeSource
+        List = ListSource
+        GlobalList = ListSource
     End Enum
 
     Public Enum nfItemPrioEnum
         nfItemPrioNone = 0
         nfItemPrioTop = 1000
+        ' Names the callers use for the members above.
+        strongTop = nfItemPrioTop
     End Enum
 
     Public Enum nfSearchInOptEnum
         nfSearchInOptStructure = 0
         nfSearchInOptDocuments = 1
         nfSearchInOptBoth = 2
+        ' Names the callers use for the members above.
+        nodes = nfSearchInOptStructure
+        searchStructureData = nfSearchInOptStructure
+        docs = nfSearchInOptDocuments
+        searchDocumentData = nfSearchInOptDocuments
+        nodes_docs = nfSearchInOptBoth
     End Enum
 
     Public Enum nfSearchOptEnum
         nfSearchOptAll = 0
         nfSearchOptAny = 1
         nfSearchOptSentence = 2
+        ' Names the callers use for the members above.
+        [And] = nfSearchOptAll
+        [Or] = nfSearchOptAny
+        matchAny = nfSearchOptAny
+        [Like] = nfSearchOptSentence
+        matchExact = nfSearchOptSentence
     End Enum
 
     Public Enum nfTreeModeEnum

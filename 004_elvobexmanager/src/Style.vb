@@ -14,6 +14,8 @@ Public Enum HeaderEnum
 	Five
 	Six
 	Unknown
+	' Names the callers use for the members above.
+	NoValue = Unknown
 End Enum
 
 Public Enum FontSizeEnum

@@ -53,6 +53,17 @@ Namespace License
             Demo
             LicenseFile
             LicenseKey
+            ' Names the callers use for the members above.
+            lwrCancel = Cancel
+            NoneMode = Cancel
+            lwrFalse = Basic
+            BasicMode = Basic
+            lwrTrue = Demo
+            DemoMode = Demo
+            lwrUserWantsNext = LicenseFile
+            LicenseFileMode = LicenseFile
+            lwrUserWantsPrev = LicenseKey
+            SNMode = LicenseKey
         End Enum
 
         ' *************************************************
@@ -85,6 +96,10 @@ Namespace License
             I_Professional = 18
 
             PublishedContent = 33
+            ' Names the callers use for the members above.
+            ltNone = None
+            ltBasic = Basic
+            ltViewer = EnterpriseReader
         End Enum
 #End Region
 
@@ -102,6 +117,9 @@ Namespace License
             Days
             TillDate
             Unknown
+            ' Names the callers use for the members above.
+            Deployed = None
+            IsNoTimeLimitLicense = None
         End Enum
 
         Public Function ExtractLimitData(ByVal Limit As String, _
