@@ -1,6 +1,6 @@
 Option Compare Text
 
-Imports Word97
+Imports WdUnits = Word97.WdUnits
 Imports System.Windows.Forms
 Imports System.Drawing
 Imports System.IO
