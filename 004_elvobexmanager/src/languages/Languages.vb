@@ -93,6 +93,15 @@ Public Module Languages
     End Function
 
 
+    ''' <summary>
+    ''' The form most callers use: the flags may be left off, and then no parameters are passed.
+    ''' </summary>
+    <NonGuiThread()> _
+    Public Function GetString2(ByRef idStr As String, Optional ByVal toLowerCase As Boolean = False, Optional ByVal toPluralForm As Boolean = False)
+        Return GetString2(idStr, toLowerCase, toPluralForm, New Object() {})
+    End Function
+
+
     <NonGuiThread()> _
     Private Function InternalGetString(ByVal resId As String)
         Return Util.OptimizedGetStringResource(rmStrings, resId)
