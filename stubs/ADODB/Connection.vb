@@ -207,28 +207,31 @@ Namespace ADODB
         ''' can't drop the column in place.
         ''' </summary>
         Friend Sub Run(ByVal statement As String)
-            Dim m As Match = Regex.Match(statement, "^DELETE\s+FROM\s+(\[[^\]]+\]|\w+)\s*(WHERE\s+.*)?$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
-            If Not m.Success Then m = Regex.Match(statement, "^UPDATE\s+(\[[^\]]+\]|\w+)\s+SET\s+(?:(?!\bFROM\b).)*?(WHERE\s+.*)?$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
-            If m.Success Then
-                Using reader As SqliteDataReader = Query("SELECT rowid FROM " & m.Groups(1).Value & " " & m.Groups(2).Value)
-                    While reader.Read()
-                        If Locks.Blocked(FileLocks.Key(m.Groups(1).Value, reader.GetInt64(0)), Me) Then Throw LockedError()
-                    End While
-                End Using
-            End If
-            m = Regex.Match(statement, "^DROP\s+INDEX\s+(\[[^\]]+\]|\w+)\s+ON\s+(\[[^\]]+\]|\w+)\s*$", RegexOptions.IgnoreCase)
-            If m.Success Then
-                Dim index As String = FindIndex(m.Groups(2).Value, m.Groups(1).Value)
-                If index Is Nothing Then Throw Fail(3375, 3703, "Table '" & m.Groups(2).Value & "' has no index named '" & m.Groups(1).Value & "'.")
-                statement = "DROP INDEX " & Quote(index)
-            End If
             Try
-                NonQuery(statement)
-            Catch ex As SqliteException
+                Dim m As Match = Regex.Match(statement, "^DELETE\s+FROM\s+(\[[^\]]+\]|\w+)\s*(WHERE\s+.*)?$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+                If Not m.Success Then m = Regex.Match(statement, "^UPDATE\s+(\[[^\]]+\]|\w+)\s+SET\s+(?:(?!\bFROM\b).)*?(WHERE\s+.*)?$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+                If m.Success Then
+                    Using reader As SqliteDataReader = Query("SELECT rowid FROM " & m.Groups(1).Value & " " & m.Groups(2).Value)
+                        While reader.Read()
+                            If Locks.Blocked(FileLocks.Key(m.Groups(1).Value, reader.GetInt64(0)), Me) Then Throw LockedError()
+                        End While
+                    End Using
+                End If
+                m = Regex.Match(statement, "^DROP\s+INDEX\s+(\[[^\]]+\]|\w+)\s+ON\s+(\[[^\]]+\]|\w+)\s*$", RegexOptions.IgnoreCase)
+                If m.Success Then
+                    Dim index As String = FindIndex(m.Groups(2).Value, m.Groups(1).Value)
+                    If index Is Nothing Then Throw Fail(3375, 3703, "Table '" & m.Groups(2).Value & "' has no index named '" & m.Groups(1).Value & "'.")
+                    statement = "DROP INDEX " & Quote(index)
+                End If
                 m = Regex.Match(statement, "^ALTER\s+TABLE\s+(\[[^\]]+\]|\w+)\s+DROP\s+(?:COLUMN\s+)?(\[[^\]]+\]|\w+)\s*$", RegexOptions.IgnoreCase)
-                If Not m.Success Then Throw Fail(ex)
-                Dim column As String = m.Groups(2).Value.Trim("["c, "]"c)
-                RebuildTable(m.Groups(1).Value, Function(defs) defs.FindAll(Function(d) Not Regex.IsMatch(d, "^\s*(\[" & Regex.Escape(column) & "\]|" & Regex.Escape(column) & "\b)|^\s*(CONSTRAINT|PRIMARY|UNIQUE)\b.*\b" & Regex.Escape(column) & "\b", RegexOptions.IgnoreCase)))
+                Try
+                    NonQuery(statement)
+                Catch ex As SqliteException When m.Success
+                    Dim column As String = m.Groups(2).Value.Trim("["c, "]"c)
+                    RebuildTable(m.Groups(1).Value, Function(defs) defs.FindAll(Function(d) Not (Defines(d, column) OrElse Regex.IsMatch(d, "^\s*(CONSTRAINT|PRIMARY|UNIQUE)\b.*\b" & Regex.Escape(column) & "\b", RegexOptions.IgnoreCase))))
+                End Try
+            Catch ex As SqliteException
+                Throw Fail(ex, statement)
             End Try
         End Sub
 
@@ -283,7 +286,7 @@ Namespace ADODB
             Using reader As SqliteDataReader = Query("SELECT name FROM pragma_table_info(@p0)", table)
                 While reader.Read()
                     Dim name As String = reader.GetString(0)
-                    If defs.Exists(Function(d) Regex.IsMatch(d, "^\s*(\[" & Regex.Escape(name) & "\]|" & Regex.Escape(name) & "\b)", RegexOptions.IgnoreCase)) Then columns.Add(Quote(name))
+                    If defs.Exists(Function(d) Defines(d, name)) Then columns.Add(Quote(name))
                 End While
             End Using
             Dim list As String = String.Join(", ", columns)
@@ -306,6 +309,11 @@ Namespace ADODB
                 Throw Fail(ex)
             End Try
         End Sub
+
+        ''' <summary>True when a column definition of CREATE TABLE defines the named column.</summary>
+        Friend Shared Function Defines(ByVal definition As String, ByVal column As String) As Boolean
+            Return Regex.IsMatch(definition, "^\s*[\[""`]?" & Regex.Escape(column) & "[\]""`]?(\s|$)", RegexOptions.IgnoreCase)
+        End Function
 
         Public Function BeginTrans() As Integer
             Try
@@ -353,10 +361,10 @@ Namespace ADODB
         End Function
 
         ''' <summary>The COMException for a failure of SQLite; other exceptions pass unchanged.</summary>
-        Friend Function Fail(ByVal ex As Exception) As Exception
+        Friend Function Fail(ByVal ex As Exception, Optional ByVal statement As String = Nothing) As Exception
             Dim s As SqliteException = TryCast(ex, SqliteException)
             If s Is Nothing Then Return ex
-            Dim text As String = s.Message
+            Dim text As String = s.Message.Replace(vbLf, " ") & If(statement Is Nothing, "", " (" & statement & ")")
             Select Case CInt(s.ErrorCode)
                 Case 5, 6 : Return Fail(3218, 1222, "Could not update; currently locked. " & text)
                 Case 8 : Return Fail(3027, 3906, "Cannot update. Database or object is read-only. " & text)

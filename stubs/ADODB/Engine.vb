@@ -69,7 +69,7 @@ Namespace ADODB
     End Class
 
     ''' <summary>Jet's Left$(text, n).</summary>
-    <SqliteFunction(Name:="left", Arguments:=2, FuncType:=FunctionType.Scalar)>
+    <SqliteFunction(Name:="jet_left", Arguments:=2, FuncType:=FunctionType.Scalar)>
     Friend Class JetLeft
         Inherits SqliteFunction
         Public Overrides Function Invoke(ByVal args() As Object) As Object

@@ -24,6 +24,8 @@ Namespace ADODB
                     If Not String.IsNullOrEmpty(s) Then result.Add(s)
                     sb.Clear()
                 Else
+                    ' "[Name]WHERE" as the converter writes it needs a space for the patterns below.
+                    If IsWord(t) AndAlso sb.Length > 0 AndAlso sb(sb.Length - 1) = "]"c Then sb.Append(" ")
                     sb.Append(t)
                 End If
             Next
@@ -66,7 +68,7 @@ Namespace ADODB
                         Case "TRUE" : word = If(server, "1", "-1")
                         Case "FALSE" : word = "0"
                         Case "MOD" : word = "%"
-                        Case "LEFT$" : word = "left"
+                        Case "LEFT$" : word = "jet_left"
                         Case "@@TRANCOUNT" : word = CStr(level)
                         Case "@@LOCK_TIMEOUT" : word = "0"
                         Case "N" : If j < text.Length AndAlso text(j) = "'"c Then word = ""
@@ -166,8 +168,8 @@ Namespace ADODB
                 End While
                 Dim n As Integer = NextToken(tokens, b)
                 If IsWord(tokens(a)) AndAlso n < tokens.Count AndAlso tokens(n) = "(" Then b = Matching(tokens, n)
-                tokens.Insert(b + 1, ",'')")
-                tokens.Insert(a, "ifnull(")
+                tokens.InsertRange(b + 1, {",", "''", ")"})
+                tokens.InsertRange(a, {"ifnull", "("})
                 ' Left operand, the same way backwards.
                 Dim e As Integer = PreviousToken(tokens, i)
                 Dim s As Integer = e
@@ -180,8 +182,8 @@ Namespace ADODB
                     s -= 2
                 End While
                 tokens(i) = "||"
-                tokens.Insert(e + 1, ",'')")
-                tokens.Insert(Math.Max(s, 0), "ifnull(")
+                tokens.InsertRange(e + 1, {",", "''", ")"})
+                tokens.InsertRange(Math.Max(s, 0), {"ifnull", "("})
                 i = tokens.IndexOf("&")
             End While
         End Sub

@@ -164,7 +164,7 @@ Namespace ADOX
             If col.Type = DataTypeEnum.adGUID AndAlso True.Equals(col.Properties("Jet OLEDB:AutoGenerate").Value) Then
                 conn.Run("UPDATE " & Table.Quote(mTable.Name) & " SET " & Table.Quote(col.Name) & " = " & ADODB.Engine.NewGuidSql)
                 conn.RebuildTable(mTable.Name, Function(defs) defs.ConvertAll(
-                    Function(d) If(Regex.IsMatch(d, "^\s*(\[" & Regex.Escape(col.Name) & "\]|" & Regex.Escape(col.Name) & "\b)", RegexOptions.IgnoreCase), d & " DEFAULT " & ADODB.Engine.NewGuidSql, d)))
+                    Function(d) If(ADODB.Connection.Defines(d, col.Name), d & " DEFAULT " & ADODB.Engine.NewGuidSql, d)))
             End If
         End Sub
 
