@@ -91,6 +91,8 @@ Namespace ADODB
         Friend FilePath As String
         Friend Locks As FileLocks
         Friend Level As Integer
+        ''' <summary>Columns and base tables of the queries run, by the shape of their text.</summary>
+        Friend ReadOnly Shapes As New Dictionary(Of String, RowStore)
 
         Public Property ConnectionString As String = ""
         Public Property CursorLocation As CursorLocationEnum = CursorLocationEnum.adUseServer
@@ -207,6 +209,7 @@ Namespace ADODB
         ''' can't drop the column in place.
         ''' </summary>
         Friend Sub Run(ByVal statement As String)
+            If Regex.IsMatch(statement, "^\s*(CREATE|ALTER|DROP)\b", RegexOptions.IgnoreCase) Then Shapes.Clear()
             Try
                 Dim m As Match = Regex.Match(statement, "^DELETE\s+FROM\s+(\[[^\]]+\]|\w+)\s*(WHERE\s+.*)?$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
                 If Not m.Success Then m = Regex.Match(statement, "^UPDATE\s+(\[[^\]]+\]|\w+)\s+SET\s+(?:(?!\bFROM\b).)*?(WHERE\s+.*)?$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
@@ -273,6 +276,7 @@ Namespace ADODB
         ''' </summary>
         Friend Sub RebuildTable(ByVal table As String, ByVal change As Func(Of List(Of String), List(Of String)))
             table = table.Trim("["c, "]"c)
+            Shapes.Clear()
             Dim createSql As String = Nothing
             Dim indexes As New List(Of String)
             Using reader As SqliteDataReader = Query("SELECT type, sql FROM sqlite_master WHERE tbl_name = @p0 AND sql IS NOT NULL", table)

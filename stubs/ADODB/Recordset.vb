@@ -29,8 +29,9 @@ Namespace ADODB
 
     ''' <summary>The rows of one Open, shared by the recordset and its clones.</summary>
     Friend Class RowStore
-        Friend ReadOnly Columns As New List(Of Column)
-        Friend ReadOnly Tables As New List(Of BaseTable)
+        Friend Columns As New List(Of Column)
+        Friend Tables As New List(Of BaseTable)
+        Friend Ordinals As New List(Of Integer)
         Friend ReadOnly Rows As New List(Of Row)
     End Class
 
@@ -319,6 +320,10 @@ Namespace ADODB
                 If statements.Count = 0 Then Throw Fail(3000, 50000, "The command text is not a query.")
                 text = statements(0)
             End If
+            ' The columns and base tables of a query depend only on its shape, not on its values.
+            Dim shape As String = Regex.Replace(text, "'[^']*'|\b\d+(\.\d+)?\b", "?")
+            Dim known As RowStore = Nothing
+            mConn.Shapes.TryGetValue(shape, known)
             Dim store As New RowStore()
             Dim refs As New List(Of String())
             Dim from As Match = Regex.Match(text, "\bFROM\s+(.+?)(?:\s+(?:WHERE|ORDER\s+BY|GROUP\s+BY)\b.*)?$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
@@ -328,16 +333,20 @@ Namespace ADODB
                 Next
             End If
             Dim reader As SqliteDataReader = Nothing
-            If refs.Count > 0 AndAlso Not Regex.IsMatch(text, "^\s*SELECT\s+(DISTINCT\b|.*\b(COUNT|SUM|MIN|MAX|AVG)\s*\()", RegexOptions.IgnoreCase Or RegexOptions.Singleline) Then
+            Dim inject As Boolean = If(known Is Nothing, Not Regex.IsMatch(text, "^\s*SELECT\s+(DISTINCT\b|.*\b(COUNT|SUM|MIN|MAX|AVG)\s*\()", RegexOptions.IgnoreCase Or RegexOptions.Singleline),
+                                       known.Tables.Exists(Function(t) t.RowIdOrdinal >= 0))
+            If refs.Count > 0 AndAlso inject Then
                 Dim ids As New List(Of String)
                 For k As Integer = 0 To refs.Count - 1
                     ids.Add(refs(k)(1) & ".rowid AS [__rid" & k & "]")
                 Next
                 Try
                     reader = mConn.Query(Regex.Replace(text, "^\s*SELECT\s", "SELECT " & String.Join(", ", ids) & ", ", RegexOptions.IgnoreCase))
-                    For Each r As String() In refs
-                        store.Tables.Add(New BaseTable With {.Name = r(0), .Alias = r(1).Trim("["c, "]"c)})
-                    Next
+                    If known Is Nothing Then
+                        For Each r As String() In refs
+                            store.Tables.Add(New BaseTable With {.Name = r(0), .Alias = r(1).Trim("["c, "]"c)})
+                        Next
+                    End If
                 Catch ex As SqliteException
                     reader = Nothing
                 End Try
@@ -345,33 +354,18 @@ Namespace ADODB
             Try
                 If reader Is Nothing Then reader = mConn.Query(text)
                 Using reader
-                    Dim schema As System.Data.DataTable = Nothing
-                    Try
-                        schema = reader.GetSchemaTable()
-                    Catch ex As Exception
-                    End Try
-                    Dim ordinals As New List(Of Integer)
-                    For i As Integer = 0 To reader.FieldCount - 1
-                        Dim name As String = reader.GetName(i)
-                        If name.StartsWith("__rid") Then
-                            store.Tables(CInt(name.Substring(5))).RowIdOrdinal = i
-                            Continue For
-                        End If
-                        Dim col As New Column With {.Name = name, .Kind = KindOf(reader.GetDataTypeName(i)), .Size = SizeOf(reader.GetDataTypeName(i))}
-                        If schema IsNot Nothing AndAlso Not IsDBNull(schema.Rows(i)("BaseTableName")) AndAlso CStr(schema.Rows(i)("BaseTableName")) <> "" Then
-                            col.Base = CStr(schema.Rows(i)("BaseColumnName"))
-                            col.Table = TableOf(store, CStr(schema.Rows(i)("BaseTableName")))
-                        End If
-                        store.Columns.Add(col)
-                        ordinals.Add(i)
-                    Next
-                    For t As Integer = 0 To store.Tables.Count - 1
-                        If store.Tables(t).RowIdOrdinal < 0 Then store.Tables(t).KeyColumn = KeyColumn(store, t)
-                    Next
+                    If known IsNot Nothing Then
+                        store.Columns = known.Columns
+                        store.Tables = known.Tables
+                        store.Ordinals = known.Ordinals
+                    Else
+                        Describe(reader, store)
+                        mConn.Shapes(shape) = New RowStore With {.Columns = store.Columns, .Tables = store.Tables, .Ordinals = store.Ordinals}
+                    End If
                     While reader.Read()
-                        Dim row As New Row With {.Values = New Object(ordinals.Count - 1) {}, .Ids = New Long?(store.Tables.Count - 1) {}}
-                        For c As Integer = 0 To ordinals.Count - 1
-                            row.Values(c) = ReadValue(reader, ordinals(c), store.Columns(c).Kind)
+                        Dim row As New Row With {.Values = New Object(store.Ordinals.Count - 1) {}, .Ids = New Long?(store.Tables.Count - 1) {}}
+                        For c As Integer = 0 To store.Ordinals.Count - 1
+                            row.Values(c) = ReadValue(reader, store.Ordinals(c), store.Columns(c).Kind)
                         Next
                         For t As Integer = 0 To store.Tables.Count - 1
                             If store.Tables(t).RowIdOrdinal >= 0 AndAlso Not reader.IsDBNull(store.Tables(t).RowIdOrdinal) Then row.Ids(t) = reader.GetInt64(store.Tables(t).RowIdOrdinal)
@@ -380,10 +374,36 @@ Namespace ADODB
                     End While
                 End Using
             Catch ex As SqliteException
-                Throw mConn.Fail(ex)
+                Throw mConn.Fail(ex, text)
             End Try
             Return store
         End Function
+
+        ''' <summary>Reads the columns of a result: name, type, and the base table and column.</summary>
+        Private Sub Describe(ByVal reader As SqliteDataReader, ByVal store As RowStore)
+            Dim schema As System.Data.DataTable = Nothing
+            Try
+                schema = reader.GetSchemaTable()
+            Catch ex As Exception
+            End Try
+            For i As Integer = 0 To reader.FieldCount - 1
+                Dim name As String = reader.GetName(i)
+                If name.StartsWith("__rid") Then
+                    store.Tables(CInt(name.Substring(5))).RowIdOrdinal = i
+                    Continue For
+                End If
+                Dim col As New Column With {.Name = name, .Kind = KindOf(reader.GetDataTypeName(i)), .Size = SizeOf(reader.GetDataTypeName(i))}
+                If schema IsNot Nothing AndAlso Not IsDBNull(schema.Rows(i)("BaseTableName")) AndAlso CStr(schema.Rows(i)("BaseTableName")) <> "" Then
+                    col.Base = CStr(schema.Rows(i)("BaseColumnName"))
+                    col.Table = TableOf(store, CStr(schema.Rows(i)("BaseTableName")))
+                End If
+                store.Columns.Add(col)
+                store.Ordinals.Add(i)
+            Next
+            For t As Integer = 0 To store.Tables.Count - 1
+                If store.Tables(t).RowIdOrdinal < 0 Then store.Tables(t).KeyColumn = KeyColumn(store, t)
+            Next
+        End Sub
 
         ''' <summary>The base table of a column; of a table joined twice, the one not renamed.</summary>
         Private Shared Function TableOf(ByVal store As RowStore, ByVal name As String) As Integer
