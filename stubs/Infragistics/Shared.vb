@@ -1,5 +1,6 @@
 ' Stand-in for Infragistics.Shared: the serialization binder and the cloning helper that the
-' toolbar code copies tools with.
+' toolbar code copies tools with, the base of the item collections, and the selectable-item
+' interface.
 
 Namespace Infragistics.Shared.Serialization
 
@@ -23,5 +24,25 @@ Namespace Infragistics.Shared
             Return CType(obj, ICloneable).Clone()
         End Function
     End Class
+
+    ''' <summary>An ordered collection of items.</summary>
+    Public MustInherit Class DisposableObjectCollectionBase
+        Implements IEnumerable
+
+        Protected ReadOnly List As New ArrayList
+
+        Public ReadOnly Property Count() As Integer
+            Get
+                Return List.Count
+            End Get
+        End Property
+
+        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return List.GetEnumerator()
+        End Function
+    End Class
+
+    Public Interface ISelectableItem
+    End Interface
 
 End Namespace

@@ -1,0 +1,22 @@
+' Stand-in for Infragistics.Win.UltraWinSchedule: the date combo of the search form, a standard
+' DateTimePicker.
+Namespace Infragistics.Win.UltraWinSchedule
+
+    Public Class UltraCalendarCombo
+        Inherits DateTimePicker
+        Implements ISupportInitialize
+
+        Public Sub New()
+            Format = DateTimePickerFormat.Short
+        End Sub
+
+        Public Property NonAutoSizeHeight() As Integer
+
+        Public Sub BeginInit() Implements ISupportInitialize.BeginInit
+        End Sub
+
+        Public Sub EndInit() Implements ISupportInitialize.EndInit
+        End Sub
+    End Class
+
+End Namespace
