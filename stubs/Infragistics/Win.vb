@@ -437,13 +437,13 @@ Namespace Infragistics.Win
     ''' </summary>
     Public Class EmbeddableEditorBase
         Private ReadOnly grid As DataGridView
-        Private ReadOnly columnIndex As Integer
+        Private ReadOnly columnIndex As Func(Of Integer)
         Private ReadOnly dataType As Type
         Public Event ValueChanged As EventHandler
         Public Event BeforeExitEditMode As EventHandler(Of BeforeExitEditModeEventArgs)
         Public Event AfterExitEditMode As EventHandler
 
-        Friend Sub New(ByVal grid As DataGridView, ByVal columnIndex As Integer, ByVal dataType As Type)
+        Friend Sub New(ByVal grid As DataGridView, ByVal columnIndex As Func(Of Integer), ByVal dataType As Type)
             Me.grid = grid
             Me.columnIndex = columnIndex
             Me.dataType = dataType
@@ -458,7 +458,7 @@ Namespace Infragistics.Win
 
         Public ReadOnly Property IsInEditMode() As Boolean
             Get
-                Return grid.IsCurrentCellInEditMode AndAlso grid.CurrentCell.ColumnIndex = columnIndex
+                Return grid.IsCurrentCellInEditMode AndAlso grid.CurrentCell.ColumnIndex = columnIndex()
             End Get
         End Property
 
@@ -514,7 +514,7 @@ Namespace Infragistics.Win
     Public Class DateTimeEditor
         Inherits EmbeddableEditorBase
 
-        Friend Sub New(ByVal grid As DataGridView, ByVal columnIndex As Integer)
+        Friend Sub New(ByVal grid As DataGridView, ByVal columnIndex As Func(Of Integer))
             MyBase.New(grid, columnIndex, GetType(Date))
         End Sub
 
