@@ -293,13 +293,6 @@ Namespace Infragistics.Win.UltraWinDataSource
             Return rows
         End Function
 
-        ''' <summary>The child row collections made so far.</summary>
-        Friend ReadOnly Property ChildCollections() As ICollection(Of UltraDataRowsCollection)
-            Get
-                Return childRows.Values
-            End Get
-        End Property
-
         Friend Sub Reset()
             values.Clear()
             initialized = False

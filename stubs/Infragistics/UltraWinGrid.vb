@@ -435,8 +435,6 @@ Namespace Infragistics.Win.UltraWinGrid
     End Class
 
     Public Class BandsCollection
-        Implements IEnumerable
-
         Private ReadOnly bands As New List(Of UltraGridBand)
 
         Public ReadOnly Property Count() As Integer
@@ -464,10 +462,6 @@ Namespace Infragistics.Win.UltraWinGrid
         Friend Sub Clear()
             bands.Clear()
         End Sub
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return bands.GetEnumerator()
-        End Function
     End Class
 
     ''' <summary>Takes the bands that the designer lays out; their columns keep their settings when data is bound.</summary>
@@ -844,23 +838,15 @@ Namespace Infragistics.Win.UltraWinGrid
         Inherits UltraGridRow
 
         Private ReadOnly mRows As RowsCollection
-        Private ReadOnly mValue As Object
 
         Friend Sub New(ByVal owner As RowsCollection, ByVal value As Object, ByVal members As List(Of UltraGridRow))
             MyBase.New(owner, Nothing)
-            mValue = value
             mRows = New RowsCollection(owner.Grid, owner.Band, Me, members)
             Description = String.Format("{0} ({1})", value, members.Count)
             IsExpanded = True
         End Sub
 
         Public Property Description() As String
-
-        Public ReadOnly Property Value() As Object
-            Get
-                Return mValue
-            End Get
-        End Property
 
         Public ReadOnly Property Rows() As RowsCollection
             Get

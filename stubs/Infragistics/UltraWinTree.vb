@@ -77,22 +77,10 @@ Namespace Infragistics.Win.UltraWinTree
             Me.native = native
         End Sub
 
-        Public ReadOnly Property Count() As Integer
-            Get
-                Return nodes.Count
-            End Get
-        End Property
-
         Default Public ReadOnly Property Item(ByVal key As String) As UltraTreeNode
             Get
                 Dim index As Integer = IndexOf(key)
                 If index < 0 Then Throw New KeyNotFoundException("No node with key " & key)
-                Return nodes(index)
-            End Get
-        End Property
-
-        Default Public ReadOnly Property Item(ByVal index As Integer) As UltraTreeNode
-            Get
                 Return nodes(index)
             End Get
         End Property

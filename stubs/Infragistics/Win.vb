@@ -400,8 +400,6 @@ Namespace Infragistics.Win
     End Class
 
     Public Class ValueListsCollection
-        Implements IEnumerable
-
         Private ReadOnly items As New List(Of ValueList)
 
         Public Function Add(ByVal key As String) As ValueList
@@ -415,10 +413,6 @@ Namespace Infragistics.Win
                 Return items.Find(Function(v) v.Key = key)
             End Get
         End Property
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return items.GetEnumerator()
-        End Function
     End Class
 
     Public Class BeforeExitEditModeEventArgs
