@@ -333,26 +333,26 @@ Namespace Infragistics.Win.UltraWinEditors
             End Set
         End Property
 
-        ''' <summary>Makes one radio button per item, keeping the check and the texts.</summary>
+        ''' <summary>Shows one radio button per item, one below the other, keeping the check.</summary>
         Private Sub Items_Changed(ByVal sender As Object, ByVal e As EventArgs)
-            Dim checkedAt As Integer = CheckedIndex
-            If buttons.Count = mItems.Count Then
-                For i As Integer = 0 To buttons.Count - 1
-                    buttons(i).Text = mItems(i).DisplayText
+            If buttons.Count <> mItems.Count Then
+                Dim checkedAt As Integer = CheckedIndex
+                For Each b As RadioButton In buttons
+                    b.Dispose()
                 Next
-                Return
+                buttons.Clear()
+                For i As Integer = 0 To mItems.Count - 1
+                    Dim b As New RadioButton With {.AutoSize = True, .Checked = (i = checkedAt)}
+                    AddHandler b.CheckedChanged, AddressOf Button_CheckedChanged
+                    buttons.Add(b)
+                    Controls.Add(b)
+                Next
             End If
-            For Each b As RadioButton In buttons
-                b.Dispose()
-            Next
-            buttons.Clear()
             Dim y As Integer = 0
-            For i As Integer = 0 To mItems.Count - 1
-                Dim b As New RadioButton With {.Text = mItems(i).DisplayText, .AutoSize = True, .Location = New Point(0, y), .Checked = (i = checkedAt)}
-                AddHandler b.CheckedChanged, AddressOf Button_CheckedChanged
-                buttons.Add(b)
-                Controls.Add(b)
-                y += b.PreferredSize.Height + mSpacing
+            For i As Integer = 0 To buttons.Count - 1
+                buttons(i).Text = mItems(i).DisplayText
+                buttons(i).Location = New Point(0, y)
+                y += buttons(i).PreferredSize.Height + mSpacing
             Next
         End Sub
 

@@ -1057,7 +1057,7 @@ Namespace Infragistics.Win.UltraWinGrid
 
         Private mDataSource As Object
         Private mRows As RowsCollection
-        Private lastActive As UltraGridRow
+        Private lastActive, pendingActive As UltraGridRow
         Private shown As New List(Of UltraGridRow)
         Private refreshPending, refreshing, updating, hasExpander As Boolean
         Private ReadOnly fonts As New Dictionary(Of String, Font)
@@ -1479,6 +1479,15 @@ Namespace Infragistics.Win.UltraWinGrid
             If columnIndex < 0 OrElse Not Columns(columnIndex).Visible Then columnIndex = FirstTextColumn()
             If columnIndex < 0 Then Return
             CurrentCell = MyBase.Rows(index).Cells(columnIndex)
+            If Not IsHandleCreated Then pendingActive = row
+        End Sub
+
+        ''' <summary>A row made active before the grid had a window is made active again once it has one.</summary>
+        Protected Overrides Sub OnHandleCreated(ByVal e As EventArgs)
+            MyBase.OnHandleCreated(e)
+            Dim row As UltraGridRow = pendingActive
+            pendingActive = Nothing
+            If row IsNot Nothing Then BeginInvoke(New MethodInvoker(Sub() ActivateCell(row, Nothing)))
         End Sub
 
         Friend Function SelectedRowList() As List(Of UltraGridRow)

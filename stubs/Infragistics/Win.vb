@@ -143,6 +143,7 @@ Namespace Infragistics.Win
         Implements ICloneable
 
         Private mBackColor, mForeColor As Color
+        Private backColorSet, foreColorSet As Boolean
         Private mImage As Object
         Private mFontData As New FontData
         Friend Event Changed As EventHandler
@@ -169,6 +170,7 @@ Namespace Infragistics.Win
             End Get
             Set(ByVal value As Color)
                 mBackColor = value
+                backColorSet = True
                 RaiseEvent Changed(Me, EventArgs.Empty)
             End Set
         End Property
@@ -179,6 +181,7 @@ Namespace Infragistics.Win
             End Get
             Set(ByVal value As Color)
                 mForeColor = value
+                foreColorSet = True
                 RaiseEvent Changed(Me, EventArgs.Empty)
             End Set
         End Property
@@ -212,14 +215,14 @@ Namespace Infragistics.Win
             Return TryCast(value, Image)
         End Function
 
-        ''' <summary>Gives the control the colours and the image that are set here.</summary>
+        ''' <summary>Gives the control the colours and the image that have been set here (an empty colour gives back the control's own).</summary>
         Friend Sub ApplyTo(ByVal c As Control)
             Try
-                If Not mBackColor.IsEmpty Then c.BackColor = mBackColor
+                If backColorSet Then c.BackColor = mBackColor
             Catch ex As ArgumentException
                 ' The control takes no transparent background.
             End Try
-            If Not mForeColor.IsEmpty Then c.ForeColor = mForeColor
+            If foreColorSet Then c.ForeColor = mForeColor
             If mImage Is Nothing Then Return
             If TypeOf c Is ButtonBase Then CType(c, ButtonBase).Image = ImageResolved
             If TypeOf c Is Label Then CType(c, Label).Image = ImageResolved
@@ -390,10 +393,13 @@ Namespace Infragistics.Win
             End Get
         End Property
 
-        ''' <summary>The text shown for a data value: its item's text, else the value's own text.</summary>
+        ''' <summary>The text shown for a data value: the text of the item with that value (or, for a value of another type, with the same text), else the value's own text.</summary>
         Friend Function GetText(ByVal dataValue As Object) As String
             For Each item As ValueListItem In mItems
                 If Object.Equals(item.DataValue, dataValue) Then Return item.DisplayText
+            Next
+            For Each item As ValueListItem In mItems
+                If item.DataValue IsNot Nothing AndAlso dataValue IsNot Nothing AndAlso item.DataValue.ToString() = dataValue.ToString() Then Return item.DisplayText
             Next
             Return If(dataValue Is Nothing OrElse IsDBNull(dataValue), "", dataValue.ToString())
         End Function
