@@ -12,11 +12,7 @@ Namespace Infragistics.Win.Misc
     Public Class UltraButton
         Inherits Button
 
-        Private ReadOnly link As AppearanceLink
-
-        Public Sub New()
-            link = New AppearanceLink(Me)
-        End Sub
+        Private ReadOnly link As New AppearanceLink(Me)
 
         Public Property Appearance() As Appearance
             Get
@@ -50,11 +46,7 @@ Namespace Infragistics.Win.Misc
         Inherits GroupBox
         Implements ISupportInitialize
 
-        Private ReadOnly link As AppearanceLink
-
-        Public Sub New()
-            link = New AppearanceLink(Me)
-        End Sub
+        Private ReadOnly link As New AppearanceLink(Me)
 
         Public Property Appearance() As Appearance
             Get
@@ -78,11 +70,7 @@ Namespace Infragistics.Win.Misc
     Public Class UltraLabel
         Inherits Label
 
-        Private ReadOnly link As AppearanceLink
-
-        Public Sub New()
-            link = New AppearanceLink(Me)
-        End Sub
+        Private ReadOnly link As New AppearanceLink(Me)
 
         Public Property Appearance() As Appearance
             Get

@@ -12,12 +12,8 @@ Namespace Infragistics.Win.UltraWinEditors
         Inherits TextBox
         Implements ISupportInitialize
 
-        Private ReadOnly link As AppearanceLink
+        Private ReadOnly link As New AppearanceLink(Me)
         Public Event ValueChanged As EventHandler
-
-        Public Sub New()
-            link = New AppearanceLink(Me)
-        End Sub
 
         Public Property Appearance() As Appearance
             Get
@@ -79,7 +75,7 @@ Namespace Infragistics.Win.UltraWinEditors
         Inherits ComboBox
         Implements ISupportInitialize
 
-        Private ReadOnly link As AppearanceLink
+        Private ReadOnly link As New AppearanceLink(Me)
         Private ReadOnly mItems As ValueListItemsCollection
         Private lastValue, undoValue As Object
         Public Event ValueChanged As EventHandler
@@ -88,7 +84,6 @@ Namespace Infragistics.Win.UltraWinEditors
         Public Event BeforeEditorButtonDropDown(ByVal sender As Object, ByVal e As BeforeEditorButtonDropDownEventArgs)
 
         Public Sub New()
-            link = New AppearanceLink(Me)
             mItems = New ValueList().ValueListItems
             AddHandler mItems.Changed, AddressOf Items_Changed
         End Sub
@@ -263,14 +258,13 @@ Namespace Infragistics.Win.UltraWinEditors
         Inherits Panel
         Implements ISupportInitialize
 
-        Private ReadOnly link As AppearanceLink
+        Private ReadOnly link As New AppearanceLink(Me)
         Private ReadOnly mItems As ValueListItemsCollection
         Private ReadOnly buttons As New List(Of RadioButton)
         Private mSpacing As Integer
         Public Event ValueChanged As EventHandler
 
         Public Sub New()
-            link = New AppearanceLink(Me)
             mItems = New ValueList().ValueListItems
             AddHandler mItems.Changed, AddressOf Items_Changed
         End Sub
@@ -370,11 +364,10 @@ Namespace Infragistics.Win.UltraWinEditors
     Public Class UltraPictureBox
         Inherits PictureBox
 
-        Private ReadOnly link As AppearanceLink
+        Private ReadOnly link As New AppearanceLink(Me)
         Private mScaleImage As ScaleImage
 
         Public Sub New()
-            link = New AppearanceLink(Me)
             SizeMode = PictureBoxSizeMode.Zoom
         End Sub
 
