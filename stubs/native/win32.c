@@ -526,3 +526,42 @@ int WritePrivateProfileString(const char *section, const char *key, const char *
     free(out);
     return f != NULL;
 }
+
+/* ---- reached from part 004 ---- */
+
+#include <dlfcn.h>
+
+/* There are no shell32.dll or explorer.exe icons here: every icon asked for is a blank 16x16
+ * one, made through libgdiplus (already loaded by System.Drawing) so that Icon.FromHandle
+ * accepts its handle. */
+static intptr_t blank_icon(void)
+{
+    void *gdiplus = dlopen("libgdiplus.so.0", RTLD_LAZY);
+    int (*from_scan0)(int, int, int, int, void *, void **);
+    int (*to_hicon)(void *, intptr_t *);
+    int (*dispose)(void *);
+    void *bitmap = NULL;
+    intptr_t icon = 0;
+    if (!gdiplus) return 0;
+    from_scan0 = (int (*)(int, int, int, int, void *, void **))dlsym(gdiplus, "GdipCreateBitmapFromScan0");
+    to_hicon = (int (*)(void *, intptr_t *))dlsym(gdiplus, "GdipCreateHICONFromBitmap");
+    dispose = (int (*)(void *))dlsym(gdiplus, "GdipDisposeImage");
+    if (from_scan0 && to_hicon && from_scan0(16, 16, 0, 0x26200A /* 32 bits ARGB */, NULL, &bitmap) == 0) {
+        to_hicon(bitmap, &icon);
+        if (dispose) dispose(bitmap);
+    }
+    return icon;
+}
+
+/* Fills the large and the small handle asked for; returns 1 once an icon was made. */
+int ExtractIconEx(const char *file, int index, intptr_t *large, intptr_t *small, int count)
+{
+    int made = 0;
+    if (count <= 0) return 0;
+    if (large && (*large = blank_icon())) made = 1;
+    if (small && (*small = blank_icon())) made = 1;
+    return made;
+}
+
+/* Cursor files are not shipped; the caller then keeps its own cursor. */
+intptr_t LoadCursorFromFile(const char *file) { return 0; }
