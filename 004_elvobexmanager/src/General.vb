@@ -50,6 +50,49 @@ Public Class HtmlPasteHelper
 
     Protected Shared cmdGUID As Guid
 
+    ''' <summary>
+    ''' Pastes the clipboard into the browser's document with the browser's own Paste command
+    ''' (the standard command group, cmdGUID left empty). problemOccurred tells that the browser
+    ''' refused the paste, as Windows does when it blocks pasting into a protected browser.
+    ''' </summary>
+    Public Shared Sub PerformWbPaste(ByVal wb As WebBrowser, ByRef problemOccurred As Boolean)
+        Const OLECMDID_PASTE As Integer = 13
+        Const OLECMDEXECOPT_DONTPROMPTUSER As Integer = 2
+        Try
+            Dim target As IOleCommandTarget = CType(wb.Document.DomDocument, IOleCommandTarget)
+            problemOccurred = target.Exec(cmdGUID, OLECMDID_PASTE, OLECMDEXECOPT_DONTPROMPTUSER, Nothing, Nothing) <> 0
+        Catch ex As Exception
+            problemOccurred = True
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The clipboard's contents as HTML (as plain text for TextFormat.Plain). HTML on the
+    ''' clipboard is taken as it is; anything else (RTF from Word, say) is pasted into a hidden
+    ''' browser in edit mode and read back. When that paste is refused, problemOccurred is set and
+    ''' "" returned, so the caller falls back to the clipboard's plain text. Without a browser
+    ''' engine the plain text is returned as HTML paragraphs.
+    ''' </summary>
+    Public Shared Function ConvertClipboardContentsUsingWB(ByVal format As TextFormat, ByRef problemOccurred As Boolean) As String
+        If format <> TextFormat.Plain Then
+            Dim html As String = ReadClipboardHtmlWithEncoding()
+            If html <> "" Then Return html
+        End If
+        Using wb As New WebBrowser
+            wb.DocumentText = "<html><body contenteditable=""true""></body></html>"
+            Application.DoEvents()
+            If wb.Document Is Nothing OrElse wb.Document.Body Is Nothing Then
+                If format = TextFormat.Plain Then Return Clipboard.GetText()
+                Return elvobex.lib.Util.PlainText2HTML(Clipboard.GetText())
+            End If
+            wb.Document.Body.Focus()
+            PerformWbPaste(wb, problemOccurred)
+            If problemOccurred Then Return ""
+            If format = TextFormat.Plain Then Return wb.Document.Body.InnerText
+            Return wb.Document.Body.InnerHtml
+        End Using
+    End Function
+
     Public Shared Function ReadClipboardHtmlWithEncoding() As String
         Try
             If System.Windows.Forms.Clipboard.ContainsData(DataFormats.Html) Then

@@ -1,5 +1,5 @@
 Imports elvobex.[lib]
-Imports elvobex.manager.Options
+Imports elvobex.lib.Options
 Imports elvobex.manager.License.LicensingHelpModule
 Imports elvobex.manager.languages
 Imports Microsoft.Win32
