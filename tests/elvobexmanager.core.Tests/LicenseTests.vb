@@ -55,15 +55,18 @@ Public Class LicenseTests
             key.Flush()
         End Using
         ' Loading it tells the user and ends the program, so that runs in a process of its own.
-        Dim start As New ProcessStartInfo("mono", String.Format("""{0}"" ""{1}"" -method {2} -noshadow",
-            Environment.GetCommandLineArgs()(0), GetType(LicenseTests).Assembly.Location,
-            GetType(LicenceInChildProcess).FullName & "." & NameOf(LicenceInChildProcess.LoadStoredLicence))) With {.UseShellExecute = False}
-        start.EnvironmentVariables("ELVOBEX_TEST_CHILD") = "1"
-        Using child = Process.Start(start)
-            Assert.True(child.WaitForExit(120000))
-            Assert.Equal(255, child.ExitCode)
-        End Using
-        Registry.CurrentUser.DeleteSubKeyTree(ProgramLicenceKey, False)
+        Try
+            Dim start As New ProcessStartInfo("mono", String.Format("""{0}"" ""{1}"" -method {2} -noshadow",
+                Environment.GetCommandLineArgs()(0), GetType(LicenseTests).Assembly.Location,
+                GetType(LicenceInChildProcess).FullName & "." & NameOf(LicenceInChildProcess.LoadStoredLicence))) With {.UseShellExecute = False}
+            start.EnvironmentVariables("ELVOBEX_TEST_CHILD") = "1"
+            Using child = Process.Start(start)
+                Assert.True(child.WaitForExit(120000))
+                Assert.Equal(255, child.ExitCode)
+            End Using
+        Finally
+            Registry.CurrentUser.DeleteSubKeyTree(ProgramLicenceKey, False)
+        End Try
     End Sub
 
 End Class
