@@ -280,7 +280,7 @@ Public Module GlobalDeclarations
         Juris = DocJuris
         JurisLink = DocJuris
         ' Meanings no member above has.
-        Link = &H3FF
+        Link = &H3FF ' any document kind above, tested with And
         docTypLink = 1024
         docTypVirtual = 1025
         Embedded = 1026
@@ -403,7 +403,7 @@ Public Module GlobalDeclarations
         EditList = EditListLicense
         ParentList = SiblingList
         ToolEnableExplorerListFile = NoFolderSelected
-        ' Meanings no member above has.
+        ' Meanings no member above has, at indexes the members above leave free.
         reBackupExists = 29
         reBackupFolderExists = 30
         reFileBox = 31

@@ -61,7 +61,7 @@ Namespace Microsoft.VisualBasic.Compatibility.VB6
         Public Sub SetResourceBaseName(ByVal BaseFileName As String)
             Dim caller As Global.System.Reflection.Assembly = Global.System.Reflection.Assembly.GetCallingAssembly()
             Dim name As String = Array.Find(caller.GetManifestResourceNames(), Function(n) n.EndsWith("." & BaseFileName & ".resources"))
-            resourceTable = New Resources.ResourceManager(If(name Is Nothing, BaseFileName, name.Substring(0, name.Length - 10)), caller)
+            resourceTable = New Resources.ResourceManager(If(name Is Nothing, BaseFileName, name.Substring(0, name.Length - ".resources".Length)), caller)
         End Sub
 
         ''' <summary>The bitmap, icon or cursor stored in that table as "bmp", "ico" or "cur" and the id.</summary>
