@@ -185,9 +185,9 @@ Public MustInherit Class DocInfoManagerBase
     End Get
   End Property
 
-  Public Sub SetListStructElem(ByVal listElem As Boolean, ByVal structelem As Boolean)
-    Me.myListElem = listElem
-    Me.myStructElem = structelem
+  Public Sub SetListStructElem(ByVal doListElem As Boolean, ByVal doStructElem As Boolean)
+    Me.myListElem = doListElem
+    Me.myStructElem = doStructElem
   End Sub
 
   ''' <summary>

@@ -8,6 +8,13 @@ Public Class ImageUnion
     ImageId
     ImageName
     Image
+    ' Names the callers use for the members above.
+    Null = Empty
+    Unknown = Empty
+    Builtin = ImageId
+    UserDefined = ImageName
+    ManagerDefined = Image
+    Icon = Image
   End Enum
 
   Protected myType As TypeSelector = TypeSelector.Empty

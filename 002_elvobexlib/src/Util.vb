@@ -120,6 +120,14 @@ Public Module Util
         End Try
     End Function
 
+    Public Function CShort2(ByVal in_lValue As Object) As Short
+        If in_lValue Is Nothing OrElse IsDBNull(in_lValue) Then Exit Function
+        Try
+            CShort2 = CShort(in_lValue)
+        Catch
+        End Try
+    End Function
+
     Public Function CDate2(ByVal value As Object) As Date
         If value Is Nothing OrElse IsDBNull(value) Then Return Nothing
         Try

@@ -37,7 +37,7 @@ Namespace apps
 		Public Function GetDocName(ByVal di As DocInfoManagerBase) As String Implements IBrowser.GetDocName
 			Return di.GlobalDocPath
 		End Function
-		Public ReadOnly Property DefaultAction(ByVal di As DocInfoManagerBase) As DocSource
+		Public ReadOnly Property DefaultAction(ByVal di As DocInfoManagerBase) As DocSource Implements IBrowser.DefaultAction
 			Get
 				Return DocSource.DocPath
 			End Get
@@ -109,7 +109,7 @@ Namespace apps
 #Region " IBrowser "
 		Public Function GetDocName(ByVal di As DocInfoManagerBase) As String Implements IBrowser.GetDocName
 		End Function
-		Public ReadOnly Property DefaultAction(ByVal di As DocInfoManagerBase) As DocSource
+		Public ReadOnly Property DefaultAction(ByVal di As DocInfoManagerBase) As DocSource Implements IBrowser.DefaultAction
 			Get
 			End Get
 		End Property

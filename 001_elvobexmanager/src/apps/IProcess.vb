@@ -9,6 +9,12 @@ Namespace apps
     Public Enum DocSource As Integer
         DocPath
         OriginalPath
+        ' Names the callers use for the members above.
+        File = DocPath
+        normal = DocPath
+        inline = DocPath
+        Web = OriginalPath
+        book = OriginalPath
     End Enum
 
     Public Interface IProcess
@@ -44,6 +50,7 @@ Namespace apps
         Function DeleteDocument(di As DocInfoManagerBase) As Boolean
         ReadOnly Property IsRemote As Boolean
         ReadOnly Property IconSource(di As DocInfoManagerBase) As DocSource
+        Default ReadOnly Property DefaultAction(di As DocInfoManagerBase) As DocSource
         Function GetDocName(di As DocInfoManagerBase) As String
     End Interface
 

@@ -13,6 +13,7 @@ Partial Public Class Cursor
 
     Protected RS As ADODB.Recordset
     Protected DB As DbMain
+    Protected Record As StructureRecord   'the row the cursor stands on
 
 
 

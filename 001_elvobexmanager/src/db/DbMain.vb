@@ -49,7 +49,7 @@ Public Class DbMain
 		Return GetTableCount("Nodes")
 	End Function
 
-	Public Function SqlTableHints(ByVal cursorType As GlobalDeclarations.CursorType) As String
+	Public Function SqlTableHints(Optional ByVal cursorType As GlobalDeclarations.CursorType = GlobalDeclarations.CursorType.cursorRead) As String
 		Return ActiveConnection.SqlTableHints(cursorType)
 	End Function
 
@@ -298,7 +298,7 @@ Public Class DbMain
 		ProjectOpts.ReadOptions()
 	End Sub
 
-	Public Function CreateCursor(ByVal dataFeatures As DataFeaturesEnum, ByVal type As CursorType) As Cursor
+	Public Function CreateCursor(Optional ByVal dataFeatures As DataFeaturesEnum = DataFeaturesEnum.None, Optional ByVal type As CursorType = CursorType.ReadOnly) As Cursor
 		Return New Cursor(Me, dataFeatures, type)
 	End Function
 

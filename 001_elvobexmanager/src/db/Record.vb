@@ -199,7 +199,7 @@ Namespace db
             End SyncLock
         End Sub
 
-        Public Overridable Sub TryLock(ByVal readWrite As GlobalDeclarations.ReadWriteEnum, Optional ByVal BlockReadLog As Boolean = False)
+        Public Overridable Sub TryLock(Optional ByVal readWrite As GlobalDeclarations.ReadWriteEnum = GlobalDeclarations.ReadWriteEnum.Read, Optional ByVal BlockReadLog As Boolean = False)
             Dim NotLockable As Boolean
             Dim LockException As Exception
             Dim NeedResync As Boolean
@@ -248,7 +248,7 @@ Namespace db
                 End SyncLock
             Else
                 If Me.mybReadOnly Then
-                    Throw New elvobex.manager.ex.ReadOnlyException
+                    Throw New ex.ReadOnlyException
                 End If
                 Try
                     If Me.Cursor.SeekStateRecordLocked Then

@@ -48,6 +48,8 @@ Public Class SqlAdminManager
     Enum ResultEnum
         OK
         DbMainConnectionFailed
+        ' Name the callers use for the member above.
+        CREATEDB_WORKAROUND_1 = DbMainConnectionFailed
     End Enum
 
     Public ReadOnly Property LastException() As Exception
@@ -304,7 +306,7 @@ Public Class SqlAdminManager
         ' Create db
         Dim SqlDatabase1 As Database = Nothing
         Dim SqlDbFile As New DBFile
-        Dim SqlLogFile As New LogFile
+        Dim SqlLogFile As New SQLDMO.LogFile
         Dim DBexists As Boolean
 
         ResetResultValues()

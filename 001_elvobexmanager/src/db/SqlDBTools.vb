@@ -96,7 +96,7 @@ Namespace db
 
 			Catch exp As Exception
 				' Errors are shown and turned into False rather than rethrown.
-				elvobex.lib.AppServices.DebugDisplayException(db.AppWindow, exp, GlobalDeclarations.NormDebug)
+				elvobex.lib.AppServices.DebugDisplayException(db.AppWindow, exp, GlobalDeclarations.NormDebug, False)
 				Return False
 			End Try
 		End Function

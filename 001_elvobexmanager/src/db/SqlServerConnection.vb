@@ -236,6 +236,19 @@ Namespace db
             DbOpenError = 9
             SqlDmoNotInstalled = 10
             Other = 255
+            ' Names the callers use for the members above.
+            SuccessOpen_0 = OK
+            startingUp_1 = ServerNotSpecified
+            SPECIFICATION = ServerNotSpecified
+            PARSE = ParseError
+            REACH = ServerNotReached
+            OPEN = ServerOpenError
+            NO_DATABASE = DbNonexistent
+            NO_DATA_STRUCT = DbNoTables
+            VERSION_HIGH = DbVersionTooHigh
+            VERSION_LOW = DbVersionTooLow
+            DATABASE_ERROR = DbOpenError
+            SQL_DMO_NOT_INSTALLED = SqlDmoNotInstalled
         End Enum
 
     End Class

@@ -17,6 +17,19 @@ Namespace db
 Public Class StructureRecord
     Inherits Record
 
+    '-- the server's Items.Path column is nvarchar(400) (SqlDBTools.CreateDBStructure)
+    Public Const ServerMaxPathLength As Integer = 400
+    '-- ReadRS holds the nodes (or the whole row), WriteRS the items a combo writes to
+    Protected ReadRS, WriteRS As Recordset
+    Protected MyHasItems, MyHasNodes, myIsComboInWriteMode As Boolean
+    Protected myLastUndoAction As UndoRedo.UndoAction
+    '-- what DeactivateCombo saved to restore the combo later
+    Protected ComboDeactivated As Recordset
+    Protected ComboDataFeaturesSaved As GlobalDeclarations.DataFeaturesEnum
+    Protected ComboCursorTypeSaved As GlobalDeclarations.CursorType
+    '-- the item GUID a new node was created for, logged by CreateLogEntry
+    Friend ItemContextGuid As NfLib.GuidString
+
     '--------------------------------------------------------------------------------
     ' read-only Interface
     '--------------------------------------------------------------------------------
@@ -67,6 +80,18 @@ Public Class StructureRecord
     Public Function GetHasNodes() As Boolean
         Return MyHasNodes
     End Function
+
+    ''' <summary>
+    ''' A record of its own on a clone of this record's cursor, on the same row and locked for
+    ''' read, so reading it leaves this record's lock and position alone.
+    ''' </summary>
+    Public ReadOnly Property LockedCopy() As StructureRecord
+        Get
+            Dim copy As StructureRecord = MyCursor.CreateClone(GlobalDeclarations.DataFeaturesEnum.None, True).StructureRec
+            copy.TryLock(GlobalDeclarations.ReadWriteEnum.Read, True)
+            Return copy
+        End Get
+    End Property
 
     Public ReadOnly Property IsInitialized() As Boolean
         Get
@@ -582,7 +607,7 @@ Public Class StructureRecord
     End Sub
 
     '-- lock für Items und Nodes getrennt:
-    Public Overrides Sub TryLock(ByVal readWrite As GlobalDeclarations.ReadWriteEnum, Optional ByVal BlockReadLog As Boolean = False)
+    Public Overrides Sub TryLock(Optional ByVal readWrite As GlobalDeclarations.ReadWriteEnum = GlobalDeclarations.ReadWriteEnum.Read, Optional ByVal BlockReadLog As Boolean = False)
         ' Write mode is entered for write and temporary locks only; any other request switches a
         ' combo back to reading through the node recordset.
         If IsCombo Then

@@ -102,7 +102,7 @@ Namespace db
          ByVal nodeID As Integer, _
          ByVal dataFeatures As GlobalDeclarations.DataFeaturesEnum, _
          ByVal cursorType As GlobalDeclarations.CursorType, _
-         ByVal sorted As Boolean, _
+         Optional ByVal sorted As Boolean = False, _
          Optional ByVal fromPos As Double = 0.0#, _
          Optional ByVal structureOnly As Boolean = False, _
          Optional ByVal withoutItems As Boolean = False, _
@@ -291,7 +291,7 @@ Namespace db
     ''' <summary>
     ''' Returns the record of a new cursor; the caller closes it through the record's Cursor.
     ''' </summary>
-    Public Function FetchNode(ByVal id As Integer, ByVal dataFeatures As GlobalDeclarations.DataFeaturesEnum, ByVal cursorType As GlobalDeclarations.CursorType) As StructureRecord
+    Public Function FetchNode(ByVal id As Integer, Optional ByVal dataFeatures As GlobalDeclarations.DataFeaturesEnum = GlobalDeclarations.DataFeaturesEnum.None, Optional ByVal cursorType As GlobalDeclarations.CursorType = GlobalDeclarations.CursorType.ReadOnly) As StructureRecord
       Dim nRec As Cursor
 
       nRec = db.CreateCursor(dataFeatures, cursorType)
@@ -752,6 +752,9 @@ ByVal ParentID As Integer, Optional ByVal bReverse As Boolean = False) As Boolea
       Replace
       CreateNew
       ForceNew
+      ' Names the callers use for the members above.
+      link = Replace
+      insert = ForceNew
     End Enum
 
     Public Sub ChangeNodeOrder(ByVal trans As Transaction, _
@@ -1207,6 +1210,10 @@ ByVal ParentID As Integer, Optional ByVal bReverse As Boolean = False) As Boolea
     Public Enum DuplicateModeEnum
       DuplicateItem = 0
       ReferenceOldItem = 1
+      ' Names the callers use for the members above.
+      Normal = DuplicateItem
+      recreate = DuplicateItem
+      link = ReferenceOldItem
     End Enum
 
     'duplicates a branch below the actual node
@@ -1328,7 +1335,7 @@ ByVal ParentID As Integer, Optional ByVal bReverse As Boolean = False) As Boolea
                 'Link is outside synced project. Adapt structureID accordingly
                 newItemLink.StructureID = ImportFromDB.GetProjectID
                 cItemCopy.StructureRec.Target = newItemLink.ToString(False, False)
-                cItemCopy.StructureRec.TargetType = Global.GlobalDeclarations.TargetTypeEnum.Invalid
+                cItemCopy.StructureRec.TargetType = GlobalDeclarations.TargetTypeEnum.Invalid
                 'Make sure softlink is fertile.
                 'E.g. using "Copy Node" with drag & drop might have resulted in a fixed, but not fertile softlink
                 With cNodeCopy
