@@ -238,7 +238,8 @@ Fehler:
 		GC.WaitForPendingFinalizers()
 
 
-		fso.CopyFile(sTempCompDBName, tempDBName, True)
+		' Without the compacted copy (jetcomp.exe missing or failed) the file stays as it is.
+		If fso.FileExists(sTempCompDBName) Then fso.CopyFile(sTempCompDBName, tempDBName, True)
 
 		If fso.FileExists(sTempCompDBName) Then fso.DeleteFile(sTempCompDBName, True)
 
