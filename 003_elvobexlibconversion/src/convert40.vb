@@ -819,7 +819,8 @@ RTMOK:
 
             End Try
         End Try
-        System.Windows.Forms.Clipboard.SetDataObject(previousClip)
+        ' An empty clipboard reads as Nothing under Mono, and there is nothing to put back then.
+        If previousClip IsNot Nothing Then System.Windows.Forms.Clipboard.SetDataObject(previousClip)
 
     End Sub
 
@@ -1174,7 +1175,8 @@ ErrMain:
                   "<link rel= StyleSheet href= """ & StyleSheetPath & """></head>" & _
                   "<body><p>&nbsp;</p></body></html>"
 
-        wb.Document.ExecCommand("EditMode", False, Nothing)
+        ' Without a browser engine (as under Mono) there is no document to switch to edit mode.
+        If wb.Document IsNot Nothing Then wb.Document.ExecCommand("EditMode", False, Nothing)
 
 
         wb.DocumentText = _
@@ -1188,6 +1190,9 @@ ErrMain:
     Private Function ConvertRtf2Html(ByVal rtf As String, ByVal StyleSheetPath As String) As String
         Using WebBr As New System.Windows.Forms.WebBrowser
             InitBrowser(WebBr, StyleSheetPath)
+            ' Without a browser engine nothing can be pasted: "" makes the caller take the note's
+            ' plain text instead.
+            If WebBr.Document Is Nothing Then Return ""
 
             ' Text starting with "{\rtf" in any case is pasted as RTF; anything else is pasted as
             ' Unicode text.
