@@ -669,6 +669,8 @@ RTMOK:
     Private Sub ConvertTextStyle(ByRef db As DbMain, ByVal progressText As String)
 
         InitKnowColorsDic()
+        ' Loads the stored font and colours into the properties read below.
+        db.ResyncAttributes()
 
         mStyle = New Style
 
