@@ -22,13 +22,7 @@ Friend Module OldLayouts
         Dim v As Integer = Array.IndexOf(Markers, marker)
         File.WriteAllBytes(path, New Byte() {})
         Dim c As ADODB.Connection = Open(path)
-        Dim sql As New List(Of String)
-        If v < 4 Then
-            sql.AddRange(Before35(v, marker))
-        Else
-            sql.AddRange(From35(v, marker))
-        End If
-        For Each s As String In sql
+        For Each s As String In If(v < 4, Before35(v, marker), From35(v, marker))
             c.Execute(s)
         Next
         c.Close()
