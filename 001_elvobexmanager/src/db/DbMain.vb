@@ -479,9 +479,9 @@ Public Class DbMain
 	' older versions of NF
 
 	Friend Sub Progress(Optional ByVal s As String = Nothing)
-		If Not s Is Nothing Then ProgressUI.SetInfo(s)
+		If Not s Is Nothing Then GetProgressUI().SetInfo(s)
 		myProgress += 1
-		ProgressUI.SetProgress(myProgress)
+		GetProgressUI().SetProgress(myProgress)
 	End Sub
 
 	''' <summary>
