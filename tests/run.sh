@@ -9,7 +9,7 @@ runner="$packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 passed=0
 failed=0
 for dll in tests/*/bin/Debug/net48/*.Tests.dll; do
-    out=$(MONO_IOMAP=all xvfb-run -a mono "$runner" "$dll" -noshadow 2>&1)
+    out=$(MONO_IOMAP=all timeout -k 10 900 xvfb-run -a mono "$runner" "$dll" -noshadow 2>&1)
     echo "$out"
     summary=$(echo "$out" | grep -E 'Total: [0-9]+, Errors: [0-9]+, Failed: [0-9]+, Skipped: [0-9]+' | tail -1)
     if [ -z "$summary" ]; then
