@@ -212,6 +212,14 @@ Public Class COMDefs
         Sub Show(<MarshalAs(UnmanagedType.Bool)> ByVal fShow As Boolean)
     End Interface
 
+    ''' <summary>
+    ''' The shell's drag image helper (CLSID_DragDropHelper); it implements IDropTargetHelper.
+    ''' Without COM it cannot be created, which its callers allow for.
+    ''' </summary>
+    <ComImport(), Guid("4657278A-411B-11d2-839A-00C04FD918D0")> _
+    Public Class DragDropHelper
+    End Class
+
     <ComImport(), _
        Guid("DE5BF786-477A-11d2-839D-00C04FD918D0"), _
        InterfaceType(ComInterfaceType.InterfaceIsIUnknown)> _

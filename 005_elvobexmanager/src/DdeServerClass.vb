@@ -115,6 +115,25 @@ Partial Friend Class DdeServerClass
 
     Private Delegate Sub OnExecuteAsyncDelegate(ByVal conversation As NDde.Server.DdeConversation, ByVal cmd As String)
 
+    ''' <summary>
+    ''' Runs the command on the GUI thread of the active window, once a window exists and has
+    ''' finished starting (as COM commands wait in NormApp.DoCommandOnMainThread).
+    ''' </summary>
+    <NonGuiThread()> _
+    Private Sub OnExecuteAsync(ByVal conversation As NDde.Server.DdeConversation, ByVal cmd As String)
+        Try
+            Dim m As MainManager = AppMain.Hub.ActiveMainManager
+            Do While m Is Nothing OrElse m.Form Is Nothing OrElse Not m.Form.IsHandleCreated OrElse Not m.StartupComplete
+                Threading.Thread.Sleep(10)
+                m = AppMain.Hub.ActiveMainManager
+            Loop
+            Dim result As MainManager = Nothing
+            m.Form.Invoke(New ProcessDDECommandDelegate(AddressOf ProcessDdeInfo), ParseCommand(cmd), result)
+        Catch ex As Exception
+            AppServices.DebugDisplayException(Nothing, ex, NormDebug, False, Nothing, True)
+        End Try
+    End Sub
+
     Public Shared Function MaskString(ByVal s As String) As String
         If s Is Nothing Then Return Nothing
         ' Backslash is escaped first so that a literal "\1" in the input becomes "\31" and cannot

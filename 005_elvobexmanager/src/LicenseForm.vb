@@ -24,7 +24,7 @@ Friend Class LicenseForm
         If Not Lic Is Nothing Then
             LicData = Lic
             If Not mm Is Nothing Then
-                LicenseNotice1_Label.Text = mm.LicensingManager.Item(Lic)
+                LicenseNotice1_Label.Text = mm.LicensingManager(Lic)
             End If
             LicenseKey_Edit.Text = Lic.LicenseKey
             ' Option Compare Text makes this match case-insensitive. Owner names are not loaded

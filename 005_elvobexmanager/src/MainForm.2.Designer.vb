@@ -276,13 +276,13 @@ Public Sub EndProgressUIThread()
 			End If
 			If nova <> Me.Text Then Me.Text = nova
 		Catch e As Exception
-			HandleDBException(e, Manager)
+			StructureOperations.HandleDBException(e, Manager)
 		End Try
 	End Sub
 
 	Public Sub HandleEvent(ByVal ev As controls.NfEvent)
 		Select Case ev.Type
-			Case controls.NfEvent.EventTypeEnum.StartApp
+			Case elvobex.manager.controls.NfEvent.EventTypeEnum.StartApp
 				ModalityManager = New ModalityManagerClass(Me)
 				ModalityManager.Initialize()
 				If Not AppMain.UsingAppStyling Then
@@ -296,7 +296,7 @@ Public Sub EndProgressUIThread()
 				SetCaption()
 				myTreeVisible = True
 				RefreshMRU()
-			Case controls.NfEvent.EventTypeEnum.StartDB
+			Case elvobex.manager.controls.NfEvent.EventTypeEnum.StartDB
 				TreeVisible = Options.InternalTreeVisible
 				Me.db = Manager.db
 				SetFormBoundsFromOptions(False, True)
@@ -309,10 +309,10 @@ Public Sub EndProgressUIThread()
 				SetCaption()
 				ShowList = Manager.ProjectOpts.ShowListView
 
-			Case controls.NfEvent.EventTypeEnum.FinishDB
+			Case elvobex.manager.controls.NfEvent.EventTypeEnum.FinishDB
 				Options.InternalTreeVisible = TreeVisible
 				WriteFormBoundsToOptions()
-			Case controls.NfEvent.EventTypeEnum.FinishApp
+			Case elvobex.manager.controls.NfEvent.EventTypeEnum.FinishApp
 				WriteFormBoundsToOptions()
 				Try
 					ProgressForm.Invoke(New ParameterlessDelegate(AddressOf EndProgressUIThread))

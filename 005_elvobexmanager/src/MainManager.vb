@@ -70,6 +70,7 @@ Partial Friend Class MainManager
 	Public Categories As New CategoriesClass
 
 	Protected ComStructureHandle As UInteger
+	Protected myComObject As COM.Structure
 
 	Private myFullStructureUiPresent As Boolean
 	Private myStartupComplete As Boolean

@@ -38,10 +38,10 @@ Partial Friend Class OptionsForm
             PropertiesSectionsTree.Nodes("Structure").Nodes("Structure_Default").Text = languages.GetString("DlgOptsNewStructure")
 
             ' A hidden node cannot be picked, so its tab is never shown from the tree.
-            If UserAccess.AllowGermanUi = False Then
+            If mm.UserAccess.AllowGermanUi = False Then
                 PropertiesSectionsTree.Nodes("General").Nodes("General_Language").Visible = False
             End If
-            If UserAccess.AllowJuris = False Then
+            If mm.UserAccess.AllowJuris = False Then
                 PropertiesSectionsTree.Nodes("General").Nodes("General_Juris").Visible = False
             End If
 
@@ -187,7 +187,7 @@ Partial Friend Class OptionsForm
             Dim param As UltraTreeNode = PropertiesSectionsTree.Nodes("Structure").Nodes("Structure_Current")
             ' The current structure page needs an open database connection. LoadAllSettings skips
             ' loading it under the same condition.
-            If db.ConnectionOpen = True Then
+            If mm.db.ConnectionOpen = True Then
                 param.Enabled = True
             Else
                 param.Enabled = False
@@ -229,7 +229,7 @@ Partial Friend Class OptionsForm
             LoadMessageRecallSettings()
             ' This matches the disabled "Structure_Current" node: without a connection there is no
             ' current structure to load.
-            If db.ConnectionOpen = True Then
+            If mm.db.ConnectionOpen = True Then
                 LoadCurrentStructureSettings()
             End If
 

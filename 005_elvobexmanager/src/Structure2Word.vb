@@ -341,7 +341,7 @@ Friend Class Structure2Word
             progUI.BeginUI(True)
             ' Progress is capped at 30 steps. The recursive writers reset it to 0 once it passes
             ' the maximum, so the bar wraps on large trees.
-            progUI.SetMaxProgress(30)
+            progUI.SetMaxProgress(30, True)
             progUI.SetInfo("Exporting default style...")
             progUI.SetProgress(5)
             progUI.UpdateProgress(15)

@@ -83,7 +83,7 @@ Friend Class UserListForm
 		' mm is taken from every event; FillList and the caption code depend on it being set.
 		mm=ev.MainManager
 		Select Case ev.Type
-      Case controls.NfEvent.EventTypeEnum.StartApp
+      Case manager.controls.NfEvent.EventTypeEnum.StartApp
         ' executed when the application starts
 				With UserList.DisplayLayout.Override
 					.HeaderAppearance.TextHAlign = Infragistics.Win.HAlign.Left
@@ -99,7 +99,7 @@ Friend Class UserListForm
 
         SetStrings()
 
-      Case controls.NfEvent.EventTypeEnum.StartDB
+      Case manager.controls.NfEvent.EventTypeEnum.StartDB
         ' executed when a database has been opened
         SetUserListCaption()
 
@@ -110,7 +110,7 @@ Friend Class UserListForm
 				End If
 				wasVisible = False
 
-      Case controls.NfEvent.EventTypeEnum.FinishDB
+      Case manager.controls.NfEvent.EventTypeEnum.FinishDB
         ' executed when a database has been closed
 				SetUserListCaption()
 
@@ -118,7 +118,7 @@ Friend Class UserListForm
 				' it again.
 				If Visible Then wasVisible = True
 				Visible = False
-			Case controls.NfEvent.EventTypeEnum.FinishApp
+			Case manager.controls.NfEvent.EventTypeEnum.FinishApp
 				Dispose()
 		End Select
 	End Sub

@@ -398,7 +398,7 @@ Friend Class Project
     Public Function OpenStructure(ByVal poi As ProjectManager.ProjectOpenInfo) As Boolean
         ' This sets NewWindow on the caller's object, which changes it for the caller too.
         poi.NewWindow = False
-        Dim ret As ProjectManager = mm.OpenProject(poi, Nothing)
+        Dim ret As MainManager = mm.OpenProject(poi, Nothing)
         Return ret IsNot Nothing
     End Function
     Public Function CloseStructure() As Boolean

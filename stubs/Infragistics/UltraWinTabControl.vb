@@ -98,6 +98,13 @@ Namespace Infragistics.Win.UltraWinTabControl
             End Set
         End Property
 
+        ''' <summary>The active tab is the selected one.</summary>
+        Public ReadOnly Property ActiveTab() As UltraTab
+            Get
+                Return SelectedTab
+            End Get
+        End Property
+
         Public Sub BeginInit() Implements ISupportInitialize.BeginInit
         End Sub
 

@@ -269,6 +269,7 @@ Namespace Outlook2000
 
     Public Class Inspector
         Public ReadOnly Property Caption As String = ""
+        Public ReadOnly Property CurrentItem As Object
     End Class
 
 End Namespace

@@ -38,6 +38,8 @@ NEUTRAL(SetFocus) NEUTRAL(SetWindowLongA) NEUTRAL(SetWindowPos) NEUTRAL(ShowWind
 NEUTRAL(WindowFromPoint) NEUTRAL(SHAddToRecentDocs) NEUTRAL(CreateToolhelp32Snapshot)
 NEUTRAL(LoadLibrary) NEUTRAL(LoadLibraryA) NEUTRAL(FreeLibrary) NEUTRAL(GetProcAddress)
 NEUTRAL(ReleaseStgMedium) NEUTRAL(CreateDCA)
+/* COM class objects: registering answers S_OK and registers nothing (there is no COM here). */
+NEUTRAL(CoRegisterClassObject) NEUTRAL(CoRevokeClassObject)
 
 int AllowSetForegroundWindow(int process) { return 1; }
 int CloseHandle(intptr_t handle) { return 1; }

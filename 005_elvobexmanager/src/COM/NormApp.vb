@@ -219,6 +219,10 @@ Namespace COM
       End Sub
 
       Public MustInherit Class ComCommand
+         ''' <summary>
+         ''' The structure the command is for; Nothing runs it in the active window.
+         ''' </summary>
+         Friend ComStructure As [Structure]
       End Class
 
       Private Class ComCmdWord2Structure : Inherits ComCommand

@@ -24,6 +24,11 @@ Public Class [Structure]
     Private mm As MainManager
 
     ''' <summary>
+    ''' The IID of IStructure, which the class factory hands out.
+    ''' </summary>
+    Friend Const StructureIID As String = "5837550A-B65D-4956-A925-D8B94A3D5AB2"
+
+    ''' <summary>
     ''' Nothing means no batch is open. A non-Nothing list collects references until
     ''' TransactionCommit.
     ''' </summary>
@@ -355,6 +360,11 @@ EndInetSync:
 
     Friend Class DocInfoManagerCOM
         Inherits DocInfoManager
+        ' How the COM caller asked for the reference to be attached (AddReference).
+        Friend ShowAttachBox As Boolean
+        Friend RemoveAfterTransfer As Boolean
+        Friend ShowInTree As Boolean
+
         Friend Sub New(ByVal mm As MainManager)
             MyBase.New(mm)
 

@@ -380,7 +380,7 @@ Namespace apps
         ''' </summary>
         Public Function RetrieveDocFromApp(ByVal nativeObject As Object, _
                     ByVal di As DocInfoManager) As Boolean _
-                    Implements IApplication.RetrieveDocFromApp
+
             If nativeObject Is Nothing Then
                 Exit Function
             End If
@@ -405,7 +405,7 @@ Namespace apps
             di.DocType = DocTypeEnum.dt_pdf
         End Function
 
-        Public Function IsTargetTypeCreatable(ByVal targetType As Integer) As Boolean Implements IApplication.IsTargetTypeCreatable
+        Public Function IsTargetTypeCreatable(ByVal targetType As Integer) As Boolean
             Select Case CType(targetType, TargetTypeEnum)
                 Case TargetTypeEnum.tt_Annotation
                     Return True
@@ -416,7 +416,7 @@ Namespace apps
         ''' Returns the active AVDoc or Nothing; On Error Resume Next turns any COM failure into
         ''' Nothing.
         ''' </summary>
-        Public Function GetNativeObject(ByVal processObj As Object) As Object Implements IApplication.GetNativeObject
+        Public Function GetNativeObject(ByVal processObj As Object) As Object
             If Not IsAcrobatInstalled() Then Exit Function
             Dim app As Acrobat.CAcroApp
             Dim doc As Acrobat.CAcroAVDoc
@@ -427,7 +427,7 @@ Namespace apps
             Return doc
         End Function
 
-        Public Function IsBrowser() As Boolean Implements IApplication.IsBrowser
+        Public Function IsBrowser() As Boolean
             Return (False)
         End Function
 

@@ -469,7 +469,7 @@ Class AppDefault
     ''' <summary>
     ''' Always False: this handler cannot read document details from a running application.
     ''' </summary>
-    Public Function RetrieveDocFromApp(ByVal nativeObject As Object, ByVal di As DocInfoManager) As Boolean Implements IApplication.RetrieveDocFromApp
+    Public Function RetrieveDocFromApp(ByVal nativeObject As Object, ByVal di As DocInfoManager) As Boolean
 
         Return False
 
@@ -496,7 +496,7 @@ Class AppDefault
     End Function
 
 
-    Public Function CreateTarget(ByVal targetType As GlobalDeclarations.TargetTypeEnum) As String Implements IApplication.CreateTarget
+    Public Function CreateTarget(ByVal targetType As GlobalDeclarations.TargetTypeEnum) As String
 
     End Function
 
@@ -515,7 +515,7 @@ Class AppDefault
 
     End Function
 
-    Public Function IsTargetTypeCreatable(ByVal targetType As Integer) As Boolean Implements IApplication.IsTargetTypeCreatable
+    Public Function IsTargetTypeCreatable(ByVal targetType As Integer) As Boolean
 
         Return False
 
@@ -526,14 +526,14 @@ Class AppDefault
     ''' No wrapping is needed for the default handler: the process object itself serves as the
     ''' native object.
     ''' </summary>
-    Public Function GetNativeObject(ByVal processObj As Object) As Object Implements IApplication.GetNativeObject
+    Public Function GetNativeObject(ByVal processObj As Object) As Object
 
         Return processObj
 
     End Function
 
 
-    Public Function IsBrowser() As Boolean Implements IApplication.IsBrowser
+    Public Function IsBrowser() As Boolean
 
         Return False
 

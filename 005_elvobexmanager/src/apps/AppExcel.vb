@@ -15,7 +15,7 @@ Friend Class AppExcel
 #End Region
 
 #Region "IApplication"
-    Public Function CreateTarget(ByVal targetType As Integer) As String Implements IApplication.CreateTarget
+    Public Function CreateTarget(ByVal targetType As Integer) As String
 
     End Function
 

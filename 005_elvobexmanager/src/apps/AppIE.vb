@@ -14,7 +14,7 @@ Friend Class AppIE
 #End Region
 
 #Region "IApplication"
-    Public Function CreateTarget(ByVal targetType As Integer) As String Implements IApplication.CreateTarget
+    Public Function CreateTarget(ByVal targetType As Integer) As String
 
     End Function
 
@@ -40,7 +40,7 @@ Friend Class AppIE
         Return FilterSupport.HasSuffix(URL, New String() {"htm", "html", "asp", "jsp"})
     End Function
 
-    Public Function IsTargetTypeCreatable(ByVal targetType As Integer) As Boolean Implements IApplication.IsTargetTypeCreatable
+    Public Function IsTargetTypeCreatable(ByVal targetType As Integer) As Boolean
         Dim tt As GlobalDeclarations.TargetTypeEnum = CType(targetType, GlobalDeclarations.TargetTypeEnum)
         Select Case tt
             ' Anchors cannot be created here; every other type also yields False, the Boolean
@@ -76,6 +76,15 @@ Friend Class AppIE
 
     Public Function GetDocName(ByVal di As DocInfoManagerBase) As String Implements IBrowser.GetDocName
 
+    End Function
+
+    ''' <summary>
+    ''' A web page is neither copied nor deleted, as for the other web addresses (BrowserURL).
+    ''' </summary>
+    Public Function CopyToFileSystem(ByVal di As DocInfoManagerBase, ByVal targetPath As String, ByVal pathIncludesFileName As Boolean, ByVal move As Boolean, ByRef alreadyExists As Boolean) As String Implements IBrowser.CopyToFileSystem
+    End Function
+
+    Public Function DeleteDocument(ByVal di As DocInfoManagerBase) As Boolean Implements IBrowser.DeleteDocument
     End Function
 
     ''' <summary>

@@ -548,37 +548,37 @@ autoerror:
 
         End Function
 
-        Public Function CopyToFileSystem(di As DocInfoManagerBase, targetPath As String, pathIncludesFileName As Boolean, move As Boolean, ByRef alreadyExists As Boolean) As String Implements IApplication.CopyToFileSystem
+        Public Function CopyToFileSystem(di As DocInfoManagerBase, targetPath As String, pathIncludesFileName As Boolean, move As Boolean, ByRef alreadyExists As Boolean) As String Implements IBrowser.CopyToFileSystem
             Throw New System.NotImplementedException()
         End Function
 
-        Public Function DeleteDocument(di As DocInfoManagerBase) As Boolean Implements IApplication.DeleteDocument
+        Public Function DeleteDocument(di As DocInfoManagerBase) As Boolean Implements IBrowser.DeleteDocument
             Throw New System.NotImplementedException()
         End Function
 
-        Public Function GetDocName(di As DocInfoManagerBase) As String Implements IApplication.GetDocName
+        Public Function GetDocName(di As DocInfoManagerBase) As String Implements IBrowser.GetDocName
 
         End Function
 
-        Public ReadOnly Property DefaultAction(di As DocInfoManagerBase) As DocSource Implements IApplication.DefaultAction
+        Public ReadOnly Property DefaultAction(di As DocInfoManagerBase) As DocSource Implements IBrowser.DefaultAction
             Get
                 Return DocSource.web
             End Get
         End Property
 
-        Public ReadOnly Property IconSource(di As DocInfoManagerBase) As DocSource Implements IApplication.IconSource
+        Public ReadOnly Property IconSource(di As DocInfoManagerBase) As DocSource Implements IBrowser.IconSource
             Get
                 Return DocSource.inline
             End Get
         End Property
 
-        Public ReadOnly Property IsRemote As Boolean Implements IApplication.IsRemote
+        Public ReadOnly Property IsRemote As Boolean Implements IBrowser.IsRemote
             Get
                 Return True
             End Get
         End Property
 
-        Public Function LocateInBrowser(di As DocInfoManagerBase) As Boolean Implements IApplication.LocateInBrowser
+        Public Function LocateInBrowser(di As DocInfoManagerBase) As Boolean Implements IBrowser.LocateInBrowser
             Open(di)
         End Function
     End Class

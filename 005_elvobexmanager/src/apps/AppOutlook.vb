@@ -17,7 +17,7 @@ Namespace apps
             Return di.GlobalDocPath
         End Function
 
-        Public Function CreateTarget(ByVal targetType As Integer) As String Implements IApplication.CreateTarget
+        Public Function CreateTarget(ByVal targetType As Integer) As String
         End Function
 
         Public Function GetTargetTypeName(ByVal targetType As GlobalDeclarations.TargetTypeEnum) As String Implements IApplication.GetTargetTypeName
@@ -28,7 +28,7 @@ Namespace apps
             Return New Integer(-1) {}
         End Function
 
-        Public Function IsTargetTypeCreatable(ByVal targetType As Integer) As Boolean Implements IApplication.IsTargetTypeCreatable
+        Public Function IsTargetTypeCreatable(ByVal targetType As Integer) As Boolean
             Return False
         End Function
 
@@ -102,10 +102,10 @@ Namespace apps
             Return True
         End Function
 
-        Public Function GetNativeObject(ByVal processObj As Object) As Object Implements IApplication.GetNativeObject
+        Public Function GetNativeObject(ByVal processObj As Object) As Object
         End Function
 
-        Public Function RetrieveDocFromApp(ByVal nativeObject As Object, ByVal di As elvobex.manager.DocInfoManager) As Boolean Implements IApplication.RetrieveDocFromApp
+        Public Function RetrieveDocFromApp(ByVal nativeObject As Object, ByVal di As elvobex.manager.DocInfoManager) As Boolean
             ' Only the first collected item is passed on to di, even when more are selected.
             Dim selectedItems As ICollection = GetCurrentItem()
             Dim prov As New elvobex.manager.StructureOperation.OutlookNodeProvider(selectedItems)
@@ -116,7 +116,7 @@ Namespace apps
             End If
         End Function
 
-        Public Function IsBrowser() As Boolean Implements IBrowser.IsBrowser
+        Public Function IsBrowser() As Boolean
             Return True
         End Function
 
@@ -628,7 +628,7 @@ exit_function:
             Next
         End Sub
 
-        Public Function CopyToFileSystem(ByVal di As elvobex.manager.DocInfoManagerBase, ByVal targetPath As String, ByVal pathIncludesFileName As Boolean, ByVal move As Boolean, ByRef alreadyExists As Boolean) As String Implements IApplication.CopyToFileSystem
+        Public Function CopyToFileSystem(ByVal di As elvobex.manager.DocInfoManagerBase, ByVal targetPath As String, ByVal pathIncludesFileName As Boolean, ByVal move As Boolean, ByRef alreadyExists As Boolean) As String Implements IBrowser.CopyToFileSystem
             If Not pathIncludesFileName Then
                 ' A Nothing CopyToName yields a path without a file name part. The .msg suffix is
                 ' still appended below.
@@ -656,15 +656,15 @@ exit_function:
             Return targetPath
         End Function
 
-        Public Function LocateInBrowser(ByVal di As elvobex.manager.DocInfoManagerBase) As Boolean Implements IApplication.LocateInBrowser
+        Public Function LocateInBrowser(ByVal di As elvobex.manager.DocInfoManagerBase) As Boolean Implements IBrowser.LocateInBrowser
             Return Open(di)
         End Function
 
-        Public Function GetDocName(ByVal di As DocInfoManagerBase) As String
+        Public Function GetDocName(ByVal di As DocInfoManagerBase) As String Implements IBrowser.GetDocName
             Return di.SpecialDisplayName
         End Function
 
-        Public Function DeleteDocument(ByVal di As DocInfoManagerBase) As Boolean Implements IApplication.DeleteDocument
+        Public Function DeleteDocument(ByVal di As DocInfoManagerBase) As Boolean Implements IBrowser.DeleteDocument
         End Function
 
         Public ReadOnly Property DefaultAction(ByVal di As DocInfoManagerBase) As DocSource Implements IBrowser.DefaultAction

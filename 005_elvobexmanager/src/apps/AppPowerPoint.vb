@@ -11,7 +11,7 @@ Namespace apps
 
         Protected mm As MainManager
 
-        Public Function CreateTarget(ByVal targetType As Integer) As String Implements IApplication.CreateTarget
+        Public Function CreateTarget(ByVal targetType As Integer) As String
 
         End Function
 

@@ -8,10 +8,10 @@ Namespace apps
     ''' </summary>
     Friend Class AppTrainer : Inherits BrowserFileSystem : Implements IApplication, IEventHandler
 
-        Public Function CreateTarget(ByVal targetType As elvobex.manager.GlobalDeclarations.TargetTypeEnum) As String Implements elvobex.manager.IApplication.CreateTarget
+        Public Function CreateTarget(ByVal targetType As elvobex.manager.GlobalDeclarations.TargetTypeEnum) As String
         End Function
 
-        Public Function GetTargetTypeName(ByVal targetType As elvobex.manager.GlobalDeclarations.TargetTypeEnum) As String Implements elvobex.manager.IApplication.GetTargetTypeName
+        Public Function GetTargetTypeName(ByVal targetType As elvobex.manager.GlobalDeclarations.TargetTypeEnum) As String Implements apps.IApplication.GetTargetTypeName
             Select Case targetType
                 Case GlobalDeclarations.TargetTypeEnum.Fall
                     Return GlobalDeclarations.TargetTypeNameFall
@@ -19,21 +19,21 @@ Namespace apps
             End Select
         End Function
 
-        Public Function GetTargetTypes() As Integer() Implements elvobex.manager.IApplication.GetTargetTypes
+        Public Function GetTargetTypes() As Integer() Implements apps.IApplication.GetTargetTypes
             Return New Integer() _
                 {
                      GlobalDeclarations.TargetTypeEnum.Fall
                 }
         End Function
 
-        Public Function IsTargetTypeCreatable(ByVal targetType As elvobex.manager.GlobalDeclarations.TargetTypeEnum) As Boolean Implements elvobex.manager.IApplication.IsTargetTypeCreatable
+        Public Function IsTargetTypeCreatable(ByVal targetType As elvobex.manager.GlobalDeclarations.TargetTypeEnum) As Boolean
             Return False
         End Function
 
         Public Sub HandleEvent(ByVal ev As elvobex.manager.controls.NfEvent) Implements elvobex.manager.IEventHandler.HandleEvent
         End Sub
 
-        Public Function Open(ByVal di As elvobex.manager.DocInfoManagerBase) As Boolean Implements elvobex.manager.IApplication.Open
+        Public Function Open(ByVal di As elvobex.manager.DocInfoManagerBase) As Boolean Implements apps.IApplication.Open
             WinAPI.AllowSetForegroundWindow(-1)
             Dim sPath As String = di.DocPath
 
@@ -52,12 +52,12 @@ Namespace apps
             Return WinAPI.ShellExecute(0, Nothing, sPath, Nothing, Nothing, 10) > 32
         End Function
 
-        Public Function IsAppSupported(ByVal processName As String) As Boolean Implements elvobex.manager.IApplication.IsAppSupported
+        Public Function IsAppSupported(ByVal processName As String) As Boolean Implements apps.IApplication.IsAppSupported
 
         End Function
 
         <NonGuiThread()> _
-        Public Function IsDocSupported(ByVal URL As String) As Boolean Implements elvobex.manager.IApplication.IsDocSupported
+        Public Function IsDocSupported(ByVal URL As String) As Boolean Implements apps.IApplication.IsDocSupported
 
             ' Support is decided by URL protocol, not by file suffix.
             Return FilterSupport.HasProtocol(URL, New String() {"normtrn", "ntr"})

@@ -253,12 +253,12 @@ Friend Class BrowserFileSystem
         Return MyBase.GetDocName(di)
     End Function
 
-    Public Function GetLocalFSPath(ByVal basePath As String, ByVal originalPath As String) As String Implements IGlobalLocalConverter.GetLocalFSPath
+    Public Function GetLocalFSPath(ByVal basePath As String, ByVal originalPath As String) As String
         Dim LocalPath As String = Util.ConcatPaths(basePath, originalPath)
         Return LocalPath
     End Function
 
-    Public Function GetGlobalFSPath(ByVal basePath As String, ByVal LocalPath As String) As String Implements IGlobalLocalConverter.GetGlobalFSPath
+    Public Function GetGlobalFSPath(ByVal basePath As String, ByVal LocalPath As String) As String
         Dim GlobalPath As String = Util.GetUNCPath(LocalPath)
 
         ' Under Option Compare Text this comparison is case-insensitive.
@@ -429,7 +429,7 @@ Friend Class BrowserNfManager
         Return New Integer() {CInt(TargetTypeEnum.Hyperlink)}
     End Function
 
-    Public Function Open(ByVal di As DocInfoManagerBase) As Boolean
+    Public Function Open(ByVal di As DocInfoManagerBase) As Boolean Implements IApplication.Open
         LocateInBrowser(di)
     End Function
 

@@ -13,7 +13,7 @@ Namespace apps
 
         Protected mm As MainManager
 
-        Public Function CreateTarget(ByVal targetType As Integer) As String Implements IApplication.CreateTarget
+        Public Function CreateTarget(ByVal targetType As Integer) As String
         End Function
 
         Public Function GetTargetTypeName(ByVal targetType As GlobalDeclarations.TargetTypeEnum) As String Implements IApplication.GetTargetTypeName
@@ -71,7 +71,7 @@ Namespace apps
             Return FilterSupport.AutomaticOpen(mm.Form, di.DocPath)
         End Function
 
-        Public Function IsTargetTypeCreatable(ByVal targetType As Integer) As Boolean Implements IApplication.IsTargetTypeCreatable
+        Public Function IsTargetTypeCreatable(ByVal targetType As Integer) As Boolean
             ' Any other type falls through and returns the default False.
             Select Case CType(targetType, GlobalDeclarations.TargetTypeEnum)
                 Case GlobalDeclarations.TargetTypeEnum.WdBookmark
@@ -83,7 +83,7 @@ Namespace apps
         ''' processObj is not used. ActiveDocument throws when no document is open, which yields
         ''' Nothing.
         ''' </summary>
-        Public Function GetNativeObject(ByVal processObj As Object) As Object Implements IApplication.GetNativeObject
+        Public Function GetNativeObject(ByVal processObj As Object) As Object
             Dim app As Word97.Application = WordExchange.GetWordApp(False)
             If app Is Nothing Then Return Nothing
             Try
@@ -92,7 +92,7 @@ Namespace apps
             End Try
         End Function
 
-        Public Function RetrieveDocFromApp(ByVal nativeObject As Object, ByVal di As DocInfoManager) As Boolean Implements IApplication.RetrieveDocFromApp
+        Public Function RetrieveDocFromApp(ByVal nativeObject As Object, ByVal di As DocInfoManager) As Boolean
             If nativeObject Is Nothing Then Return False
             Dim doc As Word97.Document = CType(nativeObject, Word97.Document)
             Dim app As Word97.Application = doc.Application
@@ -108,7 +108,7 @@ Namespace apps
             di.DocType = GlobalDeclarations.DocTypeEnum.normword
         End Function
 
-        Public Function IsBrowser() As Boolean Implements IApplication.IsBrowser
+        Public Function IsBrowser() As Boolean
             Return False
         End Function
 

@@ -297,14 +297,14 @@ Partial Friend Class DetailControlClass
             ' Reading this property has a side effect. It stores the chosen type per document
             ' application and type, and the setter uses that stored type as the fallback for
             ' targettypeNone. SaveCurrentRecord therefore also records the choice.
-            mm.DocOperations.DocListManager.AttachUiManager.Item(di.DocApplication, _
+            mm.DocOperations.DocListManager.AttachUiManager(di.DocApplication, _
                 di.DocType) = targetType
 
             Return targetType
         End Get
         Set(ByVal Value As GlobalDeclarations.TargetTypeEnum)
             If Value = GlobalDeclarations.TargetTypeEnum.targettypeNone AndAlso Not di Is Nothing Then
-                Value = mm.DocOperations.DocListManager.AttachUiManager.Item(di.DocApplication, _
+                Value = mm.DocOperations.DocListManager.AttachUiManager(di.DocApplication, _
                     di.DocType)
             End If
             If Not di Is Nothing Then

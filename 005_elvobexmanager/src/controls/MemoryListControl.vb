@@ -303,14 +303,14 @@ Namespace controls
         Public Overloads Sub InitList(ByVal list As DocInfoList)
             Me.SetList(list)
             If ListType = ListEnum.Explorer Then
-                Me.SetToolbar(form.MainForm.ExplorerBarKey)
+                Me.SetToolbar(MainForm.ExplorerBarKey)
             ElseIf Me.IsFolder Then
-                Me.SetToolbar(form.MainForm.InboxBarKey)
+                Me.SetToolbar(MainForm.InboxBarKey)
             ElseIf Me.IsHistory Then
                 If Me.IsExternal Then
-                    Me.SetToolbar(form.MainForm.ExtMruBarKey)
+                    Me.SetToolbar(MainForm.ExtMruBarKey)
                 Else
-                    Me.SetToolbar(form.MainForm.IntMruBarKey)
+                    Me.SetToolbar(MainForm.IntMruBarKey)
                 End If
             End If
         End Sub
@@ -571,7 +571,7 @@ Namespace controls
             mm.DocOperations.DocListManager.RefreshExplorer(Me)
         End Sub
 
-        Protected Overrides Sub OpenAttachedDoc(ByVal row As Infragistics.Win.UltraWinGrid.UltraGridRow, ByVal bResolveSoftlink As Boolean, ByVal browser As Boolean, Optional ByVal useDefaultAction As Boolean = True)
+        Protected Overrides Sub OpenAttachedDoc(ByVal row As Infragistics.Win.UltraWinGrid.UltraGridRow, ByVal bResolveSoftlink As Boolean, ByVal browser As Boolean, ByVal useDefaultAction As Boolean)
             ' Directories in the explorer are browsed into rather than opened.
             If IsExplorer AndAlso GetDI(row).DocType = GlobalDeclarations.DocTypeEnum.directory Then
                 Dim di As DocInfoManager = GetDI(row)

@@ -27,7 +27,7 @@ Partial Class AttachForm
         Me.SplitContainer1 = New System.Windows.Forms.SplitContainer
         Me.StructureControl = New elvobex.manager.controls.StructureControl
         Me.SplitContainer2 = New System.Windows.Forms.SplitContainer
-        Me.Editor = New elvobex.manager.forms.HTMLEditor
+        Me.Editor = New elvobex.manager.HTMLEditor
         Me.AttachPanel = New System.Windows.Forms.Panel
         Me.EditorPanel = New System.Windows.Forms.Panel
         Me.lbEditor = New System.Windows.Forms.Label
@@ -394,7 +394,7 @@ Partial Class AttachForm
     Friend WithEvents ClearButton As Infragistics.Win.Misc.UltraButton
     Friend WithEvents pnCommands As System.Windows.Forms.Panel
     Friend WithEvents LinkButton As Infragistics.Win.Misc.UltraButton
-    Friend WithEvents Editor As elvobex.manager.forms.HTMLEditor
+    Friend WithEvents Editor As elvobex.manager.HTMLEditor
     Friend WithEvents CancelButton As Infragistics.Win.Misc.UltraButton
     Friend WithEvents InboxControlStyler As Infragistics.Win.AppStyling.Runtime.InboxControlStyler
     Friend WithEvents UltraToolbarsManager1 As Infragistics.Win.UltraWinToolbars.UltraToolbarsManager

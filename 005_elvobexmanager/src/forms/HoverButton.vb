@@ -445,10 +445,10 @@ Friend Class HoverButton
 #Region "Event Handler"
     Friend Sub HandleEvent(ByVal ev As controls.NfEvent)
         Select Case ev.Type
-            Case controls.NfEvent.EventTypeEnum.FinishApp
+            Case manager.controls.NfEvent.EventTypeEnum.FinishApp
                 Me.NotifyHoverTimer.Dispose()
                 Me.NotifyRenewTimer.Dispose()
-            Case controls.NfEvent.EventTypeEnum.ConfigChange
+            Case manager.controls.NfEvent.EventTypeEnum.ConfigChange
                 If Options.ElvobexDesktopButtonVisible Then
                     Me.DoShowHoverOrIcon()
                 Else
@@ -524,7 +524,7 @@ Friend Class HoverButton
         Dim id As Integer
         If Integer.TryParse(e.ClickedItem.Tag, id) Then
 
-            Hub.Item(id).Activate()
+            Hub(id).Activate()
 
             ' Holding Shift alone activates the project without opening the attach box. Shift with
             ' other modifiers still opens it.

@@ -36,7 +36,7 @@ Partial Friend Class ProgressIndicatorForm
         Monitor_BeginProgressUI()
     End Sub
 
-    Protected Sub Deactivated(ByVal source As CountingSwitch)
+    Protected Sub Deactivated(ByVal source As CountingSwitch) Implements ICountingSwitchListener.Deactivated
         Monitor_EndProgressUI()
     End Sub
 
@@ -79,10 +79,17 @@ Partial Friend Class ProgressIndicatorForm
         End With
     End Sub
 
-    Protected Sub Decreased(ByVal source As CountingSwitch)
+    Protected Sub Decreased(ByVal source As CountingSwitch) Implements ICountingSwitchListener.Decreased
     End Sub
 
-    Protected Sub Increased(ByVal source As CountingSwitch)
+    Protected Sub Increased(ByVal source As CountingSwitch) Implements ICountingSwitchListener.Increased
+    End Sub
+
+    ''' <summary>
+    ''' Keeps the owner's bounds, which CenterForm centres on; taken on the calling thread.
+    ''' </summary>
+    Private Sub SetParentRect()
+        If OwnerForm IsNot Nothing Then ParentRect = OwnerForm.Bounds
     End Sub
 
     Private Sub CenterForm()
