@@ -818,7 +818,7 @@ Public Module WinAPI
     ''' <summary>
     ''' nShowCmd defaults to SW_SHOWDEFAULT, which is 10.
     ''' </summary>
-    Declare Auto Function ShellExecute Lib "shell32.dll" (Optional ByVal hwnd As Integer = Nothing, Optional ByVal lpOperation As String = Nothing, Optional ByVal lpFile As String = Nothing, Optional ByVal lpParameters As String = Nothing, Optional ByVal lpDirectory As String = Nothing, Optional ByVal nShowCmd As Integer = SW_SHOWDEFAULT) As Integer
+    Declare Auto Function ShellExecute Lib "shell32.dll" (Optional ByVal hwnd As Integer = Nothing, <MarshalAs(UnmanagedType.LPTStr)> Optional ByVal lpOperation As String = Nothing, <MarshalAs(UnmanagedType.LPTStr)> Optional ByVal lpFile As String = Nothing, <MarshalAs(UnmanagedType.LPTStr)> Optional ByVal lpParameters As String = Nothing, <MarshalAs(UnmanagedType.LPTStr)> Optional ByVal lpDirectory As String = Nothing, Optional ByVal nShowCmd As Integer = SW_SHOWDEFAULT) As Integer
     Declare Function GetWindowRect Lib "user32" (ByVal hwnd As IntPtr, ByRef lpRect As rect) As Integer
     Declare Function LockWindowUpdate Lib "user32" (ByVal hwndLock As Integer) As Integer
 
