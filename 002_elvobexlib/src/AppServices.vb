@@ -20,6 +20,11 @@ Public Module AppServices
     ''' handle closes, a later start no longer sees this instance.
     ''' </summary>
     Public GlobalInstancingMutex As Mutex
+    ''' <summary>
+    ''' Held with the mutex: a lock on a file of the same name, which other processes see where
+    ''' a named mutex is seen by its own process only (Mono).
+    ''' </summary>
+    Private GlobalInstancingLock As IO.FileStream
 
 #Region " Global Instancing Detection "
 
@@ -35,7 +40,14 @@ Public Module AppServices
         ' The third argument receives whether this call created the mutex; False means another
         ' process already holds the name, so the function returns True.
         GlobalInstancingMutex = New Mutex(True, mutexName, fIgnored)
-        Return Not fIgnored
+        If Not fIgnored Then Return True
+        Try
+            GlobalInstancingLock = New IO.FileStream(IO.Path.Combine(IO.Path.GetTempPath(), mutexName & ".lock"), IO.FileMode.OpenOrCreate, IO.FileAccess.ReadWrite, IO.FileShare.ReadWrite)
+            GlobalInstancingLock.Lock(0, 1)
+        Catch ex As IO.IOException
+            Return True
+        End Try
+        Return False
     End Function
 
 #End Region
