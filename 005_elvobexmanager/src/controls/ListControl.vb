@@ -101,6 +101,17 @@ Friend Class ListControl
     Protected CtxMenu As PopupMenuTool
 #End Region
 
+    ''' <summary>
+    ''' Makes the grid (filling the control) and its data source; InitGridLoad lays them out.
+    ''' </summary>
+    Public Sub New()
+        MyBase.New()
+        Grid = New UltraGrid
+        UltraDataSource = New UltraDataSource
+        Grid.Dock = DockStyle.Fill
+        Controls.Add(Grid)
+    End Sub
+
 #Region " Properties "
     ''' <summary>
     ''' True once the grid layout has been made.
