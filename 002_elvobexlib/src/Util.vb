@@ -486,7 +486,8 @@ Public Module Util
 
 
         ' Mapped-drive and UNC forms compare equal, and the prefix test ignores case. Paths
-        ' outside rootPath give Nothing.
+        ' outside rootPath give Nothing. The part left is relative, without a leading separator of
+        ' either kind.
         absolutePath = GetUNCPath(absolutePath)
         rootPath = GetUNCPath(rootPath)
 
@@ -495,7 +496,7 @@ Public Module Util
         Dim pathBasePart As String = absolutePath.Substring(0, rootPath.Length)
         If String.Compare(rootPath, pathBasePart, True) <> 0 Then Return Nothing
 
-        Return absolutePath.Substring(rootPath.Length, absolutePath.Length - rootPath.Length).TrimStart("\"c)
+        Return absolutePath.Substring(rootPath.Length, absolutePath.Length - rootPath.Length).TrimStart("\"c, "/"c)
     End Function
 
 
