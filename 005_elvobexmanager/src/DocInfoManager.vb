@@ -120,7 +120,19 @@ Friend Class DocInfoManager
     ''' (Nothing: the document folder); its type detected from the path.
     ''' </summary>
     Public Shared Function FromFsPath(ByVal mm As MainManager, ByVal path As String, ByVal absolute As Boolean, ByVal baseFolder As String) As DocInfoManager
-        Throw New NotImplementedException()
+        Dim di As New DocInfoManager(mm)
+        di.ProviderID = ProviderEnum.FileSystem
+        di.AbsolutePath = absolute
+        If Not absolute Then di.StaticBaseFolder = baseFolder
+        di.DocPath = path
+        ' The entry is dated like the file or folder it stands for.
+        If File.Exists(path) Then
+            di.AddDate = File.GetLastWriteTime(path)
+        ElseIf Directory.Exists(path) Then
+            di.AddDate = Directory.GetLastWriteTime(path)
+        End If
+        di.DetectFileType()
+        Return di
     End Function
 
     ''' <summary>
@@ -128,14 +140,35 @@ Friend Class DocInfoManager
     ''' otherwise.
     ''' </summary>
     Public Shared Function FromFsPathAuto(ByVal mm As MainManager, ByVal path As String) As DocInfoManager
-        Throw New NotImplementedException()
+        Dim di As DocInfoManager = FromFsPath(mm, path, True, Nothing)
+        di.NormalizeBasePath()
+        Return di
     End Function
 
     ''' <summary>
-    ''' Sets DocType from the document's path (extension, folder).
+    ''' Sets DocType from the document's path (extension, folder): a shortcut file is a link, a
+    ''' RAR archive is Rar (which the lists leave out), a folder a folder, any other path the type
+    ''' of the first application that supports it. An entry without a provider gets the file system
+    ''' or the web as its provider, from the form of the path.
     ''' </summary>
     Public Sub DetectFileType()
-        Throw New NotImplementedException()
+        Dim path As String = DocPath
+        If ProviderID = ProviderEnum.None AndAlso Not Util.IsBlank(path) Then
+            Dim provider As ProviderEnum
+            AttachUiManager.DetectProviderType(provider, path, DocTypeEnum.file)
+            ProviderID = provider
+        End If
+        If ProviderID = ProviderEnum.FileSystem AndAlso Not Directory.Exists(path) Then
+            Select Case DocSuffix.ToLower
+                Case ".lnk"
+                    DocType = DocTypeEnum.docTypLink
+                    Return
+                Case ".rar"
+                    DocType = DocTypeEnum.Rar
+                    Return
+            End Select
+        End If
+        AttachUiManager.DetectDocType(Me, mm.DocOperations)
     End Sub
 
     ''' <summary>
@@ -156,7 +189,21 @@ Friend Class DocInfoManager
     ''' (a StaticBaseFolder is dropped).
     ''' </summary>
     Public Sub NormalizeBasePath()
-        Throw New NotImplementedException()
+        If ProviderID <> ProviderEnum.FileSystem Then Return
+        Dim path As String = DocPath
+        If Util.IsBlank(path) Then Return
+        ' The file system browser gives the path relative to the document folder, or none when the
+        ' path lies outside it or in one of its excluded folders (the inboxes).
+        Dim inDocFolder As Boolean
+        If Not Util.IsBlank(mm.DocOperations.DocFolder) Then
+            ChangeBase(False, Nothing, True)
+            DocPath = path
+            inDocFolder = Not Util.IsBlank(GlobalDocPath)
+        End If
+        If Not inDocFolder Then
+            ChangeBase(True, Nothing, True)
+            DocPath = path
+        End If
     End Sub
 
     ''' <summary>
@@ -164,7 +211,17 @@ Friend Class DocInfoManager
     ''' LinkedToBy set to the shortcut; otherwise this entry.
     ''' </summary>
     Public Function GetResolvedDiForFsShortcut() As DocInfoManager
-        Throw New NotImplementedException()
+        If ProviderID <> ProviderEnum.FileSystem OrElse DocType <> DocTypeEnum.docTypLink Then Return Me
+        Dim target As String = New ShellShortcut(DocPath).Path
+        If Util.IsBlank(target) Then Return Me
+        Dim di As DocInfoManager = FromFsPathAuto(mm, target)
+        di.LinkedToBy = DocPath
+        ' What was given for the entry (in the attach box, say) stays with it.
+        di.SpecialDisplayName = SpecialDisplayName
+        di.AddComment = AddComment
+        di.AddTextFormat = AddTextFormat
+        di.SetListStructElem(ListElem, StructElem)
+        Return di
     End Function
 
     ''' <summary>
@@ -188,10 +245,11 @@ Friend Class DocInfoManager
 
 #Region " Targets and source "
     ''' <summary>
-    ''' The name of a target type, from the document's application.
+    ''' The name of a target type, from the document's application, as the target type lists
+    ''' show it (DocOperations.GetTargetTypeName).
     ''' </summary>
     Public Function GetTargetTypeString(ByVal tt As TargetTypeEnum) As String
-        Return DocApplication.GetTargetTypeName(tt)
+        Return DocOperations.GetTargetTypeName(DocApplication, tt)
     End Function
 
     ''' <summary>
@@ -231,23 +289,34 @@ Friend Class DocInfoManager
     End Function
 
     ''' <summary>
-    ''' Whether the document is offered to be opened offline (a local copy of a remote
-    ''' document); the open command then says so.
+    ''' Whether the document is offered to be opened offline: it is a local copy of a remote
+    ''' document (its source), so the open command, which opens the document and not its source,
+    ''' says so.
     ''' </summary>
     Public ReadOnly Property ShowOfflineButton() As Boolean
         Get
-            Throw New NotImplementedException()
+            If SourceProviderID = ProviderEnum.None OrElse Util.IsBlank(SourcePath) Then Return False
+            Return IsRemoteSource AndAlso Not IsRemote
         End Get
     End Property
 #End Region
 
 #Region " Database "
     ''' <summary>
-    ''' Reads the entry of a group row from the record's parent node (the node the list items
-    ''' hang under).
+    ''' Reads the entry of a group row: the item that the record's rows share (the document or
+    ''' shared item), from the columns that Cursor.FetchDocItems and FetchSharedNodes join to
+    ''' each of its parents (Title2, Path2, ...), as ReadFromDb reads the record's own item.
     ''' </summary>
     Public Sub ReadParentFromDB(ByVal rec As StructureRecord)
-        Throw New NotImplementedException()
+        ProviderID = rec.Provider2
+        DocType = rec.DocType2
+        GlobalDocPath = rec.DocPath2
+        Target = rec.Target2
+        TargetType = rec.TargetType2
+        SpecialDisplayName = rec.Title2
+        SourceProviderID = rec.SourceProvider2
+        SourcePath = rec.SourcePath2
+        SetListStructElem(rec.ListElem2, rec.StructElem2)
     End Sub
 #End Region
 
