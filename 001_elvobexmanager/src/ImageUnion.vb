@@ -106,6 +106,8 @@ Public Class ImageUnion
   ''' </summary>
   Public Shared Function FromBinary(buffer() As Byte) As ImageUnion
     Dim data As New ImageUnion
+    ' An empty buffer, as ToBinary gives for an empty union, reads back as an empty union.
+    If buffer.Length = 0 Then Return data
 
     ReDim Preserve data.myData(buffer.Length - 2)
     Array.Copy(buffer, 1, data.myData, 0, buffer.Length - 1)

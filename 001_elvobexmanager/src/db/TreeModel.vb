@@ -721,7 +721,7 @@ ByVal ParentID As Integer, Optional ByVal bReverse As Boolean = False) As Boolea
             ByVal basePath As String) As String
 
       Try
-        Return Nothing
+        Return XmlGenerator.Copy(db, Nodes, basePath)
 
       Catch e As DBAccessException
         CopyXML = Nothing
