@@ -360,7 +360,7 @@ Public Class SqlAdminManager
         End Try
 
         myDB = New DbMain(myWindow, False)
-        If myDB.SqlServerConnection.PrepareConnection(myServerName, DatabaseName, Provider, progressUI) Then
+        If myDB.SqlServerConnection.PrepareConnection(myServerName, DatabaseName, Provider, progressUI, False) Then
             Try
 
                 Dim StructureExists As Boolean = SqlDBTools.DbStructureExists(myDB)
