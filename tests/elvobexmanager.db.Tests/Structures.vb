@@ -42,7 +42,7 @@ Public MustInherit Class StructureTest
 
     ''' <summary>
     ''' Starts as the program does: the string table, the options, the version (99 when none is
-    ''' installed, as here) and the program licence, here the 30-day demo that the licence assistant offers,
+    ''' installed, as here), an empty command line and the program licence, here the 30-day demo that the licence assistant offers,
     ''' stored and loaded by the licensing code.
     ''' </summary>
     Protected Sub New()
@@ -51,6 +51,7 @@ Public MustInherit Class StructureTest
         languages.Initialize()
         GlobalDeclarations.Options = New AppOptions(Nothing)
         GlobalDeclarations.VersionMajor = 99
+        GlobalDeclarations.OriginalParams = New NormParams
         Dim helper As New LicensingHelper
         Dim chosen As New LicenseData With {.LicenseID = ""}
         helper.CreateEvaluationLicense(chosen)
@@ -80,10 +81,15 @@ Public MustInherit Class StructureTest
 
     ''' <summary>Opens a structure file; Nothing when the open is refused.</summary>
     Protected Function Open(ByVal file As String, Optional ByVal readOnlyMode As Boolean = False, Optional ByVal exclusive As Boolean = False) As DbMain
+        Return Open(Function(db) db.JetConnection.OpenStructureFile(file, False, readOnlyMode, exclusive))
+    End Function
+
+    ''' <summary>Opens a structure with the user's access rights; Nothing when the open is refused.</summary>
+    Protected Function Open(ByVal openStructure As Func(Of DbMain, Boolean)) As DbMain
         Dim db As New DbMain(Nothing, True)
         db.UserAccess = New UserAccessClass
         db.UserAccess.SetLicenseFeatures(Features, False)
-        If Not db.JetConnection.OpenStructureFile(file, False, readOnlyMode, exclusive) Then Return Nothing
+        If Not openStructure(db) Then Return Nothing
         Opened.Add(db)
         Return db
     End Function

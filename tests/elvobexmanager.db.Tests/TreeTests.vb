@@ -6,24 +6,23 @@ Public Class TreeTests
         Dim db As DbMain = Open(NewStructure())
         Dim root As Integer = db.TreeModel.RootID
         AddNode(db, root, "Letters")
-        AddNode(db, root, "Cases")
-        Assert.Equal("Letters,Cases", ChildTitles(db, root))
+        Assert.Equal("New node,Letters", ChildTitles(db, root))
 
         Dim trans As Transaction = db.PrepareTransaction("Undo")
         Assert.True(db.TreeModel.DoUndo(trans))
         trans.Commit()
-        Assert.Equal("Letters", ChildTitles(db, root))
+        Assert.Equal("New node", ChildTitles(db, root))
 
         trans = db.PrepareTransaction("Redo")
         Assert.True(db.TreeModel.DoRedo(trans))
         trans.Commit()
-        Assert.Equal("Letters,Cases", ChildTitles(db, root))
+        Assert.Equal("New node,Letters", ChildTitles(db, root))
     End Sub
 
     <Fact>
     Public Sub MoveAndReorderKeepPositions()
         Dim db As DbMain = Open(NewStructure())
-        Dim root As Integer = db.TreeModel.RootID
+        Dim root As Integer = AddNode(db, db.TreeModel.RootID, "Cases")
         Dim b As Integer = AddNode(db, root, "B")
         Dim c As Integer = AddNode(db, root, "C")
         AddNode(db, root, "A")
@@ -50,14 +49,13 @@ Public Class TreeTests
         Dim root As Integer = db.TreeModel.RootID
         Dim branch As Integer = AddNode(db, root, "Cases")
         AddNode(db, AddNode(db, branch, "2024"), "Smith")
-        AddNode(db, root, "Letters")
         Assert.Equal(5, db.GetNodeCount())
 
         Dim trans As Transaction = db.PrepareTransaction("Delete")
         trans.Begin()
         Assert.True(db.TreeModel.DeleteBranches(trans, New NodeIdList From {branch}, True, False))
         trans.Commit()
-        Assert.Equal("Letters", ChildTitles(db, root))
+        Assert.Equal("New node", ChildTitles(db, root))
         Assert.Equal(2, db.GetNodeCount())
         Assert.Equal(2, db.GetItemCount())
     End Sub
