@@ -182,6 +182,7 @@ errhandler:
                 .MoveFirst()
                 Do While Not .EOF
                     nodeID = CInt(.Fields(0).Value)
+                    list.Add(nodeID)
                     .MoveNext()
                 Loop
 
