@@ -3,23 +3,27 @@
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' Closes any window still open (a message box, say) a second after it is created, and tells
-''' whether it had to: a dialog the code shows then fails the test instead of blocking it.
+''' Closes any window still open (a message box, say) a second after it is created, or answers it
+''' with the given button, and tells whether it had to: a dialog the code shows then fails the test
+''' instead of blocking it.
 ''' </summary>
 Friend Class DialogCloser
     Implements IDisposable
 
     Private WithEvents Timer As New Timer With {.Interval = 1000}
+    Private ReadOnly Answer As String
     Public HadToClose As Boolean
 
-    Public Sub New()
+    Public Sub New(Optional ByVal answer As String = Nothing)
+        Me.Answer = answer
         Timer.Start()
     End Sub
 
     Private Sub CloseAll() Handles Timer.Tick
         For Each f As Form In New ArrayList(Application.OpenForms)
             HadToClose = True
-            f.Close()
+            Dim button As Button = f.Controls.OfType(Of Button)().FirstOrDefault(Function(b) b.Text.Replace("&", "") = Answer)
+            If button Is Nothing Then f.Close() Else button.PerformClick()
         Next
     End Sub
 
@@ -71,7 +75,7 @@ Public MustInherit Class StructureTest
 
     ''' <summary>A new structure: a copy of the template, opened once to give it an ID of its own.</summary>
     Protected Function NewStructure(Optional ByVal name As String = "Structure") As String
-        Dim file As String = Path.Combine(Folder, name & GlobalDeclarations.GlobalDefaultSuffix)
+        Dim file As String = Path.Combine(Folder, name & ".nf4")
         IO.File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Template.nf4"), file)
         Dim db As DbMain = Open(file)
         db.CreateID(True)
@@ -135,5 +139,13 @@ Public MustInherit Class StructureTest
         Next
         Return String.Join(",", positions)
     End Function
+
+    ''' <summary>Changes a structure file with another tool, outside the program.</summary>
+    Protected Shared Sub ExecuteOutside(ByVal file As String, ByVal sql As String)
+        Dim outside As New ADODB.Connection With {.ConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & file}
+        outside.Open()
+        outside.Execute(sql)
+        outside.Close()
+    End Sub
 
 End Class
