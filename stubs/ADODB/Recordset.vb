@@ -196,6 +196,7 @@ Namespace ADODB
         Private mNew As Row
         Private mBuffer As Dictionary(Of Integer, Object)
         Private ReadOnly mHeld As New List(Of String)
+        Private mScroll As String
         Private ReadOnly mProperties As New Properties()
         Friend Store As RowStore
 
@@ -287,11 +288,14 @@ Namespace ADODB
             mView = view
             mEdit = EditModeEnum.adEditNone
             mPos = NextLive(-1)
+            Hold()
         End Sub
 
         Public Sub Close()
             If Store Is Nothing Then Throw Fail(3704, 3704, "Operation is not allowed when the object is closed.")
             DropEdit()
+            mPos = -1
+            Hold()
             Store = Nothing
             mView = Nothing
             mFilter = FilterGroupEnum.adFilterNone
@@ -499,24 +503,28 @@ Namespace ADODB
             Leave()
             If RecordCount = 0 Then Throw NoRecord()
             mPos = NextLive(-1)
+            Hold()
         End Sub
 
         Public Sub MoveLast()
             Leave()
             If RecordCount = 0 Then Throw NoRecord()
             mPos = PreviousLive(Rows.Count)
+            Hold()
         End Sub
 
         Public Sub MoveNext()
             Leave()
             If EOF Then Throw NoRecord()
             mPos = NextLive(mPos)
+            Hold()
         End Sub
 
         Public Sub MovePrevious()
             Leave()
             If BOF Then Throw NoRecord()
             mPos = PreviousLive(mPos)
+            Hold()
         End Sub
 
         ''' <summary>Moves over NumRecords live rows from the current row, or from the first or last.</summary>
@@ -528,6 +536,7 @@ Namespace ADODB
                 If NumRecords > 0 AndAlso mPos < Rows.Count Then mPos = NextLive(mPos)
                 If NumRecords < 0 AndAlso mPos >= 0 Then mPos = PreviousLive(mPos)
             Next
+            Hold()
         End Sub
 
         ''' <summary>The position of the current row among all rows read, from 1.</summary>
@@ -540,6 +549,7 @@ Namespace ADODB
                 Dim i As Integer = Rows.IndexOf(Store.Rows(CInt(value) - 1))
                 If i < 0 Then Throw Fail(3159, 3159, "Not a valid bookmark.")
                 mPos = i
+                Hold()
             End Set
         End Property
 
@@ -594,6 +604,7 @@ Namespace ADODB
             While mPos < Rows.Count AndAlso (Rows(mPos).Deleted OrElse Not test(Rows(mPos)))
                 mPos += 1
             End While
+            Hold()
         End Sub
 
         Private Shared Function IsNoFilter(ByVal value As Object) As Boolean
@@ -610,6 +621,7 @@ Namespace ADODB
                 mFilter = value
                 mView = If(IsNoFilter(value), Nothing, Store.Rows.FindAll(Criterion(CStr(value))))
                 mPos = NextLive(-1)
+                Hold()
             End Set
         End Property
 
@@ -636,6 +648,7 @@ Namespace ADODB
             End If
             Reread(row)
             mPos = Rows.IndexOf(row)
+            Hold()
         End Sub
 
         ''' <summary>The column of the index named in Index: a named index, the primary key, or a column.</summary>
@@ -707,9 +720,29 @@ Namespace ADODB
 
         Private Sub DropLocks()
             For Each key As String In mHeld
-                If mConn.Locks IsNot Nothing Then mConn.Locks.Release(key, mConn)
+                If mConn.Locks IsNot Nothing AndAlso key <> mScroll Then mConn.Locks.Release(key, mConn)
             Next
             mHeld.Clear()
+        End Sub
+
+        ''' <summary>
+        ''' On the server flavour a pessimistic recordset holds the lock of the row it is on, as SQL
+        ''' Server's scroll locks do, until it moves off the row or closes (the session list keeps a
+        ''' user's row so); a row that another session holds can't be fetched this way.
+        ''' </summary>
+        Private Sub Hold()
+            If mConn Is Nothing OrElse Not mConn.IsServer OrElse LockType <> LockTypeEnum.adLockPessimistic Then Return
+            Dim key As String = Nothing
+            If mPos >= 0 AndAlso mPos < Rows.Count AndAlso Not Rows(mPos).Deleted AndAlso Store.Tables.Count > 0 Then
+                Dim id As Long? = RowId(Rows(mPos), 0)
+                If id.HasValue Then key = FileLocks.Key(Store.Tables(0).Name, id.Value)
+            End If
+            If key = mScroll Then Return
+            If mScroll IsNot Nothing AndAlso Not mHeld.Contains(mScroll) AndAlso mConn.Locks IsNot Nothing Then mConn.Locks.Release(mScroll, mConn)
+            mScroll = Nothing
+            If key Is Nothing Then Return
+            If Not mConn.Locks.TryLock(key, mConn) Then Throw mConn.LockedError()
+            mScroll = key
         End Sub
 
         Private Sub DropEdit()
