@@ -18,6 +18,9 @@ Public Class ServerTests
             Dim db As DbMain = Open(Function(d) d.SqlServerConnection.OpenStructureServer("local", "Elvobex", "SQLOLEDB", CStr(id), False))
             Assert.NotNull(db)
             Assert.Equal("Cases", db.GetTitle())
+            ' A second user sees the first.
+            Dim second As DbMain = Open(Function(d) d.SqlServerConnection.OpenStructureServer("local", "Elvobex", "SQLOLEDB", CStr(id), False))
+            Assert.Equal(2, second.UserList.GetList().Count)
             Dim root As Integer = db.TreeModel.RootID
             AddNode(db, root, "Smith")
             Assert.Equal("New node,Smith", ChildTitles(db, root))
