@@ -313,7 +313,7 @@ Public Class StructureRecord
             Dim action As New UndoRedo.UndoAction(trans.UndoActionInfoFlag, Rec, oldValues, currentAsOld, MyHasItems, MyHasNodes)
             ' The action is always kept in myLastUndoAction, but joins the transaction's list only
             ' when the record has the createUndoEntries feature.
-            If Me(DataFeaturesEnum.createUndoEntries) Then            '--- show not appear in undo log file, if marked as not recordable
+            If Me.DataFeature(DataFeaturesEnum.createUndoEntries) Then            '--- show not appear in undo log file, if marked as not recordable
                 trans.ActionList.Add(action)
             End If
             myLastUndoAction = action
