@@ -780,7 +780,7 @@ errhandler:
             crsTarget.AddNewBlank()
             strec.TryLock(ReadWriteEnum.Readonly, True)
             crsTarget.StructureRec.TryLock(ReadWriteEnum.ReadWrite)
-            strec.CopyTo(crsTarget.StructureRec)
+            strec.CopyTo(crsTarget.StructureRec, True)
             strec.ReadOnlyUnlock()
             crsTarget.StructureRec.Update()
             If Not progUI Is Nothing Then
