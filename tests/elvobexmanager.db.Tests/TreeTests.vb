@@ -2,17 +2,26 @@ Public Class TreeTests
     Inherits StructureTest
 
     <Fact>
-    Public Sub NewNodeIsUndoneAndRedone()
+    Public Sub RenameAndNewNodeAreUndoneAndRedone()
         Dim db As DbMain = Open(NewStructure())
         Dim root As Integer = db.TreeModel.RootID
-        AddNode(db, root, "Letters")
-        Assert.Equal("New node,Letters", ChildTitles(db, root))
-
-        Dim trans As Transaction = db.PrepareTransaction("Undo")
-        Assert.True(db.TreeModel.DoUndo(trans))
+        Dim node As Integer = AddNode(db, root, "Letters")
+        Dim trans As Transaction = db.PrepareTransaction("Rename")
+        trans.Begin()
+        Dim rec As StructureRecord = db.TreeModel.FetchNodeWithItem(node, DataFeaturesEnum.createUndoEntries, CursorType.keyset)
+        rec.TryLock(ReadWriteEnum.WriteImmediate)
+        rec.Title = "Briefe"
+        rec.Update()
+        rec.Cursor.Close()
         trans.Commit()
-        Assert.Equal("New node", ChildTitles(db, root))
+        Assert.Equal("New node,Briefe", ChildTitles(db, root))
 
+        For Each expected As String In {"New node,Letters", "New node"}
+            trans = db.PrepareTransaction("Undo")
+            Assert.True(db.TreeModel.DoUndo(trans))
+            trans.Commit()
+            Assert.Equal(expected, ChildTitles(db, root))
+        Next
         trans = db.PrepareTransaction("Redo")
         Assert.True(db.TreeModel.DoRedo(trans))
         trans.Commit()
