@@ -62,6 +62,8 @@ Public MustInherit Class StructureTest
         helper.StoreLicense(chosen, False, Nothing)
         Dim stored As New LicenseData With {.LicenseID = ""}
         Assert.True(helper.LoadLicense(stored))
+        ' Read into memory, the stored licence is removed again, so the tests leave none behind.
+        Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree("Software\Elvobex\Manager\4.0\License", False)
         Features = New LicenseFeatures(False)
         Features.SetLicense(stored)
     End Sub
