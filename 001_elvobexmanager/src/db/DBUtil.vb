@@ -182,6 +182,7 @@ errhandler:
                 .MoveFirst()
                 Do While Not .EOF
                     nodeID = CInt(.Fields(0).Value)
+                    list.Add(nodeID)
                     .MoveNext()
                 Loop
 
@@ -779,7 +780,7 @@ errhandler:
             crsTarget.AddNewBlank()
             strec.TryLock(ReadWriteEnum.Readonly, True)
             crsTarget.StructureRec.TryLock(ReadWriteEnum.ReadWrite)
-            strec.CopyTo(crsTarget.StructureRec)
+            strec.CopyTo(crsTarget.StructureRec, True)
             strec.ReadOnlyUnlock()
             crsTarget.StructureRec.Update()
             If Not progUI Is Nothing Then
