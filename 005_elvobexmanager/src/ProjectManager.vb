@@ -45,7 +45,9 @@ Friend MustInherit Class ProjectManager
     ''' shown). The subclasses call it first and then open their connection.
     ''' </summary>
     Public Overridable Function Open(ByVal poi As ProjectOpenInfo) As Boolean
-        Throw New NotImplementedException()
+        ' The data layer reports its opening steps to this project's progress display.
+        pr.Db.SetProgressUI(pr.ProgressUI)
+        Return True
     End Function
 
     ''' <summary>
@@ -71,7 +73,41 @@ Friend MustInherit Class ProjectManager
     ''' the structure again.
     ''' </summary>
     Public Function CheckMyLocation(ByVal poi As ProjectOpenInfo, ByRef movedOldLocation As Boolean) As Boolean
-        Throw New NotImplementedException()
+        movedOldLocation = False
+        Dim lastEntry As MRUManager.MruEntry = MRUManager.MruEntry.FromString(pr.Db.ProjectOpts.LastKnownLocation)
+        If lastEntry Is Nothing OrElse IsSameLocation(lastEntry.Soi, poi) Then Return True
+
+        ' The structure was moved when its last location holds no file any more: the new location
+        ' simply replaces the stored one. While the file is still there, this one is a copy.
+        Dim lastFile As ProjectFileManager.FileOpenInfo = TryCast(lastEntry.Soi, ProjectFileManager.FileOpenInfo)
+        If lastFile Is Nothing OrElse Not File.Exists(lastFile.FilePath) Then Return True
+
+        ' A copy keeps the original's structure ID, so hyperlinks could reach either file. The user
+        ' may give it an ID of its own; a temporary copy (dialog cancelled, or the warning switched
+        ' off in the options) keeps the ID, and the original's location stays stored.
+        Dim newId As String = Nothing
+        If Not Options.RecallChangeStructureIdWarning Then
+            newId = forms.DlgStructureIdFileCopyWarning.DoDialog(pr.Gui, lastFile.FilePath, poi.ToString(), pr.Db.GetProjectID(), Guid.NewGuid.ToString("B").ToUpper)
+        End If
+        If String.IsNullOrEmpty(newId) Then
+            movedOldLocation = True
+        Else
+            pr.Db.ChangeID(newId)
+        End If
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' Whether both open infos name the same file, or the same structure on the same server.
+    ''' </summary>
+    Private Shared Function IsSameLocation(ByVal a As ProjectOpenInfo, ByVal b As ProjectOpenInfo) As Boolean
+        If TypeOf a Is ProjectFileManager.FileOpenInfo AndAlso TypeOf b Is ProjectFileManager.FileOpenInfo Then
+            Return ProjectFileManager.IsSamePath(CType(a, ProjectFileManager.FileOpenInfo).FilePath, CType(b, ProjectFileManager.FileOpenInfo).FilePath)
+        End If
+        Dim sa As ServerManager.ServerOpenInfo = TryCast(a, ServerManager.ServerOpenInfo)
+        Dim sb As ServerManager.ServerOpenInfo = TryCast(b, ServerManager.ServerOpenInfo)
+        If sa Is Nothing OrElse sb Is Nothing Then Return False
+        Return sa.Servername = sb.Servername AndAlso sa.DatabaseName = sb.DatabaseName AndAlso sa.StructId = sb.StructId
     End Function
 
     ''' <summary>
@@ -140,7 +176,31 @@ Friend MustInherit Class ProjectManager
     ''' isServerImport: it was made by importing into the server.
     ''' </summary>
     Protected Sub FinishNew(ByVal poi As ProjectOpenInfo, ByVal isServerImport As Boolean, ByVal keepOpen As Boolean)
-        Throw New NotImplementedException()
+        ' keepOpen opens it in this project and leaves it open there.
+        Dim p As Project = pr
+        If Not keepOpen Then p = AppMain.Hub.CreateInvisibleProject(pr.Gui)
+        If p Is Nothing Then Throw New elvobex.lib.ex.NfException(Languages.GetString("SqlImportStructDlgNewFailure"))
+        Try
+            Dim newPoi As ProjectOpenInfo = poi.Clone()
+            newPoi.IsNew = True
+            newPoi.ReadOnlyFlag = False
+            newPoi.NewWindow = False
+            newPoi.StructureUniqueName = Nothing
+            If Not p.OpenStructure(newPoi) Then Throw New elvobex.lib.ex.NfException(Languages.GetString("SqlImportStructDlgNewFailure"))
+
+            ' Every copy of the template, or of an imported structure, still has the ID of its
+            ' source. isNew leaves the settings kept in the registry under that ID as they are.
+            Dim db As DbMain = p.Db
+            db.CreateID(True)
+            OnFinishNew(db, isServerImport)
+
+            ' Its first location, so that its first open does not take it for a copy.
+            db.ProjectOpts.LastKnownLocation = New MRUManager.MruEntry(poi, db.GetTitle()).ToString()
+            db.ProjectOpts.WriteOptions()
+            db.Properties.SignDB()
+        Finally
+            If Not keepOpen Then p.Dispose()
+        End Try
     End Sub
 
     ''' <summary>
@@ -161,7 +221,24 @@ Friend MustInherit Class ProjectManager
     ''' knows (open windows, recently used list); Nothing when none is known.
     ''' </summary>
     Public Shared Function PoiFromStructId(ByVal structId As String) As ProjectOpenInfo
-        Throw New NotImplementedException()
+        If String.IsNullOrEmpty(structId) Then Return Nothing
+
+        Dim i As Integer
+        Dim m As MainManager = AppMain.Hub(0)
+        While m IsNot Nothing
+            If m.IsProjectLoaded() AndAlso m.CurrentPoi IsNot Nothing AndAlso String.Compare(m.db.GetProjectID(), structId, True) = 0 Then
+                Return m.CurrentPoi.Clone()
+            End If
+            i += 1
+            m = AppMain.Hub(i)
+        End While
+
+        ' Where it was opened last, as kept in the registry under its structure ID.
+        Dim opts As New ProjectOptions(structId, False)
+        opts.ReadOptions()
+        Dim entry As MRUManager.MruEntry = MRUManager.MruEntry.FromString(opts.LastKnownLocation)
+        If entry Is Nothing Then Return Nothing
+        Return entry.Soi
     End Function
 
     ''' <summary>
@@ -169,7 +246,26 @@ Friend MustInherit Class ProjectManager
     ''' for the user) and opens it; Nothing when it was not found or the user cancelled.
     ''' </summary>
     Public Shared Function LookForAndOpenStructureById(ByVal structId As String, ByVal locationHint As String) As MainManager
-        Throw New NotImplementedException()
+        Dim owner As MainManager = AppMain.Hub.ActiveMainManager
+        If owner Is Nothing Then Return Nothing
+
+        Dim ofd As New OpenFileDialog
+        ofd.Title = Languages.GetString(291)
+        ofd.Filter = ProjectFileManager.StructureFileFilter()
+        If Not String.IsNullOrEmpty(locationHint) AndAlso Directory.Exists(locationHint) Then ofd.InitialDirectory = locationHint
+        If String.IsNullOrEmpty(locationHint) Then locationHint = Languages.GetString(897)
+
+        ' Asks until the chosen file holds the structure (CheckTarget) or the user gives up.
+        Do
+            If AppServices.MsgBox2(owner.Form, Languages.GetString("AlertStructureNotFound", structId, locationHint), MsgBoxStyle.Exclamation Or MsgBoxStyle.OkCancel, Languages.GetString("AlertSqlProjectDoesNotExistTitle")) <> MsgBoxResult.Ok Then Return Nothing
+            If AppServices.ShowModalDialog(owner.Form, ofd) <> DialogResult.OK Then Return Nothing
+
+            Dim foi As New ProjectFileManager.FileOpenInfo
+            foi.FilePath = ofd.FileName
+            foi.StructureUniqueName = structId
+            Dim m As MainManager = AppMain.Hub.LoadOrActivate(foi)
+            If m IsNot Nothing Then Return m
+        Loop
     End Function
 #End Region
 

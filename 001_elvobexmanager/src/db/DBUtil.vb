@@ -49,7 +49,7 @@ Public Class DBUtil
     End Enum
 
 #Region "compact and shrink"
-    Friend Shared Sub Compact(ByVal appWindow As Form, ByRef tempDBName As String, Optional ByRef Properties As String = "", Optional ByRef bRaiseErrors As Boolean = True, Optional ByVal RebuildTree As Boolean = False)
+    Public Shared Sub Compact(ByVal appWindow As Form, ByRef tempDBName As String, Optional ByRef Properties As String = "", Optional ByRef bRaiseErrors As Boolean = True, Optional ByVal RebuildTree As Boolean = False)
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
 
         Dim success As Boolean
