@@ -185,7 +185,7 @@ Friend Class ListControl
     ''' <summary>
     ''' Whether a click in the tree switches the list tabs to the sibling list.
     ''' </summary>
-    Protected Overridable ReadOnly Property TreeClickWillChangeTab() As Boolean
+    Protected Friend Overridable ReadOnly Property TreeClickWillChangeTab() As Boolean
         Get
             Return False
         End Get
