@@ -31,7 +31,7 @@ Partial Friend Class DocListControl : Inherits elvobex.manager.controls.DbListCo
         End Set
     End Property
 
-    Protected Overrides ReadOnly Property TreeClickWillChangeTab() As Boolean
+    Protected Friend Overrides ReadOnly Property TreeClickWillChangeTab() As Boolean
         Get
             Return True
         End Get

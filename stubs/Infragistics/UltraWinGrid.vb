@@ -61,6 +61,8 @@ Namespace Infragistics.Win.UltraWinGrid
         [Select]
         SortSingle
         SortMulti
+        ExternalSortSingle
+        ExternalSortMulti
     End Enum
 
     Public Enum RowSizing
@@ -952,7 +954,8 @@ Namespace Infragistics.Win.UltraWinGrid
                     Next
                 End If
             End If
-            If Band.SortedColumns.Count > 0 Then
+            ' With an external sort the rows keep the order of their source; the indicators only show it.
+            If Band.SortedColumns.Count > 0 AndAlso Grid.DisplayLayout.Override.HeaderClickAction < HeaderClickAction.ExternalSortSingle Then
                 Dim keyed = list.Select(Function(r, i) New KeyValuePair(Of Integer, UltraGridRow)(i, r)).ToList()
                 keyed.Sort(Function(a, b)
                                Dim result As Integer = Band.CompareRows(a.Value, b.Value)
@@ -1549,7 +1552,7 @@ Namespace Infragistics.Win.UltraWinGrid
             If column Is Nothing OrElse DisplayLayout.Override.HeaderClickAction = HeaderClickAction.Select Then Return
             Dim band As UltraGridBand = DisplayLayout.Bands(0)
             Dim indicator As SortIndicator = If(column.SortIndicator = SortIndicator.Ascending, SortIndicator.Descending, SortIndicator.Ascending)
-            If Not (DisplayLayout.Override.HeaderClickAction = HeaderClickAction.SortMulti AndAlso (ModifierKeys And Keys.Control) = Keys.Control) Then
+            If Not ((DisplayLayout.Override.HeaderClickAction = HeaderClickAction.SortMulti OrElse DisplayLayout.Override.HeaderClickAction = HeaderClickAction.ExternalSortMulti) AndAlso (ModifierKeys And Keys.Control) = Keys.Control) Then
                 For Each other As UltraGridColumn In band.SortedColumns.Cast(Of UltraGridColumn)().ToList()
                     If other IsNot column AndAlso Not other.IsGroupByColumn Then other.SortIndicator = SortIndicator.None
                 Next

@@ -75,7 +75,7 @@ Namespace controls
             InternalRefreshList()
         End Sub
 
-        Protected Overrides ReadOnly Property TreeClickWillChangeTab() As Boolean
+        Protected Friend Overrides ReadOnly Property TreeClickWillChangeTab() As Boolean
             Get
                 Return False
             End Get

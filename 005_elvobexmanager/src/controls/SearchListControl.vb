@@ -180,7 +180,7 @@ Partial Friend Class SearchListControl
     ''' <summary>
     ''' Returns True, unlike the sibling list, which returns False.
     ''' </summary>
-    Protected Overrides ReadOnly Property TreeClickWillChangeTab() As Boolean
+    Protected Friend Overrides ReadOnly Property TreeClickWillChangeTab() As Boolean
         Get
             Return True
         End Get

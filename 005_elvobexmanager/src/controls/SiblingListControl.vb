@@ -444,7 +444,7 @@ Partial Friend Class SiblingListControl
     ''' <summary>
     ''' Returns False, unlike the search list.
     ''' </summary>
-    Protected Overrides ReadOnly Property TreeClickWillChangeTab() As Boolean
+    Protected Friend Overrides ReadOnly Property TreeClickWillChangeTab() As Boolean
         Get
             Return False
         End Get
