@@ -206,7 +206,7 @@ Partial Friend Class MainManager
 
 		' Add Toolbar Tools and Menu for CommandBehaviors
 		If Me.HasGui Then
-			Me.Menus.EnableTools(EnableReasonEnum.StructurePresent Or EnableReasonEnum.DocInfoPresent Or EnableReasonEnum.ClipEmpty Or EnableReasonEnum.Undo, False)
+			Me.Menus.EnableTools({EnableReasonEnum.StructurePresent, EnableReasonEnum.DocInfoPresent, EnableReasonEnum.ClipEmpty, EnableReasonEnum.Undo}, False)
 		End If
 
 		If AppMain.Hub.ThreadMessageLoopStarted Then StartAfterMessageLoop()
@@ -354,7 +354,7 @@ Partial Friend Class MainManager
 			ProgressUI.SetProgress(20)
 
 			If HasGui Then
-				Menus.EnableTools(EnableReasonEnum.DocInfoPresent Or EnableReasonEnum.ClipEmpty Or EnableReasonEnum.StructurePresent, True)
+				Menus.EnableTools({EnableReasonEnum.DocInfoPresent, EnableReasonEnum.ClipEmpty, EnableReasonEnum.StructurePresent}, True)
 				Menus.EnableTools(EnableReasonEnum.Undo, False)
 				Menus.EnableTools(EnableReasonEnum.JetConnection, Not db.ActiveJetConnection Is Nothing)
 				Menus.EnableTools(EnableReasonEnum.SqlServerConnection, Not db.ActiveSqlServerConnection Is Nothing)
@@ -713,7 +713,7 @@ Partial Friend Class MainManager
 	End Sub
 
 	Protected Sub DisableDbCommands()
-		Menus.EnableTools(EnableReasonEnum.DocInfoPresent Or EnableReasonEnum.ClipEmpty Or EnableReasonEnum.StructurePresent, False)
+		Menus.EnableTools({EnableReasonEnum.DocInfoPresent, EnableReasonEnum.ClipEmpty, EnableReasonEnum.StructurePresent}, False)
 		Menus.EnableTools(EnableReasonEnum.Undo, True)
 		Menus.EnableTools(EnableReasonEnum.JetConnection, False)
 		Menus.EnableTools(EnableReasonEnum.SqlServerConnection, False)

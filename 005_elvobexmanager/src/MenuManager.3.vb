@@ -28,10 +28,28 @@ Partial Friend Class MenuManager
     ''' Set once InitTools has set up every tool.
     ''' </summary>
     Protected myIsInitialized As Boolean
+    ''' <summary>
+    ''' Whether each enable reason holds, by its index (EnableReasonEnum, 0 to Tier3 - 1). A reason
+    ''' holds until it is disabled; Never never holds.
+    ''' </summary>
+    Protected myReasons(EnableReasonEnum.Tier3 - 1) As Boolean
+    ''' <summary>
+    ''' The enable reasons of each tool that InitTool set up, by tool key.
+    ''' </summary>
+    Protected myToolReasons As New Dictionary(Of String, EnableReasonEnum())
+    ''' <summary>
+    ''' The clipboard data and the place (list or tree) the paste commands were last set for.
+    ''' </summary>
+    Protected myPasteData As IDataObject
+    Protected myPasteInList As Boolean
 
     Public Sub New()
         [Lock] = New CountingSwitch
         CommandQ = New Queue(Of CommandParam)
+        For i As Integer = 0 To myReasons.Length - 1
+            myReasons(i) = True
+        Next
+        myReasons(EnableReasonEnum.Never) = False
     End Sub
 
 #Region " Events "
@@ -45,9 +63,46 @@ Partial Friend Class MenuManager
                 mm = ev.MainManager
                 Form = mm.Form
                 Toolbars = Form.ToolBars
-            Case Else
-                Throw New NotImplementedException()
+                FindWhatTool = CType(Toolbars.Tools("ID_FindWhat"), ComboBoxTool)
+                EnableLicenseTools()
+                EnableTools(EnableReasonEnum.PdfViewerInstalled, Not Util.IsBlank(apps.AppAcrobat.GetPdfViewerPath()))
+                EnableBackupTools()
+                InitDb(False)
+            Case NfEvent.EventTypeEnum.StartDB
+                ' The structure's own licence may grant or take away what the program licence does.
+                EnableLicenseTools()
+                InitDb(True)
+                UpdatePasteMenu(True, False)
+            Case NfEvent.EventTypeEnum.FinishDB
+                InitDb(False)
+            Case NfEvent.EventTypeEnum.ConfigChange
+                EnableBackupTools()
+            Case NfEvent.EventTypeEnum.FinishApp
+                CommandQ.Clear()
         End Select
+    End Sub
+
+    ''' <summary>
+    ''' Sets the reasons that the licence decides: editing the structure, adding references,
+    ''' several users, the server, new structures.
+    ''' </summary>
+    Protected Sub EnableLicenseTools()
+        With mm.UserAccess
+            EnableTools(EnableReasonEnum.EditStructLicense, .EditStructureLicense)
+            EnableTools(EnableReasonEnum.AddRefLicense, .AddReferenceLicense)
+            EnableTools(EnableReasonEnum.MultiUserLicense, .MultiUser)
+            EnableTools(EnableReasonEnum.SqlServer, .SqlServer)
+            EnableTools(EnableReasonEnum.AllowNew, .AllowCreateNew)
+        End With
+    End Sub
+
+    ''' <summary>
+    ''' Sets the reasons of the backup commands: the backup folder exists, and holds a backup.
+    ''' </summary>
+    Protected Sub EnableBackupTools()
+        Dim folderExists As Boolean = Not Util.IsBlank(Options.BackupFolder) AndAlso IO.Directory.Exists(Options.BackupFolder)
+        EnableTools(EnableReasonEnum.reBackupFolderExists, folderExists)
+        EnableTools(EnableReasonEnum.reBackupExists, folderExists AndAlso IO.Directory.GetFiles(Options.BackupFolder).Length > 0)
     End Sub
 
     Private Sub Toolbars_ToolClick(ByVal sender As Object, ByVal e As ToolClickEventArgs) Handles Toolbars.ToolClick
@@ -137,30 +192,95 @@ Partial Friend Class MenuManager
                            Optional ByVal reason3 As EnableReasonEnum? = Nothing, Optional ByVal reason4 As EnableReasonEnum? = Nothing, _
                            Optional ByVal reason5 As EnableReasonEnum? = Nothing, Optional ByVal reason6 As EnableReasonEnum? = Nothing, _
                            Optional ByVal reason7 As EnableReasonEnum? = Nothing)
-        Throw New NotImplementedException()
+        Dim tool As ToolBase = Toolbars.Tools(key)
+        tool.SharedProps.Caption = caption
+        tool.SharedProps.AppearancesSmall.Appearance.Image = icon
+
+        Dim reasons As New List(Of EnableReasonEnum)
+        For Each reason As EnableReasonEnum? In New EnableReasonEnum?() {reason1, reason2, reason3, reason4, reason5, reason6, reason7}
+            If reason.HasValue AndAlso Not reasons.Contains(reason.Value) Then reasons.Add(reason.Value)
+        Next
+        myToolReasons(key) = reasons.ToArray()
+        UpdateToolEnabled(key)
     End Sub
 
     ''' <summary>
-    ''' Sets whether reasons (Or-ed EnableReasonEnum values) hold, and enables or disables every
-    ''' tool whose reasons then all hold or not.
+    ''' Sets whether a reason holds, and enables or disables every tool whose reasons then all
+    ''' hold or not. The reasons are indexes, not flags: several at once go as an array.
     ''' </summary>
-    Public Sub EnableTools(ByVal reasons As EnableReasonEnum, ByVal enable As Boolean)
-        Throw New NotImplementedException()
+    Public Sub EnableTools(ByVal reason As EnableReasonEnum, ByVal enable As Boolean)
+        EnableTools(New EnableReasonEnum() {reason}, enable)
     End Sub
 
     ''' <summary>
-    ''' Shows the commands of an open structure in the menus (expand) or only those that need
-    ''' none.
+    ''' Sets whether each of the reasons holds, then enables or disables the tools that depend on
+    ''' them.
+    ''' </summary>
+    Public Sub EnableTools(ByVal reasons() As EnableReasonEnum, ByVal enable As Boolean)
+        Dim changed As New List(Of EnableReasonEnum)
+        For Each reason As EnableReasonEnum In reasons
+            If myReasons(reason) <> enable Then
+                myReasons(reason) = enable
+                changed.Add(reason)
+            End If
+        Next
+        If changed.Count = 0 Then Return
+        For Each entry As KeyValuePair(Of String, EnableReasonEnum()) In myToolReasons
+            For Each reason As EnableReasonEnum In entry.Value
+                If changed.Contains(reason) Then
+                    UpdateToolEnabled(entry.Key)
+                    Exit For
+                End If
+            Next
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Enables the tool of the key when all its reasons hold.
+    ''' </summary>
+    Protected Sub UpdateToolEnabled(ByVal key As String)
+        Dim enable As Boolean = True
+        For Each reason As EnableReasonEnum In myToolReasons(key)
+            If Not myReasons(reason) Then enable = False
+        Next
+        Dim props As SharedProps = Toolbars.Tools(key).SharedProps
+        If props.Enabled <> enable Then props.Enabled = enable
+    End Sub
+
+    ''' <summary>
+    ''' Shows the commands of an open structure (the MainBar) when expand, else only those that
+    ''' need none (the MiniBar: New, Open, Quit).
     ''' </summary>
     Public Sub ExpandMenu(ByVal expand As Boolean)
-        Throw New NotImplementedException()
+        BeginToolbarsUpdate()
+        Try
+            Toolbars.Toolbars("MiniBar").Visible = Not expand
+            Toolbars.Toolbars(MainForm.MainBarKey).Visible = expand
+            EnableBackupTools()
+        Finally
+            Toolbars.EndUpdate()
+        End Try
     End Sub
 
     ''' <summary>
-    ''' Sets the tools that depend on the open structure (database mode, authoring).
+    ''' Sets the tools that depend on the open structure: writing to it, and the authoring
+    ''' commands, which show while ID_AuthoringShow is checked and authoring is allowed.
     ''' </summary>
     Protected Sub InitDb(ByVal connectionOpen As Boolean)
-        Throw New NotImplementedException()
+        UpdatingGlobalTools = True
+        Try
+            EnableTools(EnableReasonEnum.DbWritable, connectionOpen AndAlso Not mm.UserAccess.ReadOnly)
+
+            Dim authoring As Boolean = connectionOpen AndAlso mm.UserAccess.AllowAuthoring
+            EnableTools(EnableReasonEnum.ModeAuthoring, authoring)
+            Dim showAuthoring As StateButtonTool = CType(Toolbars.Tools("ID_AuthoringShow"), StateButtonTool)
+            If Not authoring Then showAuthoring.Checked = False
+            For Each key As String In New String() {"ID_AuthoringConvert", "ID_AuthoringExchangeItems", "ID_AuthoringUpdateCreate", "ID_AuthoringUpdateExecute"}
+                ToolSetVisible(key, showAuthoring.Checked)
+            Next
+        Finally
+            UpdatingGlobalTools = False
+        End Try
     End Sub
 
     ''' <summary>
@@ -205,14 +325,40 @@ Partial Friend Class MenuManager
     ''' commands, forceRefresh: reads the clipboard again).
     ''' </summary>
     Public Sub UpdatePasteMenu(ByVal forceRefresh As Boolean, ByVal inList As Boolean)
-        Throw New NotImplementedException()
+        If Not mm.IsProjectLoaded Then Return
+
+        Dim data As IDataObject
+        Try
+            data = Clipboard.GetDataObject()
+        Catch ex As Exception
+            ' The clipboard is held by another program: the commands stay as they are.
+            Return
+        End Try
+        If Not forceRefresh AndAlso data Is myPasteData AndAlso inList = myPasteInList Then Return
+        myPasteData = data
+        myPasteInList = inList
+
+        Dim hasData As Boolean = data IsNot Nothing AndAlso data.GetFormats().Length > 0
+        ' Nodes come from the window whose nodes are on the clipboard, and go where the user may
+        ' edit (as for cutting: the list or the structure).
+        Dim mayEdit As Boolean = If(inList, mm.UserAccess.EditList, mm.UserAccess.EditStructure)
+        Dim hasNodes As Boolean = hasData AndAlso mayEdit AndAlso data.GetDataPresent(ClipboardClass.NodesFormat) _
+                                  AndAlso AppMain.Hub.GetClipboardOwner() IsNot Nothing
+        EnableTools(EnableReasonEnum.ClipboardHasData, hasData)
+        EnableTools(EnableReasonEnum.ClipboardHasNodes, hasNodes)
+        EnableTools(EnableReasonEnum.ClipboardHasCopyNodes, hasNodes AndAlso Not ClipboardClass.IsCutData(data))
+        EnableTools(EnableReasonEnum.ClipboardHasNfHyperlinks, hasData AndAlso data.GetDataPresent(ClipboardClass.NodesHyperlinkFormat))
+        EnableTools(EnableReasonEnum.ClipboardInternalOp, hasNodes AndAlso mm.Clipboard.IsInternalData(data))
+        EnableTools(EnableReasonEnum.ClipboardStructure, hasNodes AndAlso mm.StructureOperations.GetSourceType(data) = SourceType.Structure)
     End Sub
 
     ''' <summary>
     ''' Offers the paste commands in the list's context menu (the sibling list) or not.
     ''' </summary>
     Public Sub EnablePasteMenu(ByVal enable As Boolean)
-        Throw New NotImplementedException()
+        For Each key As String In New String() {"ID_PasteNodes", "ID_PasteNodesSub", "ID_PasteMenu"}
+            contextMenuList.Tools(key).InstanceProps.Visible = GetDefaultableBoolean(enable)
+        Next
     End Sub
 #End Region
 
