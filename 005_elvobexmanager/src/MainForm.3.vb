@@ -19,10 +19,18 @@ Partial Friend Class MainForm
 
 #Region " Form events "
     ''' <summary>
-    ''' Starts the window's MainManager (which fires StartApp) and sets up the toolbars.
+    ''' Starts the window's MainManager (which fires StartApp) once the window has its handle: the
+    ''' window's controls load after that (before the window's Load), and their Load handlers use
+    ''' what StartApp set up (the detail pane's toolbars, cloned from the main toolbars).
+    ''' </summary>
+    Private Sub MainForm_HandleCreated(ByVal sender As Object, ByVal e As EventArgs) Handles Me.HandleCreated
+        Manager.Start(True)
+    End Sub
+
+    ''' <summary>
+    ''' Sets up the toolbars (captions, icons, enable reasons) of the started window.
     ''' </summary>
     Private Sub MainForm_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
-        Manager.Start(True)
         InitToolbars()
     End Sub
 
@@ -97,7 +105,19 @@ Partial Friend Class MainForm
     ''' AttachUi.DocHistory (newest first) and selects the current document.
     ''' </summary>
     Private Sub AttachUi_UpdateRecentDocs() Handles AttachUi.UpdateRecentDocs
-        Throw New NotImplementedException()
+        ' The list may change on another thread (a list loaded in the background).
+        If InvokeRequired Then
+            BeginInvoke(New MethodInvoker(AddressOf AttachUi_UpdateRecentDocs))
+            Return
+        End If
+        Dim combo As ComboBoxTool = CType(ToolBars.Tools("ID_RecentDocs"), ComboBoxTool)
+        Dim list As New Infragistics.Win.ValueList
+        Dim history As DocInfoList = AttachUi.DocHistory
+        For i As Integer = history.Count - 1 To 0 Step -1
+            list.ValueListItems.Add(AttachUiManager.DItoVLI(CType(history(i), DocInfoManager)))
+        Next
+        combo.ValueList = list
+        AttachUi_UpdateRecentDocSelection()
     End Sub
 
     ''' <summary>
@@ -105,7 +125,18 @@ Partial Friend Class MainForm
     ''' (UpdateRecentDocToolAppearance).
     ''' </summary>
     Private Sub AttachUi_UpdateRecentDocSelection() Handles AttachUi.UpdateRecentDocSelection
-        Throw New NotImplementedException()
+        If InvokeRequired Then
+            BeginInvoke(New MethodInvoker(AddressOf AttachUi_UpdateRecentDocSelection))
+            Return
+        End If
+        Dim combo As ComboBoxTool = CType(ToolBars.Tools("ID_RecentDocs"), ComboBoxTool)
+        If combo.ValueList.ValueListItems.Count > 0 Then
+            combo.Value = AttachUi.CurrentDoc
+        Else
+            ' With no recent documents there is nothing to select.
+            combo.Text = ""
+        End If
+        UpdateRecentDocToolAppearance(combo)
     End Sub
 
     ''' <summary>
@@ -113,7 +144,10 @@ Partial Friend Class MainForm
     ''' restoring), clears Forward, and updates the Back/Forward, undo and paste tools.
     ''' </summary>
     Private Sub Manager_UiCommandCompleted(ByVal isUndo As Boolean, ByVal context As UIContextEnum) Handles Manager.UiCommandCompleted
-        Throw New NotImplementedException()
+        If Not Manager.IsProjectLoaded Then Return
+        RecordUIState(context)
+        AdaptUndoUI()
+        Manager.Menus.UpdatePasteMenu(False, context = UIContextEnum.List)
     End Sub
 #End Region
 
@@ -147,14 +181,24 @@ Partial Friend Class MainForm
     ''' Moves the focus to the next pane (tree, list, details).
     ''' </summary>
     Public Sub SwitchPane()
-        Throw New NotImplementedException()
+        Dim panes As New List(Of Control)
+        If TreeVisible Then panes.Add(Manager.ActiveStructureControl)
+        If ShowList AndAlso ActiveListControl IsNot Nothing Then panes.Add(ActiveListControl)
+        If ShowDetailView AndAlso Not DetailControl.IsCovered Then panes.Add(DetailControl)
+        If panes.Count = 0 Then Return
+
+        Dim current As Integer = panes.FindIndex(Function(pane) pane.ContainsFocus)
+        panes((current + 1) Mod panes.Count).Focus()
     End Sub
 
     ''' <summary>
     ''' Shows the next (backwards: the previous) tab of the list tabs.
     ''' </summary>
     Public Sub SwitchTab(ByVal backwards As Boolean)
-        Throw New NotImplementedException()
+        Dim tabs As TabControl = ListTabControl.ListTab
+        If tabs.TabCount = 0 Then Return
+        Dim stepSize As Integer = If(backwards, tabs.TabCount - 1, 1)
+        tabs.SelectedIndex = (Math.Max(tabs.SelectedIndex, 0) + stepSize) Mod tabs.TabCount
     End Sub
 
     ''' <summary>
@@ -192,14 +236,59 @@ Partial Friend Class MainForm
     ''' context.
     ''' </summary>
     Public Sub RecordUIState(ByVal context As UIContextEnum)
-        Throw New NotImplementedException()
+        If NavigationHistory1 Is Nothing OrElse Not Manager.FullStructureUiPresent Then Return
+        ' While the history is off (rows selected by the program) nothing is recorded.
+        If NavigationHistoryDisabled Then Return
+
+        Dim state As New UIStateInfo
+        state.Focus = context
+        Dim tree As StructureControl = Manager.ActiveStructureControl
+        state.TreeActiveNode = CStr(tree.CurNodeID(False))
+        For Each nodeID As Integer In tree.GetSelectedNodes(False, False, True)
+            state.TreeSelectedNodes.Add(CStr(nodeID))
+        Next
+        Dim list As DbListControl = TryCast(ActiveListControl, DbListControl)
+        If list IsNot Nothing Then
+            list.GetUIState(state)
+            state.ListControl = list
+        End If
+
+        ' Back goes to the states before; a new state (not one restored) drops those of Forward.
+        If Not restoringUiState AndAlso Not state.Equals(CurrentUiState) Then
+            NavigationHistory1.Push(state)
+            NavigationHistory2.Clear()
+        ElseIf NavigationHistory1.Count > 0 AndAlso state.Equals(NavigationHistory1.Peek()) Then
+            ' The same place with another selection: the history keeps the newest selection.
+            NavigationHistory1.Pop()
+            NavigationHistory1.Push(state)
+        End If
+        CurrentUiState = state
+        SetNavigationHistoryState()
     End Sub
 
     ''' <summary>
     ''' Selects again what the UI state holds (tree node, list rows).
     ''' </summary>
     Public Sub RestoreUIState(ByVal state As UIStateInfo)
-        Throw New NotImplementedException()
+        If state Is Nothing OrElse Not Manager.FullStructureUiPresent Then Return
+        restoringUiState = True
+        Try
+            Dim tree As StructureControl = Manager.ActiveStructureControl
+            If Not String.IsNullOrEmpty(state.TreeActiveNode) AndAlso state.TreeActiveNode <> "0" Then
+                tree.SelectNode(state.TreeActiveNode, False, True, Nothing)
+            End If
+            Dim list As DbListControl = TryCast(state.ListControl, DbListControl)
+            If list IsNot Nothing Then list.SetUIState(state)
+
+            If state.Focus = UIContextEnum.List AndAlso list IsNot Nothing Then
+                list.Focus()
+            ElseIf state.Focus = UIContextEnum.Structure Then
+                tree.Focus()
+            End If
+            CurrentUiState = state
+        Finally
+            restoringUiState = False
+        End Try
     End Sub
 
     ''' <summary>
@@ -207,7 +296,17 @@ Partial Friend Class MainForm
     ''' and restores it.
     ''' </summary>
     Public Sub DoNavigationHistory(ByVal forward As Boolean)
-        Throw New NotImplementedException()
+        If NavigationHistory1 Is Nothing Then Return
+        ' The top of NavigationHistory1 is the state shown now.
+        If forward Then
+            If NavigationHistory2.Count = 0 Then Return
+            NavigationHistory1.Push(NavigationHistory2.Pop())
+        Else
+            If NavigationHistory1.Count < 2 Then Return
+            NavigationHistory2.Push(NavigationHistory1.Pop())
+        End If
+        RestoreUIState(NavigationHistory1.Peek())
+        SetNavigationHistoryState()
     End Sub
 
     ''' <summary>
@@ -222,7 +321,23 @@ Partial Friend Class MainForm
     ''' Enables the tree's undo and redo tools, with the name of the action in their captions.
     ''' </summary>
     Public Sub AdaptUndoUI()
-        Throw New NotImplementedException()
+        Dim db As elvobex.manager.db.DbMain = Manager.db
+        Dim undoList As List(Of elvobex.manager.db.UndoListObject) = If(db Is Nothing, Nothing, db.UndoList)
+        Dim redoList As List(Of elvobex.manager.db.UndoListObject) = If(db Is Nothing, Nothing, db.RedoList)
+        AdaptUndoTool("ID_TreeUndo", "EditTreeUndo", EnableReasonEnum.reStructureUndoAvailable, undoList)
+        AdaptUndoTool("ID_TreeRedo", "EditTreeRedo", EnableReasonEnum.reStructureRedoAvailable, redoList)
+    End Sub
+
+    ''' <summary>
+    ''' Enables the undo or redo tool by its list, and names the action it would take back.
+    ''' </summary>
+    Protected Sub AdaptUndoTool(ByVal key As String, ByVal captionId As String, ByVal reason As EnableReasonEnum, ByVal actions As List(Of elvobex.manager.db.UndoListObject))
+        Dim available As Boolean = actions IsNot Nothing AndAlso actions.Count > 0
+        Manager.Menus.EnableTools(reason, available)
+        Dim caption As String = languages.Languages.GetString(captionId)
+        ' The newest action is the last of the list.
+        If available Then caption &= ": " & actions(actions.Count - 1).ToString()
+        Manager.Menus.ToolSetCaption(key, caption)
     End Sub
 #End Region
 
@@ -232,7 +347,14 @@ Partial Friend Class MainForm
     ''' chosen entry AttachUi's current document.
     ''' </summary>
     Public Sub UpdateRecentDocToolAppearance(ByVal combo As ComboBoxTool)
-        Throw New NotImplementedException()
+        Dim image As Object = Nothing
+        If combo.SelectedIndex >= 0 Then image = combo.ValueList.ValueListItems(combo.SelectedIndex).Appearance.Image
+        combo.SharedProps.AppearancesSmall.Appearance.Image = image
+        combo.SharedProps.ToolTipText = combo.Text
+
+        ' Typed text is no document; a chosen one becomes the current document.
+        Dim di As DocInfoManager = TryCast(combo.Value, DocInfoManager)
+        If di IsNot Nothing AndAlso di IsNot AttachUi.CurrentDoc Then AttachUi.CurrentDoc = di
     End Sub
 
     ''' <summary>

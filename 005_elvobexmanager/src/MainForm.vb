@@ -43,8 +43,8 @@ Partial Friend Class MainForm
     Protected MyListTabPaneHeight As Integer
 
     Protected myDisableNavigationHistoryCount As Integer
-    Public ActiveTabAppearance As Infragistics.Win.Appearance
-    Public FocusedTabAppearance As Infragistics.Win.Appearance
+    Public ActiveTabAppearance As New Infragistics.Win.Appearance
+    Public FocusedTabAppearance As New Infragistics.Win.Appearance
 
     Public ProgressForm As ProgressIndicatorForm
     Public ProgressUIThread As Thread
