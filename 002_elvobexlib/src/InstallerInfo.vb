@@ -64,6 +64,7 @@ Public Class InstallerInfo
 
         If Upgrades Is Nothing = True Then
             Installer = Registry.LocalMachine.OpenSubKey("Software\Classes\Installer")
+            If Installer Is Nothing Then Exit Function
             Upgrades = Installer.OpenSubKey("UpgradeCodes\" & UpgradeCode)
 
             If Upgrades Is Nothing = True Then Exit Function

@@ -389,12 +389,12 @@ Friend Class HTMLEditor
       sw.Close()
     End Using
     mWB.DocumentText = GetDocumentText()
-    ' Without a document the browser control cannot be used. After the message, End terminates the
-    ' whole application.
+    ' Without a document (a browser without an engine) the editor cannot be used; the program
+    ' goes on without it.
     If mWB Is Nothing OrElse mWB.Document Is Nothing Then
       AppServices.MsgBox2(Nothing, languages.Languages.GetString("AlertInitializeIe"), MsgBoxStyle.Critical, _
         languages.Languages.GetString("AlertInitializeIeTitle"))
-      End
+      Return
     End If
     mWB.Document.ExecCommand("EditMode", False, Nothing)
     mWB.DocumentText = GetDocumentText()

@@ -231,6 +231,8 @@ Public Class PluginDeployerMain
         If Not File.Exists(nfhubPath) Then
             AppServices.MsgBox2(Nothing, elvobex.manager.languages.Languages.GetString("AlertNfHubNotInstalled"), MsgBoxStyle.Exclamation, Nothing)
             Dim nfhubGuid As String = InstallerInfo.GetProductGuid("{D07265F8-0AC3-4E74-B51E-27502C2F52C6}")
+            ' Without an installed product there is nothing for the installer to repair.
+            If nfhubGuid Is Nothing Then Return
             Dim sInstallerArgs As String = "/fp " & nfhubGuid
             Dim proc As Process = Process.Start("msiexec.exe", sInstallerArgs)
             proc.WaitForExit()
