@@ -283,6 +283,7 @@ Public Module AppServices
         AddHandler Application.LeaveThreadModal, AddressOf myApp_LeaveThreadModal
 
         ' ----- Local Modal Dialogs emulation
+        idleThread = Threading.Thread.CurrentThread
         AddHandler Application.Idle, AddressOf Idle
 
         ' ----- Activate autocheck for garbage collector
@@ -755,7 +756,11 @@ Public Module AppServices
   Private discardEnterThreadModalEvent As Boolean
   Private discardLeaveThreadModalEvent As Boolean
 
+  Private idleThread As Threading.Thread
+
   Private Sub Idle(ByVal sender As Object, ByVal e As EventArgs)
+    ' Mono raises Idle on every thread with a message loop, not only on the one that added it.
+    If Threading.Thread.CurrentThread IsNot idleThread Then Return
 
     If FormToDisable IsNot Nothing Then
       Try

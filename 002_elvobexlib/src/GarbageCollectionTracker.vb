@@ -77,6 +77,7 @@ Public Module GarbageCollectionTracker
     End Class
 
     Private _db As New Collection
+    Private idleThread As Threading.Thread
     ''' <summary>
     ''' Calls are dropped from builds without DEBUG, so registering costs nothing there. Nothing
     ''' is ignored.
@@ -96,8 +97,8 @@ Public Module GarbageCollectionTracker
     <Conditional("DEBUG")> _
     Private Sub Idle(ByVal sender As Object, ByVal e As System.EventArgs)
         ' Idle can fire many times. No check runs while AppServices reports that an exception
-        ' is being shown.
-        If Not AppServices.ShowingException Then
+        ' is being shown, nor on another thread's idle (Mono raises Idle on every thread).
+        If Threading.Thread.CurrentThread Is idleThread AndAlso Not AppServices.ShowingException Then
             RunCheck()
         End If
     End Sub
@@ -134,6 +135,7 @@ Public Module GarbageCollectionTracker
     Public Sub ActivateAutoCheck()
         ' Each call adds another handler, so calling this twice runs the check twice on every
         ' idle.
+        idleThread = Threading.Thread.CurrentThread
         AddHandler Application.Idle, AddressOf Idle
     End Sub
 

@@ -374,6 +374,8 @@ Friend Class HubClass
 	End Property
 
 	Public Sub Idle(ByVal sender As Object, ByVal e As EventArgs)
+		' Mono raises Idle on every thread with a message loop (the progress window's too).
+		If Threading.Thread.CurrentThread IsNot idleThread Then Return
 		Try
 			If Not myThreadMessageLoopStarted Then
 				' The first Idle marks the message loop as running and finishes startup of the
@@ -394,6 +396,8 @@ Friend Class HubClass
 		Catch ex As Exception
 		End Try
 	End Sub
+
+	Protected ReadOnly idleThread As Threading.Thread = Threading.Thread.CurrentThread
 
 	Public Sub New()
 		' Idle runs on every idle pass of the application thread for the lifetime of the hub.
