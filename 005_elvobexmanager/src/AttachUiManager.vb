@@ -75,7 +75,7 @@ Friend Class AttachUiManager
 	End Function
 
 	Protected DocListGeneration As Integer
-	Protected DocListAsyncWaiting As Boolean
+	Protected DocListAsyncWaiting As Integer
 
 	Protected myDocList As DocInfoList
 

@@ -14,7 +14,7 @@ Friend Class DocListManager
 
     Protected myCommonHistoryList As DocInfoList
     Protected CommonHistoryListGeneration As Integer
-    Protected myCommonHistoryListAsyncWaiting As Boolean
+    Protected myCommonHistoryListAsyncWaiting As Integer
     Public Const ResolveConnectedFilesInExtHistory As Boolean = False
 
     Public ReadOnly AttachUiManager As New AttachUiManager()

@@ -1442,10 +1442,10 @@ Friend Class HTMLEditor
   <AppEvents()> _
 	Public Sub WaitForBrowserInit()
 		' Pumps messages until the document has a body, so other UI events can run meanwhile. It
-		' returns only once a body exists.
+		' returns once a body exists, or at once for a browser without a document (no engine).
 		Do
 			Application.DoEvents()
-		Loop Until (mWB.Document IsNot Nothing) AndAlso (mWB.Document.Body IsNot Nothing)
+		Loop Until (mWB.Document Is Nothing) OrElse (mWB.Document.Body IsNot Nothing)
 	End Sub
 
   Public Sub ScrollTop()

@@ -376,6 +376,9 @@ Friend Class HubClass
 	Public Sub Idle(ByVal sender As Object, ByVal e As EventArgs)
 		' Mono raises Idle on every thread with a message loop (the progress window's too).
 		If Threading.Thread.CurrentThread IsNot idleThread Then Return
+		' Mono raises Idle in the loops of modal windows too (the licence assistant, a message box
+		' while the first window is made): startup goes on once the active window is shown.
+		If Not myThreadMessageLoopStarted AndAlso (ActiveMainManager Is Nothing OrElse ActiveMainManager.Form Is Nothing OrElse Not ActiveMainManager.Form.Visible) Then Return
 		Try
 			If Not myThreadMessageLoopStarted Then
 				' The first Idle marks the message loop as running and finishes startup of the

@@ -83,7 +83,7 @@ Partial Class MainForm
 	<NonGuiThreadAttribute()> _
 Public Sub EndProgressUIThread()
 		ProgressForm.Close()
-		Application.ExitThread()
+		If Threading.Thread.CurrentThread Is ProgressUIThread Then Application.ExitThread()
 		If Me.Manager IsNot Nothing Then Manager.AppRunning = False
 	End Sub
 

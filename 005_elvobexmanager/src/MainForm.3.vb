@@ -35,6 +35,24 @@ Partial Friend Class MainForm
     End Sub
 
     ''' <summary>
+    ''' Under Mono the background panel's window stays above the others after SendToBack (the
+    ''' stacking of the windows does not follow the order of the controls): it shows only while
+    ''' it is in front of pnMain, that is while no structure is open.
+    ''' </summary>
+    Private Sub MainForm_Layout(ByVal sender As Object, ByVal e As LayoutEventArgs) Handles Me.Layout
+        pnBackground.Visible = Controls.GetChildIndex(pnBackground) < Controls.GetChildIndex(pnMain)
+    End Sub
+
+    ''' <summary>
+    ''' Set once the window is shown: the progress window may be made (StartProgressUIThread).
+    ''' </summary>
+    Protected ProgressUIMayStart As New Threading.ManualResetEvent(False)
+
+    Private Sub MainForm_Shown(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Shown
+        ProgressUIMayStart.Set()
+    End Sub
+
+    ''' <summary>
     ''' The window becomes the hub's top window; stale cut marks of the clipboard are reset.
     ''' </summary>
     Private Sub MainForm_Activated(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Activated
@@ -221,12 +239,14 @@ Partial Friend Class MainForm
     End Sub
 
     ''' <summary>
-    ''' Runs the progress window on its own thread (ProgressUIThread), so that it shows while
-    ''' this window is busy; EndProgressUIThread ends it.
+    ''' Makes the progress window. Under Mono a message loop on a second thread takes the X
+    ''' events that this window's thread waits for (scrolling a text box then hangs), so the
+    ''' progress window is made on this window's thread once it is shown, and ProgressUIThread
+    ''' ends then.
     ''' </summary>
     Protected Sub StartProgressUIThread()
-        ProgressForm = New forms.ProgressIndicatorForm(ProgressMonitor, Me)
-        Application.Run(ProgressForm)
+        ProgressUIMayStart.WaitOne()
+        Me.Invoke(New ParameterlessDelegate(Sub() ProgressForm = New forms.ProgressIndicatorForm(ProgressMonitor, Me)))
     End Sub
 #End Region
 
