@@ -116,14 +116,22 @@ Friend Class CurrentRecordManager
     End Sub
 
     ''' <summary>
-    ''' Writes the changes of the current record and gives its write lock back.
+    ''' Writes the changes of the current record and gives its write lock back, as one undoable
+    ''' action named by the edit (LockForEditWrite), in a transaction of its own unless one runs.
     ''' </summary>
     Public Sub PersistData()
         UnlockTimer.Stop()
         If myRecord Is Nothing OrElse Not myRecord.IsLockedForWrite Then Return
+        Dim trans As Transaction = Nothing
         Try
+            If Not mm.db.IsTransactionRunning Then
+                trans = mm.db.PrepareTransaction(New UIActionInfo(mm.UndoActionName, Nothing))
+                trans.Begin()
+            End If
             myRecord.Update(False, False)
+            If trans IsNot Nothing Then trans.Commit()
         Catch ex As Exception
+            If trans IsNot Nothing AndAlso trans.Running Then trans.Rollback()
             RaiseEvent RecordHasError(Me, ex)
         End Try
     End Sub

@@ -132,7 +132,7 @@ Namespace Infragistics.Win.UltraWinEditors
 
         Public Shadows Property SelectedItem() As ValueListItem
             Get
-                If SelectedIndex < 0 Then Return Nothing
+                If SelectedIndex < 0 OrElse SelectedIndex >= mItems.Count Then Return Nothing
                 Return mItems(SelectedIndex)
             End Get
             Set(ByVal value As ValueListItem)

@@ -1446,6 +1446,7 @@ Namespace Infragistics.Win.UltraWinGrid
         ''' <summary>The row of the current cell; setting it shows the row (expanding its parents) and makes it current.</summary>
         Public Property ActiveRow() As UltraGridRow
             Get
+                FlushRows()
                 If CurrentCell Is Nothing Then Return Nothing
                 Return ShownRow(CurrentCell.RowIndex)
             End Get

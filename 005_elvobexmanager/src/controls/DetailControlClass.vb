@@ -972,7 +972,9 @@ Partial Friend Class DetailControlClass
 
             SetInitialValue(nfSubform2FieldEnum.nfFieldFile, di.DocPath)
             SetInitialValue(nfSubform2FieldEnum.nfFieldTarget, di.Target)
-            SetInitialValue(nfSubform2FieldEnum.nfFieldDate, NeededFi.RefDate)
+            ' In parentheses the date goes by value: SetInitialValue takes it ByRef and would
+            ' write it back into the record, which may hold only a read lock.
+            SetInitialValue(nfSubform2FieldEnum.nfFieldDate, (NeededFi.RefDate))
             SetInitialValue(nfSubform2FieldEnum.nfFieldEditor, New FormattedText(NeededFi.Note, NeededFi.TextFormat))
             ' For mail attachments the resolved record's read-only state is lifted.
             If di.TargetType = GlobalDeclarations.TargetTypeEnum.targettypeFileInMail Then
