@@ -116,15 +116,16 @@ Friend Class CurrentRecordManager
     End Sub
 
     ''' <summary>
-    ''' Writes the changes of the current record and gives its write lock back, as one undoable
-    ''' action named by the edit (LockForEditWrite), in a transaction of its own unless one runs.
+    ''' Writes the changes of the current record and gives its write lock back. Changes go in as
+    ''' one undoable action named by the edit (LockForEditWrite), in a transaction of its own
+    ''' unless one runs; a lock without changes is only given back (no undo entry).
     ''' </summary>
     Public Sub PersistData()
         UnlockTimer.Stop()
         If myRecord Is Nothing OrElse Not myRecord.IsLockedForWrite Then Return
         Dim trans As Transaction = Nothing
         Try
-            If Not mm.db.IsTransactionRunning Then
+            If myRecord.Dirty AndAlso Not mm.db.IsTransactionRunning Then
                 trans = mm.db.PrepareTransaction(New UIActionInfo(mm.UndoActionName, Nothing))
                 trans.Begin()
             End If
