@@ -236,7 +236,9 @@ Namespace ADODB
 
         Public ReadOnly Property State As Integer Implements _Recordset.State
             Get
-                Return If(Store Is Nothing, ObjectStateEnum.adStateClosed, ObjectStateEnum.adStateOpen)
+                ' Closing the connection closes its recordsets.
+                If Store Is Nothing OrElse (mConn IsNot Nothing AndAlso mConn.State = ObjectStateEnum.adStateClosed) Then Return ObjectStateEnum.adStateClosed
+                Return ObjectStateEnum.adStateOpen
             End Get
         End Property
 
