@@ -259,7 +259,7 @@ Public Module GlobalDeclarations
         DocTypePowerpoint = DocPowerPoint
         Unknown = DocUnknown
         DocType_Unknown = DocUnknown
-        UNKNOWN_DOCTYPE = DocUnknown
+        UNKNOWN_DOCTYPE = DocNone ' a new item, before a document is attached
         file = DocUnknown
         Message = DocMAPI
         Mail = DocMAPI

@@ -132,7 +132,8 @@ Namespace Infragistics.Win.UltraWinEditors
 
         Public Shadows Property SelectedItem() As ValueListItem
             Get
-                If SelectedIndex < 0 Then Return Nothing
+                ' While the items change, the list box still shows the old ones.
+                If SelectedIndex < 0 OrElse SelectedIndex >= mItems.Count Then Return Nothing
                 Return mItems(SelectedIndex)
             End Get
             Set(ByVal value As ValueListItem)

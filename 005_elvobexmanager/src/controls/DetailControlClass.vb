@@ -1055,7 +1055,7 @@ Partial Friend Class DetailControlClass
     End Sub
 
     <AppEvents()> _
-    Public Sub SetInitialValue(ByRef Field As nfSubform2FieldEnum, ByRef Value As Object)
+    Public Sub SetInitialValue(ByRef Field As nfSubform2FieldEnum, ByVal Value As Object)
 
         ' On reload, a field equal to its initial value is left alone. A differing field clears
         ' bReloadSuccess and is overwritten.
