@@ -661,7 +661,7 @@ Friend Class DocOperations
             ' decode with the system OEM page. The setting stays in effect for all later zip work
             ' in the process.
             ICSharpCode.SharpZipLib.Zip.ZipConstants.DefaultCodePage = WinAPI.GetOEMCP
-            Dim crc As New ICSharpCode.SharpZipLib.Checksums.Crc32()
+            Dim crc As New ICSharpCode.SharpZipLib.Checksum.Crc32()
             Dim s As New ICSharpCode.SharpZipLib.Zip.ZipOutputStream(File.Create(targetFilePath))
             s.SetLevel(6) ' 0-9, 9 being the highest level of compression
 
