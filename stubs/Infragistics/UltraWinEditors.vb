@@ -132,6 +132,7 @@ Namespace Infragistics.Win.UltraWinEditors
 
         Public Shadows Property SelectedItem() As ValueListItem
             Get
+                ' While the items change, the list box still shows the old ones.
                 If SelectedIndex < 0 OrElse SelectedIndex >= mItems.Count Then Return Nothing
                 Return mItems(SelectedIndex)
             End Get
