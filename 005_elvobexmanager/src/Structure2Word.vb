@@ -101,9 +101,9 @@ Friend Class Structure2Word
         WriteFileHTML(tempfile, content)
 
         Try
-            ' GetObject on a path opens the file with the application registered for its
+            ' Word opens the file given by its path, whatever its
             ' extension. The ".doc" suffix makes Word load the HTML written above.
-            doc = GetObject(tempfile)
+            doc = CreateObject("Word.Application").Documents.Open(tempfile)
             ' The bookmark spans the content from the second character to the end.
             doc.Bookmarks.Add(bookMarkName, doc.Range(doc.Content.Start + 1, doc.Content.End))
             If exportStyle = False Then
@@ -148,8 +148,8 @@ Friend Class Structure2Word
             ' A fixed temp name, so Finally can always find the file and delete it.
             tempfile = FileIO.SpecialDirectories.Temp & "\" & "selnenixExp.doc"
             WriteFileHTML(tempfile, content)
-            MSword = GetObject(tempfile)
-            doc = GetObject(filename)
+            MSword = CreateObject("Word.Application").Documents.Open(tempfile)
+            doc = CreateObject("Word.Application").Documents.Open(filename)
 
             If doc.Bookmarks.Exists(bookMarkName) Then
                 ' Word bookmark names must begin with a letter and allow no dots, colons or

@@ -518,14 +518,14 @@ Friend Class Word2Structure
         ' existing copy of the same name is overwritten, and the source file is never saved.
         Dim tmpfile As String = Path.Combine(FileIO.SpecialDirectories.Temp, "importTMP" & Path.GetFileName(filename))
         File.Copy(filename, tmpfile, True)
-        myDoc = GetObject(tmpfile)
+        myDoc = CreateObject("Word.Application").Documents.Open(tmpfile)
         If myDoc.Tables.Count > 0 Then
             HandleTables()
         End If
         ' The path is taken from Word after opening, so the Finally blocks can delete the copy
         ' once it is closed.
         tmpDocName = myDoc.Path & "\" & myDoc.Name
-        ' Errors surface as exceptions from Copy or GetObject, and the function never returns
+        ' Errors surface as exceptions from Copy or Documents.Open, and the function never returns
         ' False.
         Return True
     End Function

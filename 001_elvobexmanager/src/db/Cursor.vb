@@ -1275,10 +1275,10 @@ L0:
             strName = pmh.TranslateToPath(searchRS("Path").Value)
 
             Try
-                ' Only the first case-insensitive occurrence of DocsLocation plus "\" is removed.
+                ' Only the first case-insensitive occurrence of DocsLocation plus the path separator is removed.
                 ' If it is absent, IndexOf gives -1, Remove throws, and the path is kept as
                 ' returned.
-                strName = strName.Remove(strName.IndexOf(DocsLocation & "\", StringComparison.CurrentCultureIgnoreCase), DocsLocation.Length + 1)
+                strName = strName.Remove(strName.IndexOf(DocsLocation & IO.Path.DirectorySeparatorChar, StringComparison.CurrentCultureIgnoreCase), DocsLocation.Length + 1)
 			Catch ex As System.Exception
             End Try
             strName = strName.Replace("'", "''")

@@ -81,6 +81,8 @@ Partial Friend Class SearchListControl
 
     Protected Overrides Sub Grid_AfterRowActivate(ByVal sender As Object, ByVal e As EventArgs)
         MyBase.Grid_AfterRowActivate(sender, e)
+        ' A hit is a node of the structure: "go to this node" can take it there.
+        mm.Menus.EnableTools(New EnableReasonEnum() {EnableReasonEnum.reIsManagerNode, EnableReasonEnum.reHasOriginal}, True)
 
         ' locate in structure
         Dim ParentID As Integer

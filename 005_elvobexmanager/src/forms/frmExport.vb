@@ -183,7 +183,7 @@ Friend Class frmExport
                     ' The document is bound late through COM, so Bookmarks and Name are resolved
                     ' at run time. New names are appended; the list is emptied only when a target
                     ' radio button changes.
-                    doc = GetObject(filename)
+                    doc = CreateObject("Word.Application").Documents.Open(filename)
                     Me.wordDocAlreadyOpen = False
 
                     docbook = doc.Bookmarks

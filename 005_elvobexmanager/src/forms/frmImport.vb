@@ -205,9 +205,9 @@ Namespace forms
             Dim oAppWrd As Object = Nothing
             Dim oBookmarks As Object = Nothing
             Try
-                ' GetObject with a file path binds to the document through Word COM automation.
+                ' Documents.Open with a file path binds to the document through Word COM automation.
                 ' Every member call on these Object variables is late-bound.
-                oAppWrd = GetObject(filename)
+                oAppWrd = CreateObject("Word.Application").Documents.Open(filename)
                 oBookmarks = CType(oAppWrd, Object).Bookmarks
                 For Each b As Object In CType(oBookmarks, IEnumerable)
                     cmbSrcBookmarks.Items.Add(b.Name)
@@ -237,7 +237,7 @@ Namespace forms
             Finally
                 oBookmarks = Nothing
                 ' A document whose window is active is left open in Word. Any other document bound
-                ' by GetObject is closed without saving, so the file itself is not changed.
+                ' by Documents.Open is closed without saving, so the file itself is not changed.
                 If oAppWrd IsNot Nothing AndAlso Not oAppWrd.ActiveWindow.Active Then
                     oAppWrd.Close(Word97.WdSaveOptions.wdDoNotSaveChanges)
                     oAppWrd = Nothing
