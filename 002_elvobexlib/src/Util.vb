@@ -1099,8 +1099,8 @@ Public Module Util
     Public Function RegKeyExists(ByVal hive As Microsoft.Win32.RegistryHive, ByVal keyPath As String)
         Dim rk As Microsoft.Win32.RegistryKey
         Try
-            ' An empty machine name opens the local machine's hive.
-            rk = Microsoft.Win32.RegistryKey.OpenRemoteBaseKey(hive, String.Empty)
+            ' The local machine's hive (Mono opens no remote base key, not even an empty name).
+            rk = Microsoft.Win32.RegistryKey.OpenBaseKey(hive, Microsoft.Win32.RegistryView.Default)
             rk = rk.OpenSubKey(keyPath)
             ' OpenSubKey returns Nothing for a missing key, so this Close throws and the Catch
             ' turns a missing key into False.
@@ -1115,7 +1115,7 @@ Public Module Util
         Dim rk As Microsoft.Win32.RegistryKey
         Dim o As Object
         Try
-            rk = Microsoft.Win32.RegistryKey.OpenRemoteBaseKey(hive, String.Empty)
+            rk = Microsoft.Win32.RegistryKey.OpenBaseKey(hive, Microsoft.Win32.RegistryView.Default)
             rk = rk.OpenSubKey(keyPath)
             ' A missing key leaves rk Nothing and this line throws, giving False. A missing value
             ' returns Nothing and also ends in False.

@@ -100,6 +100,12 @@ Friend Class LicensingManager
 	
 	'shows the structure license dialog
     Public Sub ShowStructureLicense(Optional ByVal WithWizard As Boolean = False)
+        ' The licence of the open structure, under its ID (CheckStructureLicense has no caller).
+        If StructureLicense.LicenseID <> mm.db.GetProjectID Then
+            StructureLicense = New LicenseData
+            StructureLicense.LicenseID = mm.db.GetProjectID
+            LicHelper.LoadLicense(StructureLicense)
+        End If
         ShowLicenseChange(StructureLicense, False, False, WithWizard)
 	End Sub
 	

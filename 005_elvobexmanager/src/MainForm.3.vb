@@ -82,6 +82,8 @@ Partial Friend Class MainForm
     ''' The global shortcuts (KeyPreview): MenuManager.HandleGlobalKey.
     ''' </summary>
     Private Sub MainForm_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles Me.KeyDown
+        ' Mono makes no HelpRequested of F1 (the WM_HELP of Windows).
+        If e.KeyCode = Keys.F1 Then OnHelpRequested(New HelpEventArgs(MousePosition))
         If Manager Is Nothing OrElse Not Manager.HasGui Then Return
         e.Handled = Manager.Menus.HandleGlobalKey(e)
     End Sub

@@ -976,10 +976,10 @@ SkipProviderTest:
 
 		If HelpFile Is Nothing Then HelpFile = "NormMgr4_" & GetInstalledUiCultureName.Substring(0, 2) & ".chm"
 
-		If HelpContext <> "" Then
-			Help.ShowHelp(frm, HelpFile, HelpNavigator.TopicId, HelpContext)
-		Else
-			Help.ShowHelp(frm, HelpFile, HelpNavigator.TableOfContents)
+		' Mono's Help.ShowHelp does nothing: the help file beside the program opens through the
+		' shell, at its start (HelpContext, the topic, needs HTML Help).
+		If ShellExecute(0, "open", ConcatPaths(AppServices.GetAppFolder, HelpFile), Nothing, Nothing, 10) <= 32 Then
+			AppServices.MsgBox2(frm, Languages.GetString("frmExport_FileNotFound"), MsgBoxStyle.Exclamation, HelpFile)
 		End If
 	End Sub
 

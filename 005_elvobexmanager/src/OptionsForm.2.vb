@@ -19,6 +19,14 @@ Partial Friend Class OptionsForm
 
         ' Fügen Sie Initialisierungen nach dem InitializeComponent()-Aufruf hinzu.
         mm = M
+        KeyPreview = True
+    End Sub
+
+    ''' <summary>
+    ''' Mono makes no HelpRequested of F1 (the WM_HELP of Windows).
+    ''' </summary>
+    Private Sub PropertiesForm_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles Me.KeyDown
+        If e.KeyCode = Keys.F1 Then OnHelpRequested(New HelpEventArgs(MousePosition))
     End Sub
 
     Private Sub LoadStrings()

@@ -288,7 +288,7 @@ int ShellExecute(intptr_t hwnd, const char *operation, const char *file, const c
             script = "command -v xdg-open >/dev/null || exit 31; cd \"$2\" 2>/dev/null; xdg-open \"$0\" >/dev/null 2>&1 &";
         argv[0] = "sh"; argv[1] = "-c"; argv[2] = (char *)script; argv[3] = path;
         argv[4] = (char *)(parameters ? parameters : ""); argv[5] = dir; argv[6] = NULL;
-        if (posix_spawn(&child, "/bin/sh", NULL, NULL, argv, NULL) == 0 &&
+        if (posix_spawn(&child, "/bin/sh", NULL, NULL, argv, environ) == 0 &&
             waitpid(child, &status, 0) == child)
             status = WIFEXITED(status) && WEXITSTATUS(status) == 0 ? 42 : 31;
     }
