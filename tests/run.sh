@@ -3,6 +3,8 @@
 # inside Xvfb. The last line it prints is "N passed, N failed".
 set -u
 cd "$(dirname "$0")/.."
+# Plug-in deployment's test writes the machine part of Mono's registry: a folder of this run's own.
+export MONO_REGISTRY_PATH=$(mktemp -d)
 dotnet build elvobex.sln -nologo -v q || { echo "0 passed, 1 failed"; exit 1; }
 packages=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: *//')
 runner="$packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"

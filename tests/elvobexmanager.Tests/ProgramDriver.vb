@@ -16,6 +16,7 @@ Public Class ProgramDriver
 
     Private myThread As Thread
     Private myFileAnswer As String
+    Private myMessageAnswer As String
     Private ReadOnly myMessages As New List(Of String)
 
     ''' <summary>
@@ -60,7 +61,8 @@ Public Class ProgramDriver
                 SyncLock myMessages
                     myMessages.Add(f.Text)
                 End SyncLock
-                f.Controls.OfType(Of Button).Last().PerformClick()
+                Dim buttons = f.Controls.OfType(Of Button)
+                If buttons.Any(Function(b) b.Text.Replace("&", "") = myMessageAnswer) Then buttons.First(Function(b) b.Text.Replace("&", "") = myMessageAnswer).PerformClick() Else buttons.Last().PerformClick()
             ElseIf f.GetType().Name = "DialogForm" AndAlso f.Visible AndAlso myFileAnswer IsNot Nothing Then
                 f.Controls.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = myFileAnswer
                 myFileAnswer = Nothing
@@ -106,6 +108,75 @@ Public Class ProgramDriver
                            Manager.Menus.DoCommand(key, True)
                            Return True
                        End Function)
+    End Sub
+
+    ''' <summary>
+    ''' Runs the command of the tool key; in the dialog of the type dialogType that it shows, sets
+    ''' the property of the named control to value (unless value is Nothing) and clicks the named
+    ''' button; message boxes are answered with the button messageAnswer when given. The property's
+    ''' value as the dialog showed it.
+    ''' </summary>
+    Public Function DoCommandInDialog(ByVal key As String, ByVal dialogType As String, ByVal controlName As String, ByVal propertyName As String,
+                                      ByVal value As Object, ByVal buttonName As String, Optional ByVal messageAnswer As String = Nothing) As Object
+        Dim window As Form = Manager.Form
+        Dim command As IAsyncResult = window.BeginInvoke(New Action(Sub() Manager.Menus.DoCommand(key, True)))
+        Dim dialog As Form = Nothing
+        Dim until As Date = Date.Now + Timeout
+        While dialog Is Nothing AndAlso Date.Now < until
+            Thread.Sleep(200)
+            dialog = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.GetType().Name = dialogType AndAlso f.Visible)
+        End While
+        If dialog Is Nothing Then Throw New TimeoutException(dialogType & " was not shown; open windows: " & String.Join(", ", OpenWindows()))
+        myMessageAnswer = messageAnswer
+        Dim shown As Object = OnWindowThread(Function()
+                                                 Dim target As Control = dialog.Controls.Find(controlName, True).First()
+                                                 Dim before As Object = CallByName(target, propertyName, CallType.Get)
+                                                 If value IsNot Nothing Then CallByName(target, propertyName, CallType.Let, value)
+                                                 CType(dialog.Controls.Find(buttonName, True).First(), Button).PerformClick()
+                                                 Return before
+                                             End Function)
+        If Not command.AsyncWaitHandle.WaitOne(Timeout) Then Throw New TimeoutException("The window did not answer; open windows: " & String.Join(", ", OpenWindows()))
+        myMessageAnswer = Nothing
+        window.EndInvoke(command)
+        Return shown
+    End Function
+
+    ''' <summary>
+    ''' Hands a second start's arguments to the running program, as its launchnew command does;
+    ''' whether a window came of it.
+    ''' </summary>
+    Public Function StartNewWindow(ByVal args() As String) As Boolean
+        Return OnWindowThread(Function() AppMain.Hub.StartNewWindow(args) IsNot Nothing)
+    End Function
+
+    ''' <summary>
+    ''' An option as a new start of the program reads it: the policies and the options file read anew.
+    ''' </summary>
+    Public Function OptionAfterRestart(ByVal name As String) As Object
+        Dim restarted As New AppOptions(New PoliciesClass().OptionOverride)
+        restarted.ReadOptions()
+        Return GetType(AppOptions).GetField(name).GetValue(restarted)
+    End Function
+
+    ''' <summary>The type of the program licence as the program loads it.</summary>
+    Public Function ProgramLicenceType() As LicensingHelpModule.LicenseType
+        Dim stored As New LicenseData With {.LicenseID = ""}
+        Call New LicensingHelper().LoadLicense(stored)
+        Return stored.LicenseType
+    End Function
+
+    ''' <summary>
+    ''' Sets a value of the user's registry as the program's domain sees it (Mono's registry keeps
+    ''' the keys it read in each domain), or with value Nothing removes the key.
+    ''' </summary>
+    Public Sub SetUserRegistryValue(ByVal keyPath As String, ByVal name As String, ByVal value As String)
+        If value Is Nothing Then
+            Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree(keyPath, False)
+        Else
+            Using key = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(keyPath)
+                key.SetValue(name, value)
+            End Using
+        End If
     End Sub
 
     ''' <summary>Whether the active window has a structure open.</summary>
