@@ -61,7 +61,7 @@ Public Class ProgramDriver
                 SyncLock myMessages
                     myMessages.Add(f.Text)
                 End SyncLock
-                Dim buttons = f.Controls.OfType(Of Button)
+                Dim buttons = AllButtons(f)
                 If buttons.Any(Function(b) b.Text.Replace("&", "") = myMessageAnswer) Then buttons.First(Function(b) b.Text.Replace("&", "") = myMessageAnswer).PerformClick() Else buttons.Last().PerformClick()
             ElseIf f.GetType().Name = "DialogForm" AndAlso f.Visible AndAlso myFileAnswer IsNot Nothing Then
                 f.Controls.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = myFileAnswer
@@ -198,6 +198,10 @@ Public Class ProgramDriver
     ''' <summary>The captions of the open windows, each with the texts of its text boxes.</summary>
     Private Function OpenWindows() As String()
         Return Application.OpenForms.Cast(Of Form).Select(Function(f) f.Text & " " & String.Join(" ", TextBoxes(f).Select(Function(t) t.Text))).ToArray()
+    End Function
+
+    Private Function AllButtons(ByVal parent As Control) As IEnumerable(Of Button)
+        Return parent.Controls.OfType(Of Button).Where(Function(b) b.Visible).Concat(parent.Controls.Cast(Of Control).SelectMany(AddressOf AllButtons))
     End Function
 
     Private Function TextBoxes(ByVal parent As Control) As IEnumerable(Of TextBoxBase)
