@@ -218,7 +218,7 @@ Friend Class SqlImportStructureForm
     End Sub
 
     ''' <summary>
-    ''' Accepts only UNC paths or paths with a drive letter, such as "C:\x" or just "C:". Relative
+    ''' Accepts only UNC paths, paths rooted at "/" or paths with a drive letter, such as "C:\x" or just "C:". Relative
     ''' paths keep OK disabled.
     ''' </summary>
     Private Function CheckProjectFolder() As Boolean
@@ -227,7 +227,8 @@ Friend Class SqlImportStructureForm
 
         If [lib].Util.IsBlank(path) Then Return False
 
-        If path.StartsWith("\\") Then
+        ' A path rooted at "/" is absolute too (Linux).
+        If path.StartsWith("\\") OrElse path.StartsWith("/") Then
             Return True
         End If
         If path.IndexOf(":") = 1 Then
@@ -243,7 +244,8 @@ Friend Class SqlImportStructureForm
         ' In SQL-project mode the source is a name, so any text is accepted, including none.
         If myFromSqlProject Then Return True
         If [lib].Util.IsBlank(pathFile) Then Return False
-        If pathFile.StartsWith("\\") Then
+        ' A path rooted at "/" is absolute too (Linux).
+        If pathFile.StartsWith("\\") OrElse pathFile.StartsWith("/") Then
             Return True
         End If
         If pathFile.IndexOf(":") = 1 Then

@@ -450,6 +450,9 @@ Friend Class SqlServerManagerForm
         Finally
             AppServices.HourglassHide()
         End Try
+        ' Set here, not on the button: Mono closes a modal form as soon as its DialogResult is set,
+        ' before the Click handler has saved.
+        Me.DialogResult = Windows.Forms.DialogResult.OK
     End Sub
 
     Protected Sub SaveData()

@@ -5,7 +5,8 @@ Imports elvobex.manager.languages
 Namespace forms
 ''' <summary>
 ''' The structure's properties: title and author (editable), structure ID and data version
-''' (shown), and for a server structure its document folder. Modal for the open structure
+''' (shown), and for a server structure its document folder and category, its title being the
+''' structure's name on the server. Modal for the open structure
 ''' (File > Properties, DoDialog); non-modal beside the server structure browser, for the
 ''' structure selected there (PrepareNonModalDialog, DoNonModalDialog, SaveData).
 ''' </summary>
@@ -23,6 +24,8 @@ Friend Class StructurePropertiesForm
     Private FolderBox As New TextBox
     Private IdBox As New TextBox
     Private VersionBox As New TextBox
+    Private CategoryBox As New TextBox
+    Private IsServer As Boolean
     Private WithEvents OKButton As New Button
     Private WithEvents CancelBtn As New Button
 
@@ -32,14 +35,15 @@ Friend Class StructurePropertiesForm
         FormBorderStyle = FormBorderStyle.FixedDialog
         MaximizeBox = False : MinimizeBox = False : ShowInTaskbar = False
         StartPosition = FormStartPosition.CenterParent
-        ClientSize = New Size(400, 200)
+        ClientSize = New Size(400, 230)
         Dim y As Integer = 10
         For Each pair As Object() In New Object()() { _
                 New Object() {Languages.GetString(134), TitleBox}, _
                 New Object() {Languages.GetString("StructPropAuthor"), AuthorBox}, _
                 New Object() {Languages.GetString("StructPropFolder"), FolderBox}, _
                 New Object() {Languages.GetString("StructPropId"), IdBox}, _
-                New Object() {Languages.GetString("StructPropVersion"), VersionBox}}
+                New Object() {Languages.GetString("StructPropVersion"), VersionBox}, _
+                New Object() {Languages.GetString("SqlImportStructLblStrCat").TrimEnd(":"c), CategoryBox}}
             Dim l As New Label
             l.SetBounds(10, y + 3, 120, 20)
             l.Text = CStr(pair(0))
@@ -52,9 +56,9 @@ Friend Class StructurePropertiesForm
         FolderBox.ReadOnly = True
         IdBox.ReadOnly = True
         VersionBox.ReadOnly = True
-        OKButton.SetBounds(230, 165, 75, 25)
+        OKButton.SetBounds(230, 195, 75, 25)
         OKButton.Text = Languages.GetString(119)
-        CancelBtn.SetBounds(315, 165, 75, 25)
+        CancelBtn.SetBounds(315, 195, 75, 25)
         CancelBtn.Text = Languages.GetString(120)
         AcceptButton = OKButton
         CancelButton = CancelBtn
@@ -72,14 +76,19 @@ Friend Class StructurePropertiesForm
             AuthorBox.Text = .Author
             IdBox.Text = .ProjectID
             VersionBox.Text = .DbVersion
-            If db.ActiveSqlServerConnection IsNot Nothing OrElse db.SqlServerConnection.ConnectionOpen Then
+            IsServer = db.ActiveSqlServerConnection IsNot Nothing OrElse db.SqlServerConnection.ConnectionOpen
+            If IsServer Then
                 FolderBox.Text = .SqlServerProjectFolder
+                TitleBox.Text = db.SqlServerConnection.GetActiveStructureName()
+                CategoryBox.Text = db.SqlServerConnection.GetActiveStructureCategory()
             Else
                 FolderBox.Text = IO.Path.GetDirectoryName(db.DBFile)
             End If
         End With
         TitleBox.ReadOnly = Not editable
         AuthorBox.ReadOnly = Not editable
+        CategoryBox.ReadOnly = Not editable
+        CategoryBox.Enabled = IsServer
         OKButton.Enabled = editable
     End Sub
 
@@ -90,9 +99,17 @@ Friend Class StructurePropertiesForm
         If myDB Is Nothing OrElse TitleBox.ReadOnly Then Return
         Dim changed As Boolean
         With myDB.Properties
-            If .Title <> TitleBox.Text Then .Title = TitleBox.Text : changed = True
+            If Not IsServer AndAlso .Title <> TitleBox.Text Then .Title = TitleBox.Text : changed = True
             If .Author <> AuthorBox.Text Then .Author = AuthorBox.Text : changed = True
         End With
+        If IsServer Then
+            ' On the server the title is the structure's name in the Structures table, beside its
+            ' category.
+            Dim recs As SqlServerConnection.StructureRecords = myDB.SqlServerConnection.FetchStructures(True)
+            If myDB.SqlServerConnection.GetActiveStructureName() <> TitleBox.Text Then changed = recs.setStructureName(TitleBox.Text) Or changed
+            If myDB.SqlServerConnection.GetActiveStructureCategory() <> CategoryBox.Text Then changed = recs.setCategory(CategoryBox.Text) Or changed
+            recs.Close()
+        End If
         If changed Then RaiseEvent DataChanged()
     End Sub
 
