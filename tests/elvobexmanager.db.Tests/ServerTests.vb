@@ -30,25 +30,60 @@ Public Class ServerTests
             ' A second user sees the first.
             Assert.Equal(2, OpenOnServer(id).UserList.GetList().Count)
             AddNode(db, db.TreeModel.RootID, "Smith")
+            db.CloseStructure()
+            db = OpenOnServer(id)
             Assert.Equal("New node,Smith", ChildTitles(db, db.TreeModel.RootID))
             Assert.False(closer.HadToClose)
         End Using
     End Sub
 
     <Fact>
-    Public Sub ServerStructureIsExportedToAFile()
+    Public Sub StructureFileIsImportedAndExportedBackWithTheSameNodes()
         Using closer As New DialogCloser, owner As New Form
-            Dim server As DbMain = OpenOnServer(NewServerStructure(owner))
-            AddNode(server, server.TreeModel.RootID, "Smith")
-            ' As the structure browser saves a server structure as a file.
-            Dim file As String = NewStructure("Export")
-            Dim target As DbMain = Open(file)
+            Dim file As String = NewStructure("Source")
+            Dim source As DbMain = Open(file)
+            AddNode(source, AddNode(source, source.TreeModel.RootID, "Smith"), "Jones")
+            source.CloseStructure()
+            ' As the structure browser imports a file: a new server structure made from it.
+            NewServerStructure(owner)
+            Dim id As Short = New SqlAdminManager(owner).CreateProject("local", "SQLOLEDB", "Elvobex", file, "Imported", "", Path.Combine(Folder, "Imported"), New EmptyProgressUI)
+            Dim server As DbMain = OpenOnServer(id)
+            Dim smith As Integer = server.TreeModel.GetChildNodeIDs(server.TreeModel.RootID)(1)
+            Assert.Equal("New node,Smith", ChildTitles(server, server.TreeModel.RootID))
+            Assert.Equal("Jones", ChildTitles(server, smith))
+            Dim exported As String = NewStructure("Export")
+            Dim target As DbMain = Open(exported)
             DBUtil.CopyNodesAndItemsTables(server.CreateCursor(DataFeaturesEnum.searchByIndex, CursorType.dynaCursor), target.CreateCursor(DataFeaturesEnum.searchByIndex, CursorType.smallCursor), New EmptyProgressUI)
             target.Properties.RootNode = server.Properties.RootNode
             target.CloseStructure()
-            target = Open(file)
+            target = Open(exported)
             Assert.Equal("New node,Smith", ChildTitles(target, target.TreeModel.RootID))
+            Assert.Equal("Jones", ChildTitles(target, smith))
             Assert.False(closer.HadToClose)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DeletedStructureLeavesTheOthers()
+        Using closer As New DialogCloser, owner As New Form
+            Dim kept As Short = NewServerStructure(owner)
+            Dim template As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Template.nf4")
+            Dim gone As Short = New SqlAdminManager(owner).CreateProject("local", "SQLOLEDB", "Elvobex", template, "Old", "", Path.Combine(Folder, "Old"), New EmptyProgressUI)
+            ' As the browser deletes: the structure opened exclusively, then deleted.
+            Dim db As DbMain = Open(Function(d) d.SqlServerConnection.OpenStructureServer("local", "Elvobex", "SQLOLEDB", CStr(gone), False, True))
+            db.SqlServerConnection.DeleteProject()
+            Dim structures As SqlServerConnection.StructureRecords = db.SqlServerConnection.FetchStructures(False)
+            Assert.True(structures.MoveFirst())
+            Assert.Equal(kept, structures.getStructureID())
+            Assert.False(structures.MoveNext())
+            structures.Close()
+            db.CloseStructure()
+            Dim other As DbMain = OpenOnServer(kept)
+            Assert.Equal("New node", ChildTitles(other, other.TreeModel.RootID))
+            Assert.False(closer.HadToClose)
+            ' The deleted one is gone: its open is refused with a message.
+            Assert.Null(OpenOnServer(gone))
+            Assert.True(closer.HadToClose)
         End Using
     End Sub
 End Class
