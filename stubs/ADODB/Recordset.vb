@@ -186,6 +186,8 @@ Namespace ADODB
         Implements _Recordset
 
         Private mConn As Connection
+        ''' <summary>The database connection the rows were read on; once it is closed, so is this.</summary>
+        Private mDb As SqliteConnection
         Private mSource As String
         Private mDirect As String
         Private mFields As Fields
@@ -236,7 +238,7 @@ Namespace ADODB
 
         Public ReadOnly Property State As Integer Implements _Recordset.State
             Get
-                Return If(Store Is Nothing, ObjectStateEnum.adStateClosed, ObjectStateEnum.adStateOpen)
+                Return If(Store Is Nothing OrElse mConn.Db IsNot mDb, ObjectStateEnum.adStateClosed, ObjectStateEnum.adStateOpen)
             End Get
         End Property
 
@@ -284,6 +286,7 @@ Namespace ADODB
 
         Private Sub Attach(ByVal rows As RowStore, ByVal view As List(Of Row))
             Store = rows
+            mDb = mConn.Db
             mFields = New Fields(Me)
             mView = view
             mEdit = EditModeEnum.adEditNone

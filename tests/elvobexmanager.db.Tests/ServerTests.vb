@@ -86,4 +86,21 @@ Public Class ServerTests
             Assert.True(closer.HadToClose)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub WindowThatHadAnotherServerStructureCountsTheUsersOfTheNewOne()
+        Using closer As New DialogCloser, owner As New Form
+            Dim first As Short = NewServerStructure(owner)
+            Dim template As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Template.nf4")
+            Dim second As Short = New SqlAdminManager(owner).CreateProject("local", "SQLOLEDB", "Elvobex", template, "Second", "", Path.Combine(Folder, "Second"), New EmptyProgressUI)
+            ' As a window opens one structure after another in the same DbMain, counting its users
+            ' for the title bar each time.
+            Dim db As DbMain = OpenOnServer(first)
+            Assert.Equal(1, db.UserList.GetUserCount())
+            db.CloseStructure()
+            Assert.True(db.SqlServerConnection.OpenStructureServer("local", "Elvobex", "SQLOLEDB", CStr(second), False))
+            Assert.Equal(1, db.UserList.GetUserCount())
+            Assert.False(closer.HadToClose)
+        End Using
+    End Sub
 End Class
