@@ -81,6 +81,8 @@ Friend Class StructurePropertiesForm
                 FolderBox.Text = .SqlServerProjectFolder
                 TitleBox.Text = db.SqlServerConnection.GetActiveStructureName()
                 CategoryBox.Text = db.SqlServerConnection.GetActiveStructureCategory()
+                ' The data version on the server is the database's.
+                VersionBox.Text = db.SqlServerConnection.getDBVersion()
             Else
                 FolderBox.Text = IO.Path.GetDirectoryName(db.DBFile)
             End If
