@@ -186,8 +186,6 @@ Namespace ADODB
         Implements _Recordset
 
         Private mConn As Connection
-        ''' <summary>The database connection the rows were read on; once it is closed, so is this.</summary>
-        Private mDb As SqliteConnection
         Private mSource As String
         Private mDirect As String
         Private mFields As Fields
@@ -238,7 +236,9 @@ Namespace ADODB
 
         Public ReadOnly Property State As Integer Implements _Recordset.State
             Get
-                Return If(Store Is Nothing OrElse mConn.Db IsNot mDb, ObjectStateEnum.adStateClosed, ObjectStateEnum.adStateOpen)
+                ' Closing the connection closes its recordsets.
+                If Store Is Nothing OrElse (mConn IsNot Nothing AndAlso mConn.State = ObjectStateEnum.adStateClosed) Then Return ObjectStateEnum.adStateClosed
+                Return ObjectStateEnum.adStateOpen
             End Get
         End Property
 
@@ -286,7 +286,6 @@ Namespace ADODB
 
         Private Sub Attach(ByVal rows As RowStore, ByVal view As List(Of Row))
             Store = rows
-            mDb = mConn.Db
             mFields = New Fields(Me)
             mView = view
             mEdit = EditModeEnum.adEditNone
