@@ -41,8 +41,8 @@ Friend Class StructureOperations
 
 		' Once another program replaces the clipboard content, the pending cut can no longer be
 		' pasted, so its nodes are restored. A read-only cut never carries this format either, so
-		' the next poll clears it.
-		If Not clipObj.GetDataPresent(mm.Clipboard.InternalNodesFormat) Then
+		' the next poll clears it. An empty clipboard has no data object under Mono.
+		If clipObj Is Nothing OrElse Not clipObj.GetDataPresent(mm.Clipboard.InternalNodesFormat) Then
 			ResetCut()
 		End If
 	End Sub
