@@ -1522,13 +1522,15 @@ Namespace Infragistics.Win.UltraWinGrid
             If Not refreshing Then RaiseEvent AfterRowActivate(Me, EventArgs.Empty)
         End Sub
 
-        Protected Overrides Sub OnRowValidating(ByVal e As DataGridViewCellCancelEventArgs)
-            MyBase.OnRowValidating(e)
-            If refreshing Then Return
-            Dim args As New CancelEventArgs
-            RaiseEvent BeforeRowDeactivate(Me, args)
-            e.Cancel = args.Cancel
-        End Sub
+        ''' <summary>BeforeRowDeactivate comes before the current cell moves to another row (Mono's grid raises no RowValidating); a cancel keeps the row.</summary>
+        Protected Overrides Function SetCurrentCellAddressCore(ByVal columnIndex As Integer, ByVal rowIndex As Integer, ByVal setAnchorCellAddress As Boolean, ByVal validateCurrentCell As Boolean, ByVal throughMouseClick As Boolean) As Boolean
+            If Not refreshing AndAlso CurrentCellAddress.Y >= 0 AndAlso rowIndex <> CurrentCellAddress.Y Then
+                Dim args As New CancelEventArgs
+                RaiseEvent BeforeRowDeactivate(Me, args)
+                If args.Cancel Then Return False
+            End If
+            Return MyBase.SetCurrentCellAddressCore(columnIndex, rowIndex, setAnchorCellAddress, validateCurrentCell, throughMouseClick)
+        End Function
 
         Protected Overrides Sub OnSelectionChanged(ByVal e As EventArgs)
             MyBase.OnSelectionChanged(e)
