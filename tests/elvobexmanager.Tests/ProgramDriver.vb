@@ -118,6 +118,65 @@ Public Class ProgramDriver
         Return OnWindowThread(Function() Manager.ActiveStructureControl.TreeView.Nodes.Cast(Of Infragistics.Win.UltraWinTree.UltraTreeNode).Select(Function(n) n.Text).ToArray())
     End Function
 
+    ''' <summary>The node at path (texts from a top node down), its children loaded as an expand does.</summary>
+    Private Function NodeAt(ByVal path As String()) As Infragistics.Win.UltraWinTree.UltraTreeNode
+        Dim nodes As Infragistics.Win.UltraWinTree.TreeNodesCollection = Manager.ActiveStructureControl.TreeView.Nodes
+        Dim node As Infragistics.Win.UltraWinTree.UltraTreeNode = Nothing
+        For Each text As String In path
+            node = nodes.Cast(Of Infragistics.Win.UltraWinTree.UltraTreeNode).First(Function(n) n.Text = text)
+            node.Expanded = True
+            nodes = node.Nodes
+        Next
+        Return node
+    End Function
+
+    ''' <summary>Selects the node at path in the tree, as a click on it does (the tree takes the focus).</summary>
+    Public Sub SelectNode(ByVal ParamArray path As String())
+        OnWindowThread(Function()
+                           Manager.Form.Activate()
+                           Manager.ActiveStructureControl.TreeView.Focus()
+                           Manager.ActiveStructureControl.TreeView.ActiveNode = NodeAt(path)
+                           Return True
+                       End Function)
+    End Sub
+
+    ''' <summary>The texts of the children of the node at path, in the tree's order.</summary>
+    Public Function ChildNodes(ByVal ParamArray path As String()) As String()
+        Return OnWindowThread(Function() NodeAt(path).Nodes.Cast(Of Infragistics.Win.UltraWinTree.UltraTreeNode).Select(Function(n) n.Text).ToArray())
+    End Function
+
+    ''' <summary>Ends the tree's label edit (as after a new node or Rename) with the text typed.</summary>
+    Public Sub EndLabelEdit(ByVal text As String)
+        OnWindowThread(Function()
+                           Dim tree As TreeView = Manager.ActiveStructureControl.TreeView
+                           TextBoxes(tree).First().Text = text
+                           tree.SelectedNode.EndEdit(False)
+                           Return True
+                       End Function)
+    End Sub
+
+    ''' <summary>The titles of the rows of the active list.</summary>
+    Public Function ListRows() As String()
+        Return OnWindowThread(Function() AllControls(Manager.Form.ActiveListControl).OfType(Of Infragistics.Win.UltraWinGrid.UltraGrid).First().Rows.Cast(Of Infragistics.Win.UltraWinGrid.UltraGridRow).Select(Function(r) CStr(r.Cells("Title").Value)).ToArray())
+    End Function
+
+    ''' <summary>Types text into the detail pane's box of that name (txtTitle, txtDate), as a user does.</summary>
+    Public Sub TypeInDetail(ByVal box As String, ByVal text As String)
+        OnWindowThread(Function()
+                           AllControls(Manager.Form).First(Function(c) c.Name = box AndAlso c.Visible).Text = text
+                           Return True
+                       End Function)
+    End Sub
+
+    ''' <summary>The text of the detail pane's box of that name.</summary>
+    Public Function DetailText(ByVal box As String) As String
+        Return OnWindowThread(Function() AllControls(Manager.Form).First(Function(c) c.Name = box AndAlso c.Visible).Text)
+    End Function
+
+    Private Function AllControls(ByVal parent As Control) As IEnumerable(Of Control)
+        Return parent.Controls.Cast(Of Control).SelectMany(Function(c) {c}.Concat(AllControls(c)))
+    End Function
+
     Private Function OnWindowThread(Of T)(ByVal work As Func(Of T)) As T
         Dim result As IAsyncResult = Manager.Form.BeginInvoke(work)
         If Not result.AsyncWaitHandle.WaitOne(Timeout) Then Throw New TimeoutException("The window did not answer; open windows: " & String.Join(", ", OpenWindows()))
