@@ -60,7 +60,7 @@ Public Class ProgramDriver
                 SyncLock myMessages
                     myMessages.Add(f.Text)
                 End SyncLock
-                f.Controls.OfType(Of Button).Last().PerformClick()
+                Descendants(f).OfType(Of Button).Last().PerformClick()
             ElseIf f.GetType().Name = "DialogForm" AndAlso f.Visible AndAlso myFileAnswer IsNot Nothing Then
                 f.Controls.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = myFileAnswer
                 myFileAnswer = Nothing
@@ -130,7 +130,12 @@ Public Class ProgramDriver
     End Function
 
     Private Function TextBoxes(ByVal parent As Control) As IEnumerable(Of TextBoxBase)
-        Return parent.Controls.OfType(Of TextBoxBase).Concat(parent.Controls.Cast(Of Control).SelectMany(AddressOf TextBoxes))
+        Return Descendants(parent).OfType(Of TextBoxBase)
+    End Function
+
+    ''' <summary>The controls inside a control, at every depth (a message box keeps its buttons in a panel).</summary>
+    Private Function Descendants(ByVal parent As Control) As IEnumerable(Of Control)
+        Return parent.Controls.Cast(Of Control).SelectMany(Function(c) {c}.Concat(Descendants(c)))
     End Function
 
     ''' <summary>
