@@ -260,11 +260,16 @@ Public Class ProgramDriver
     End Function
 
     Private Function AllButtons(ByVal parent As Control) As IEnumerable(Of Button)
-        Return parent.Controls.OfType(Of Button).Where(Function(b) b.Visible).Concat(parent.Controls.Cast(Of Control).SelectMany(AddressOf AllButtons))
+        Return Descendants(parent).OfType(Of Button).Where(Function(b) b.Visible)
     End Function
 
     Private Function TextBoxes(ByVal parent As Control) As IEnumerable(Of TextBoxBase)
-        Return parent.Controls.OfType(Of TextBoxBase).Concat(parent.Controls.Cast(Of Control).SelectMany(AddressOf TextBoxes))
+        Return Descendants(parent).OfType(Of TextBoxBase)
+    End Function
+
+    ''' <summary>The controls inside a control, at every depth (a message box keeps its buttons in a panel).</summary>
+    Private Function Descendants(ByVal parent As Control) As IEnumerable(Of Control)
+        Return parent.Controls.Cast(Of Control).SelectMany(Function(c) {c}.Concat(Descendants(c)))
     End Function
 
     ''' <summary>
