@@ -55,12 +55,14 @@ Public Class ProgramDriver
     End Sub
 
     Private Sub AnswerDialogs(ByVal sender As Object, ByVal e As EventArgs)
-        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-            If f.GetType().Name = "MessageBoxForm" AndAlso f.Visible Then
+        ' A box is listed twice while it is shown, and has its buttons only once it is laid out.
+        For Each f As Form In Application.OpenForms.Cast(Of Form).Distinct().ToList()
+            Dim buttons = f.Controls.OfType(Of Button)
+            If f.GetType().Name = "MessageBoxForm" AndAlso f.Visible AndAlso buttons.Any() Then
                 SyncLock myMessages
                     myMessages.Add(f.Text)
                 End SyncLock
-                f.Controls.OfType(Of Button).Last().PerformClick()
+                buttons.Last().PerformClick()
             ElseIf f.GetType().Name = "DialogForm" AndAlso f.Visible AndAlso myFileAnswer IsNot Nothing Then
                 f.Controls.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = myFileAnswer
                 myFileAnswer = Nothing
@@ -107,6 +109,38 @@ Public Class ProgramDriver
                            Return True
                        End Function)
     End Sub
+
+    ''' <summary>
+    ''' Stores the 30-day evaluation licence (evaluation) or the Basic one as the licence assistant
+    ''' does, and has the program check its licence again; structures opened later have its features.
+    ''' </summary>
+    Public Sub ChooseLicence(ByVal evaluation As Boolean)
+        OnWindowThread(Function()
+                           Dim chosen As New LicenseData With {.LicenseID = ""}
+                           Dim helper As New LicensingHelper
+                           If evaluation Then helper.CreateEvaluationLicense(chosen) Else helper.CreateBasicLicense(chosen)
+                           helper.StoreLicense(chosen, False, Nothing)
+                           Return Manager.LicensingManager.CheckProgramLicense()
+                       End Function)
+    End Sub
+
+    ''' <summary>The path of the document attached to the record the detail pane shows ("" for none).</summary>
+    Public Function CurrentDocPath() As String
+        Return OnWindowThread(Function() Manager.Form.DetailControl.di.DocPath)
+    End Function
+
+    ''' <summary>Selects the first node of the active window's tree with this text, as a click on it does.</summary>
+    Public Sub SelectTreeNode(ByVal text As String)
+        OnWindowThread(Function()
+                           Dim tree = Manager.ActiveStructureControl
+                           tree.SelectNode(AllNodes(tree.TreeView.Nodes).First(Function(n) n.Text = text).Key, False, True, Nothing)
+                           Return True
+                       End Function)
+    End Sub
+
+    Private Function AllNodes(ByVal nodes As Infragistics.Win.UltraWinTree.TreeNodesCollection) As IEnumerable(Of Infragistics.Win.UltraWinTree.UltraTreeNode)
+        Return nodes.Cast(Of Infragistics.Win.UltraWinTree.UltraTreeNode).SelectMany(Function(n) {n}.Concat(AllNodes(n.Nodes)))
+    End Function
 
     ''' <summary>Whether the active window has a structure open.</summary>
     Public Function IsStructureOpen() As Boolean
