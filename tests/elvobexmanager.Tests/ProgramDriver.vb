@@ -180,25 +180,6 @@ Public Class ProgramDriver
         End If
     End Sub
 
-    ''' <summary>
-    ''' Stores the 30-day evaluation licence (evaluation) or the Basic one as the licence assistant
-    ''' does, and has the program check its licence again; structures opened later have its features.
-    ''' </summary>
-    Public Sub ChooseLicence(ByVal evaluation As Boolean)
-        OnWindowThread(Function()
-                           Dim chosen As New LicenseData With {.LicenseID = ""}
-                           Dim helper As New LicensingHelper
-                           If evaluation Then helper.CreateEvaluationLicense(chosen) Else helper.CreateBasicLicense(chosen)
-                           helper.StoreLicense(chosen, False, Nothing)
-                           Return Manager.LicensingManager.CheckProgramLicense()
-                       End Function)
-    End Sub
-
-    ''' <summary>The path of the document attached to the record the detail pane shows ("" for none).</summary>
-    Public Function CurrentDocPath() As String
-        Return OnWindowThread(Function() Manager.Form.DetailControl.di.DocPath)
-    End Function
-
     ''' <summary>Whether the active window has a structure open.</summary>
     Public Function IsStructureOpen() As Boolean
         Return OnWindowThread(Function() Manager.IsProjectLoaded())

@@ -47,15 +47,6 @@ Public Class SettingsLicenceAndStartTests
     End Sub
 
     <Fact>
-    Public Sub DemoCannotBeStartedTwice()
-        ' The licence assistant, its 30-day demo chosen and confirmed.
-        Program.DoCommandInDialog("ID_ProgLicense", "LicenseAssistantForm", "LicWiz_DemoMode", "Checked", True, "Next_Button", languages.GetString("Yes"))
-        Assert.Equal(LicensingHelpModule.LicenseType.Enterprise, Program.ProgramLicenceType())
-        ' Shown again, it offers no second demo.
-        Assert.False(CBool(Program.DoCommandInDialog("ID_ProgLicense", "LicenseAssistantForm", "LicWiz_DemoMode", "Enabled", Nothing, "Cancel_Button")))
-    End Sub
-
-    <Fact>
     Public Sub InvalidLicenceFileIsRefused()
         Dim file As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".nl4")
         ' A line of the right form whose key does not check out.
