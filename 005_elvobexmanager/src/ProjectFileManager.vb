@@ -60,24 +60,12 @@ Friend Class ProjectFileManager
         Dim docFolder As String = pr.DocOperations.DocFolder
         If Not pr.CloseStructure() Then Return
 
-        Dim foi As New FileOpenInfo
-        foi.FilePath = target
-        Try
-            File.Copy(source, target, True)
-            File.SetAttributes(target, FileAttributes.Normal)
-            mySourceOpts = sourceOpts
-            myDocFolder = docFolder
-            FinishNew(foi, False, False)
-        Catch ex As Exception
-            StructureOperations.HandleDBException(ex, pr)
-            DeleteFailedFile(target)
-            pr.OpenStructure(sourcePoi)
-            Return
-        Finally
-            mySourceOpts = Nothing
-            myDocFolder = Nothing
-        End Try
-        pr.OpenStructure(foi)
+        mySourceOpts = sourceOpts
+        myDocFolder = docFolder
+        Dim foi As FileOpenInfo = CopyAsNewStructure(source, target)
+        mySourceOpts = Nothing
+        myDocFolder = Nothing
+        pr.OpenStructure(If(foi, sourcePoi))
     End Sub
 
     ''' <summary>
@@ -246,6 +234,26 @@ Friend Class ProjectFileManager
     End Function
 
     ''' <summary>
+    ''' Copies source to target and finishes the copy as a new structure (OnFinishNew reads the
+    ''' fields the caller set); Nothing when that failed, after the error was shown and the half
+    ''' made file deleted.
+    ''' </summary>
+    Private Function CopyAsNewStructure(ByVal source As String, ByVal target As String) As FileOpenInfo
+        Dim foi As New FileOpenInfo
+        foi.FilePath = target
+        Try
+            File.Copy(source, target, True)
+            File.SetAttributes(target, FileAttributes.Normal)
+            FinishNew(foi, False, False)
+            Return foi
+        Catch ex As Exception
+            StructureOperations.HandleDBException(ex, pr)
+            DeleteFailedFile(target)
+            Return Nothing
+        End Try
+    End Function
+
+    ''' <summary>
     ''' Deletes a file that was left half made; a file that cannot be deleted stays.
     ''' </summary>
     Private Sub DeleteFailedFile(ByVal filePath As String)
@@ -345,22 +353,11 @@ Friend Class ProjectFileManager
         Dim target As String = AskForNewFile(title, folder, title & GlobalDefaultSuffix)
         If target Is Nothing Then Return Nothing
 
-        Dim foi As New FileOpenInfo
-        foi.FilePath = target
-        Try
-            File.Copy(templatePath, target, True)
-            File.SetAttributes(target, FileAttributes.Normal)
-            myNoContent = noContent
-            myDocFolder = projectFolder
-            FinishNew(foi, False, False)
-        Catch ex As Exception
-            StructureOperations.HandleDBException(ex, pr)
-            DeleteFailedFile(target)
-            Return Nothing
-        Finally
-            myNoContent = False
-            myDocFolder = Nothing
-        End Try
+        myNoContent = noContent
+        myDocFolder = projectFolder
+        Dim foi As FileOpenInfo = CopyAsNewStructure(templatePath, target)
+        myNoContent = False
+        myDocFolder = Nothing
         Return foi
     End Function
 
