@@ -16,7 +16,6 @@ Public Class ProgramDriver
 
     Private myThread As Thread
     Private myFileAnswer As String
-    Private myMessageAnswer As String
     Private ReadOnly myMessages As New List(Of String)
 
     ''' <summary>
@@ -63,7 +62,7 @@ Public Class ProgramDriver
                 SyncLock myMessages
                     myMessages.Add(f.Text)
                 End SyncLock
-                If buttons.Any(Function(b) b.Text.Replace("&", "") = myMessageAnswer) Then buttons.First(Function(b) b.Text.Replace("&", "") = myMessageAnswer).PerformClick() Else buttons.Last().PerformClick()
+                buttons.Last().PerformClick()
             ElseIf f.GetType().Name = "DialogForm" AndAlso f.Visible AndAlso myFileAnswer IsNot Nothing Then
                 f.Controls.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = myFileAnswer
                 myFileAnswer = Nothing
@@ -114,11 +113,10 @@ Public Class ProgramDriver
     ''' <summary>
     ''' Runs the command of the tool key; in the dialog of the type dialogType that it shows, sets
     ''' the property of the named control to value (unless value is Nothing) and clicks the named
-    ''' button; message boxes are answered with the button messageAnswer when given. The property's
-    ''' value as the dialog showed it.
+    ''' button. The property's value as the dialog showed it.
     ''' </summary>
     Public Function DoCommandInDialog(ByVal key As String, ByVal dialogType As String, ByVal controlName As String, ByVal propertyName As String,
-                                      ByVal value As Object, ByVal buttonName As String, Optional ByVal messageAnswer As String = Nothing) As Object
+                                      ByVal value As Object, ByVal buttonName As String) As Object
         Dim window As Form = Manager.Form
         Dim command As IAsyncResult = window.BeginInvoke(New Action(Sub() Manager.Menus.DoCommand(key, True)))
         Dim dialog As Form = Nothing
@@ -128,7 +126,6 @@ Public Class ProgramDriver
             dialog = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.GetType().Name = dialogType AndAlso f.Visible)
         End While
         If dialog Is Nothing Then Throw New TimeoutException(dialogType & " was not shown; open windows: " & String.Join(", ", OpenWindows()))
-        myMessageAnswer = messageAnswer
         Dim shown As Object = OnWindowThread(Function()
                                                  Dim target As Control = dialog.Controls.Find(controlName, True).First()
                                                  Dim before As Object = CallByName(target, propertyName, CallType.Get)
@@ -137,7 +134,6 @@ Public Class ProgramDriver
                                                  Return before
                                              End Function)
         If Not command.AsyncWaitHandle.WaitOne(Timeout) Then Throw New TimeoutException("The window did not answer; open windows: " & String.Join(", ", OpenWindows()))
-        myMessageAnswer = Nothing
         window.EndInvoke(command)
         Return shown
     End Function
