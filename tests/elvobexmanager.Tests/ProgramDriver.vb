@@ -7,7 +7,7 @@ Imports System.Threading
 ''' the test: it answers message boxes with their first button and file dialogs with the path a
 ''' test gives, and runs commands on the window's thread as the toolbars do.
 ''' </summary>
-Public Class ProgramDriver
+Partial Public Class ProgramDriver
     Inherits MarshalByRefObject
     Implements IDisposable
 
@@ -19,13 +19,14 @@ Public Class ProgramDriver
     Private ReadOnly myMessages As New List(Of String)
 
     ''' <summary>
-    ''' Stores the free Basic licence as the licence assistant does, then starts the program.
+    ''' Stores the free Basic licence, or the 30-day evaluation (evaluation), as the licence
+    ''' assistant does, then starts the program.
     ''' </summary>
-    Public Shared Function StartWithBasicLicence() As ProgramDriver
+    Public Shared Function StartWithLicence(ByVal evaluation As Boolean) As ProgramDriver
         languages.Initialize()
         Dim chosen As New LicenseData With {.LicenseID = ""}
         Dim helper As New LicensingHelper
-        helper.CreateBasicLicense(chosen)
+        If evaluation Then helper.CreateEvaluationLicense(chosen) Else helper.CreateBasicLicense(chosen)
         helper.StoreLicense(chosen, False, Nothing)
 
         Dim setup As New AppDomainSetup With {.ApplicationBase = AppDomain.CurrentDomain.BaseDirectory,
@@ -276,17 +277,34 @@ Public Class ProgramDriver
     Public Sub Dispose() Implements IDisposable.Dispose
         If IsStructureOpen() Then DoCommand("ID_Close")
         Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree(ProgramLicenceKey, False)
+        ' The program's thread is left waiting in a message: when the runner ends, Mono stops the
+        ' finalizer thread, which the debug build's idle check (GarbageCollectionTracker) would
+        ' wait for without end. Mono aborts the waiting thread then, and the program's handler
+        ' would show that abort in an error box and wait for it to be closed.
+        OnWindowThread(Function()
+                           RemoveHandler Application.ThreadException, AddressOf AppMain.ThreadExceptionHandler
+                           AddHandler Application.ThreadException, Sub(sender, e)
+                                                                   End Sub
+                           Return True
+                       End Function)
+        Manager.Form.BeginInvoke(New Action(Sub() Thread.Sleep(Threading.Timeout.Infinite)))
     End Sub
 End Class
 
 ''' <summary>
 ''' The program, started once for every test class of the collection "program" (a second start in
-''' the same process would find the first as its running instance).
+''' the same process would find the first as its running instance): behind the Basic licence, or
+''' in the test project that defines EVALUATION behind the 30-day evaluation, which reaches the
+''' jobs Basic leaves out (references, list editing).
 ''' </summary>
 Public Class RunningProgram
     Implements IDisposable
 
-    Public ReadOnly Driver As ProgramDriver = ProgramDriver.StartWithBasicLicence()
+#If EVALUATION Then
+    Public ReadOnly Driver As ProgramDriver = ProgramDriver.StartWithLicence(True)
+#Else
+    Public ReadOnly Driver As ProgramDriver = ProgramDriver.StartWithLicence(False)
+#End If
     ''' <summary>The caption of the program's window once it is shown, or Nothing.</summary>
     Public ReadOnly Caption As String = Driver.WaitForMainWindow()
 
