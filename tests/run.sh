@@ -11,7 +11,15 @@ runner="$packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 passed=0
 failed=0
 for dll in tests/*/bin/Debug/net48/*.Tests.dll; do
-    out=$(MONO_IOMAP=all timeout -k 10 900 xvfb-run -a mono "$runner" "$dll" -noshadow 2>&1)
+    log=$(mktemp)
+    MONO_IOMAP=all timeout -k 10 900 xvfb-run -a mono "$runner" "$dll" -noshadow >"$log" 2>&1 &
+    # Under Mono a runner that ran the program can hang while the process ends (the program's
+    # window thread is aborted in a message): once the summary is out, it gets 30 s to end.
+    while kill -0 $! 2>/dev/null && ! grep -q 'Total: [0-9]' "$log"; do sleep 1; done
+    for second in $(seq 30); do kill -0 $! 2>/dev/null && sleep 1; done
+    pkill -f "mono $runner $dll"
+    wait $!
+    out=$(cat "$log")
     echo "$out"
     summary=$(echo "$out" | grep -E 'Total: [0-9]+, Errors: [0-9]+, Failed: [0-9]+, Skipped: [0-9]+' | tail -1)
     if [ -z "$summary" ]; then

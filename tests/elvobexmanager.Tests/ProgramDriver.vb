@@ -277,17 +277,6 @@ Partial Public Class ProgramDriver
     Public Sub Dispose() Implements IDisposable.Dispose
         If IsStructureOpen() Then DoCommand("ID_Close")
         Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree(ProgramLicenceKey, False)
-        ' The program's thread is left waiting in a message: when the runner ends, Mono stops the
-        ' finalizer thread, which the debug build's idle check (GarbageCollectionTracker) would
-        ' wait for without end. Mono aborts the waiting thread then, and the program's handler
-        ' would show that abort in an error box and wait for it to be closed.
-        OnWindowThread(Function()
-                           RemoveHandler Application.ThreadException, AddressOf AppMain.ThreadExceptionHandler
-                           AddHandler Application.ThreadException, Sub(sender, e)
-                                                                   End Sub
-                           Return True
-                       End Function)
-        Manager.Form.BeginInvoke(New Action(Sub() Thread.Sleep(Threading.Timeout.Infinite)))
     End Sub
 End Class
 
