@@ -62,4 +62,71 @@ Public Class DocumentTests
         Assert.StartsWith(Path.GetDirectoryName(structurePath) & "/", attached)
         Assert.Equal("text of letter.txt", File.ReadAllText(attached))
     End Sub
+
+    <Fact>
+    Public Sub DetachRemovesTheDocumentFromTheNode()
+        Dim structurePath As String = NewStructure()
+        Program.DoCommand("ID_ItemFileAttach", NewFile("memo.txt"))
+        Program.DoCommandAnswering("ID_ItemDetach", "Yes")
+        Assert.Equal("", Program.CurrentDocPath())
+        Program.DoCommand("ID_Close")
+        Program.DoCommand("ID_Open", structurePath)
+        Program.SelectTreeNode("memo.txt")
+        Assert.Equal("", Program.CurrentDocPath())
+    End Sub
+
+    <Fact>
+    Public Sub FastAttachMakesANodePerFile()
+        NewStructure()
+        Dim first As String = NewFile("one.txt")
+        Dim second As String = Path.Combine(Path.GetDirectoryName(first), "two.txt")
+        File.WriteAllText(second, "text of two.txt")
+        Program.DoCommand("ID_FastAttachFileBox", """" & first & """ """ & second & """")
+        Assert.Equal({"New node", "one.txt", "two.txt"}, Program.ListRows().OrderBy(Function(t) t))
+    End Sub
+
+    <Fact>
+    Public Sub AFileFromTheInboxIsMovedIntoTheStructureFolder()
+        Dim structurePath As String = NewStructure()
+        Dim inboxFile As String = NewFile("scan.txt")
+        Program.UseFileInbox(Path.GetDirectoryName(inboxFile))
+        Program.ShowListTab("FileInbox")
+        Program.SelectListRows("scan.txt")
+        Program.DoCommand("ListTransportMove")
+        Assert.False(File.Exists(inboxFile))
+        Program.SelectTreeNode("New node")
+        Assert.Contains("scan.txt", Program.ListRows())
+        Assert.True(File.Exists(Path.Combine(Path.GetDirectoryName(structurePath), Program.AutoFolderName(), "scan.txt")))
+    End Sub
+
+    <Fact>
+    Public Sub TheZipExportHoldsTheAttachedFiles()
+        NewStructure()
+        Dim first As String = NewFile("a.txt")
+        Dim second As String = Path.Combine(Path.GetDirectoryName(first), "b.txt")
+        File.WriteAllText(second, "text of b.txt")
+        Program.DoCommand("ID_FastAttachFileBox", """" & first & """ """ & second & """")
+        Program.SelectListRows("a.txt", "b.txt")
+        Program.DoCommand("ID_SendToZip")
+        Dim zipPath As String = New DirectoryInfo(Program.ExportFolder()).GetFiles("*.zip").OrderBy(Function(f) f.LastWriteTime).Last().FullName
+        Using zip As New ICSharpCode.SharpZipLib.Zip.ZipFile(zipPath)
+            Assert.Equal({"a.txt", "b.txt"}, zip.Cast(Of ICSharpCode.SharpZipLib.Zip.ZipEntry).Select(Function(e) e.Name).OrderBy(Function(n) n))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AFileThatNoLongerExistsIsRefusedWithAMessage()
+        NewStructure()
+        Dim inboxFile As String = NewFile("gone.txt")
+        Program.UseFileInbox(Path.GetDirectoryName(inboxFile))
+        Program.ShowListTab("FileInbox")
+        Program.SelectListRows("gone.txt")
+        File.Delete(inboxFile)
+        Dim before As Integer = Program.Messages().Length
+        Program.DoCommand("ListTransportCopy")
+        Assert.Equal(before + 1, Program.Messages().Length)
+        Assert.Equal("Elvobex Manager", Program.Messages().Last())
+        Program.SelectTreeNode("New node")
+        Assert.DoesNotContain("gone.txt", Program.ListRows())
+    End Sub
 End Class

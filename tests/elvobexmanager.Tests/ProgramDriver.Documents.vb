@@ -17,4 +17,57 @@ Partial Public Class ProgramDriver
     Private Function AllNodes(ByVal nodes As Infragistics.Win.UltraWinTree.TreeNodesCollection) As IEnumerable(Of Infragistics.Win.UltraWinTree.UltraTreeNode)
         Return nodes.Cast(Of Infragistics.Win.UltraWinTree.UltraTreeNode).SelectMany(Function(n) {n}.Concat(AllNodes(n.Nodes)))
     End Function
+
+    ''' <summary>
+    ''' Runs the command of the tool key; the message boxes it shows are answered with the button
+    ''' of that text (e.g. "Yes") where they have one.
+    ''' </summary>
+    Public Sub DoCommandAnswering(ByVal key As String, ByVal button As String, Optional ByVal fileAnswer As String = Nothing)
+        myButtonAnswer = button
+        Try
+            DoCommand(key, fileAnswer)
+        Finally
+            myButtonAnswer = Nothing
+        End Try
+    End Sub
+
+    ''' <summary>Shows the list tab of the key (FileInbox, Explorer, History, DocList...) and chooses it.</summary>
+    Public Sub ShowListTab(ByVal key As String)
+        OnWindowThread(Function()
+                           Manager.Form.ListTabControl.DoShowTabTemp(key)
+                           Manager.Form.ListTabControl.GetList(key).Requery()
+                           Return True
+                       End Function)
+    End Sub
+
+    ''' <summary>Selects the rows of the active list with these titles, as clicks with Ctrl do.</summary>
+    Public Sub SelectListRows(ByVal ParamArray titles As String())
+        OnWindowThread(Function()
+                           Dim grid = AllControls(Manager.Form.ActiveListControl).OfType(Of Infragistics.Win.UltraWinGrid.UltraGrid).First()
+                           Dim rows = grid.Rows.Cast(Of Infragistics.Win.UltraWinGrid.UltraGridRow).Where(Function(r) titles.Contains(CStr(r.Cells("Title").Value))).ToList()
+                           grid.ActiveRow = rows.First()
+                           rows.ForEach(Sub(r) r.Selected = True)
+                           Return True
+                       End Function)
+    End Sub
+
+    ''' <summary>The export folder of the options, where exported documents go.</summary>
+    Public Function ExportFolder() As String
+        Return OnWindowThread(Function() Manager.DocOperations.ExportFolder)
+    End Function
+
+    ''' <summary>Makes folder the file inbox of the options and has the open structure use it, as the options dialog does.</summary>
+    Public Sub UseFileInbox(ByVal folder As String)
+        OnWindowThread(Function()
+                           Options.FileInboxFolder = folder
+                           Manager.ProjectOpts.UseFileInboxFolder = True
+                           Manager.Form.ListTabControl.SetTabVisibilityFromOptions()
+                           Return True
+                       End Function)
+    End Sub
+
+    ''' <summary>The name of the open structure's auto folder, where archived documents go.</summary>
+    Public Function AutoFolderName() As String
+        Return OnWindowThread(Function() Manager.DocOperations.AutoFolderName)
+    End Function
 End Class

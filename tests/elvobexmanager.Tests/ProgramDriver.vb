@@ -16,6 +16,7 @@ Partial Public Class ProgramDriver
 
     Private myThread As Thread
     Private myFileAnswer As String
+    Private myButtonAnswer As String
     Private ReadOnly myMessages As New List(Of String)
 
     ''' <summary>
@@ -63,7 +64,7 @@ Partial Public Class ProgramDriver
                 SyncLock myMessages
                     myMessages.Add(f.Text)
                 End SyncLock
-                buttons.Last().PerformClick()
+                Call If(buttons.FirstOrDefault(Function(b) b.Text.Replace("&", "") = myButtonAnswer), buttons.Last()).PerformClick()
             ElseIf f.GetType().Name = "DialogForm" AndAlso f.Visible AndAlso myFileAnswer IsNot Nothing Then
                 f.Controls.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = myFileAnswer
                 myFileAnswer = Nothing

@@ -769,6 +769,8 @@ Partial Friend Class DetailControlClass
 
 
     Public Sub AdaptLayoutToContents()
+        ' The document commands (open, detach...) follow the document of the record shown.
+        mm.Menus.EnableTools(GlobalDeclarations.EnableReasonEnum.AttachedDoc, di.ProviderID <> GlobalDeclarations.ProviderEnum.providerNone)
 
         Select Case di.ProviderID
 

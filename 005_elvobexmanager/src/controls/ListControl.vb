@@ -576,7 +576,6 @@ Friend MustInherit Class ListControl
     ''' </summary>
     Protected Function GetRemainingRow() As UltraGridRow
         Dim index As Integer = GetRemainingRowIndex()
-        If index < 0 Then Return Nothing
         Dim selected As List(Of UltraGridRow) = GetSelectedRows()
         For Each row As UltraGridRow In Grid.Rows
             If selected.Contains(row) Then Continue For
@@ -588,11 +587,12 @@ Friend MustInherit Class ListControl
 
     ''' <summary>
     ''' The index that GetRemainingRow has among the top-level rows once the selected rows are
-    ''' gone (so that it can be activated after they were deleted); -1 when no row remains.
+    ''' gone (so that it can be activated after they were deleted); when no row remains, the
+    ''' count of the rows that remain (no row has that index: the callers check it against the count).
     ''' </summary>
     Protected Function GetRemainingRowIndex() As Integer
         Dim selected As List(Of UltraGridRow) = GetSelectedRows()
-        If selected.Count = 0 Then Return -1
+        If selected.Count = 0 Then Return Grid.Rows.Count
         Dim rows As New List(Of UltraGridRow)
         For Each row As UltraGridRow In Grid.Rows
             rows.Add(row)
@@ -620,7 +620,7 @@ Friend MustInherit Class ListControl
         For i As Integer = first - 1 To 0 Step -1
             If Not selected.Contains(rows(i)) Then Return i
         Next
-        Return -1
+        Return rows.Count - removedBefore
     End Function
 
     ''' <summary>
