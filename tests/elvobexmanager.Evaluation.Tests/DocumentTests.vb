@@ -129,4 +129,14 @@ Public Class DocumentTests
         Program.SelectTreeNode("New node")
         Assert.DoesNotContain("gone.txt", Program.ListRows())
     End Sub
+
+    <Fact>
+    Public Sub ExportedDocumentsAreCopiedIntoADatedFolder()
+        NewStructure()
+        Program.DoCommand("ID_FastAttachFileBox", NewFile("offer.txt"))
+        Program.SelectListRows("offer.txt")
+        Program.DoCommand("ID_ExportDocs")
+        Dim folder As DirectoryInfo = New DirectoryInfo(Program.ExportFolder()).GetDirectories(Date.Today.ToString("yyyyMMdd") & "*").OrderBy(Function(d) d.LastWriteTime).Last()
+        Assert.Equal("text of offer.txt", File.ReadAllText(Path.Combine(folder.FullName, "offer.txt")))
+    End Sub
 End Class

@@ -94,7 +94,11 @@ Friend Class BrowserFileSystem
     End Function
 
     Public Shared Sub ShowExportFolder(ByVal DocPath As String)
-        Shell("explorer.exe """ & DocPath & """", AppWinStyle.NormalFocus)
+        ' As in ShowInExplorer, a failure ends the call silently (there is no Explorer outside Windows).
+        Try
+            Shell("explorer.exe """ & DocPath & """", AppWinStyle.NormalFocus)
+        Catch ex As IO.FileNotFoundException
+        End Try
     End Sub
 
     Public Shared Sub ShowInExplorer(ByVal DocPath As String, ByVal showFolders As Boolean)
