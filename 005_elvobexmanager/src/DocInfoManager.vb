@@ -14,6 +14,7 @@ Imports elvobex.manager.GlobalDeclarations
 ''' </summary>
 Friend Class DocInfoManager
     Inherits DocInfoManagerBase
+    Implements StructureOperation.INewNodeInfoProvider
 
     Protected mm As MainManager
 
@@ -318,6 +319,27 @@ Friend Class DocInfoManager
         SourcePath = rec.SourcePath2
         SetListStructElem(rec.ListElem2, rec.StructElem2)
     End Sub
+#End Region
+
+#Region " One new node "
+    ''' <summary>
+    ''' The entry is the provider of one new node (the attach box links it under each checked
+    ''' node): a copy of it, once.
+    ''' </summary>
+    Private myProvided As Boolean
+
+    Public Sub ProvideDocInfo(ByRef di As DocInfoManager) Implements StructureOperation.INewNodeInfoProvider.ProvideDocInfo
+        di = CType(CreateClone(False), DocInfoManager)
+    End Sub
+
+    Public Function GetNext() As Boolean Implements StructureOperation.INewNodeInfoProvider.GetNext
+        GetNext = Not myProvided
+        myProvided = True
+    End Function
+
+    Public Function GetCount(Optional ByVal recursive As Boolean = False) As Integer Implements StructureOperation.INewNodeInfoProvider.GetCount
+        Return 1
+    End Function
 #End Region
 
 End Class

@@ -41,7 +41,9 @@ Friend Class HTMLEditor
 #End Region
 
 #Region "Protected Declarations"
-  Protected myTextFormat As TextFormat
+  ' An editor whose text has not been set yet (the browser still loading; under Mono it never
+  ' loads) holds the one empty paragraph of ClearText.
+  Protected myTextFormat As TextFormat = TextFormat.HtmlFromEdit
 	''' <summary>
 	''' Dirty is cleared on load and set by the first accepted change.
 	''' </summary>
@@ -524,7 +526,7 @@ Friend Class HTMLEditor
   End Sub
 
   Protected Sub OnDocumentCompleted()
-    If mWB.Document IsNot Nothing And mWB.Document.Body IsNot Nothing Then
+    If mWB.Document IsNot Nothing AndAlso mWB.Document.Body IsNot Nothing Then
       ' Fields are rebound on every completed load, which moves the WithEvents handlers to the new
       ' document.
       mDoc = mWB.Document
@@ -929,7 +931,7 @@ Friend Class HTMLEditor
      System.ComponentModel.DesignerSerializationVisibility.Hidden)> _
   Protected Property BodyHtml() As String
     Get
-      If Me.mWB.Document IsNot Nothing And Me.mWB.Document.Body IsNot Nothing Then
+      If Me.mWB.Document IsNot Nothing AndAlso Me.mWB.Document.Body IsNot Nothing Then
         ' Original text is returned exactly. Other formats pass through RemoveNbsps on both read
         ' and write.
         If myTextFormat <> TextFormat.Original Then
@@ -959,13 +961,13 @@ Friend Class HTMLEditor
    System.ComponentModel.DesignerSerializationVisibility.Hidden), _
     System.ComponentModel.Browsable(False)> Protected Property BodyText() As String
     Get
-      If Me.mWB.Document IsNot Nothing And Me.mWB.Document.Body IsNot Nothing Then
+      If Me.mWB.Document IsNot Nothing AndAlso Me.mWB.Document.Body IsNot Nothing Then
         Return Me.mWB.Document.Body.InnerText
       End If
       Return String.Empty
     End Get
     Set(ByVal value As String)
-      If Me.mWB.Document IsNot Nothing And Me.mWB.Document.Body IsNot Nothing Then
+      If Me.mWB.Document IsNot Nothing AndAlso Me.mWB.Document.Body IsNot Nothing Then
         currentHtml = Me.mWB.Document.Body.InnerHtml
         Me.mWB.Document.Body.InnerText = value
         Try

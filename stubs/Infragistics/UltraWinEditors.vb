@@ -145,6 +145,7 @@ Namespace Infragistics.Win.UltraWinEditors
         Public Property Value() As Object
             Get
                 If SelectedIndex >= 0 Then Return mItems(SelectedIndex).DataValue
+                If MyBase.DropDownStyle = ComboBoxStyle.DropDownList Then Return Nothing
                 Return Text
             End Get
             Set(ByVal value As Object)

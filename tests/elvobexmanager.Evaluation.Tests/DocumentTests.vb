@@ -139,4 +139,15 @@ Public Class DocumentTests
         Dim folder As DirectoryInfo = New DirectoryInfo(Program.ExportFolder()).GetDirectories(Date.Today.ToString("yyyyMMdd") & "*").OrderBy(Function(d) d.LastWriteTime).Last()
         Assert.Equal("text of offer.txt", File.ReadAllText(Path.Combine(folder.FullName, "offer.txt")))
     End Sub
+
+    <Fact>
+    Public Sub TheAttachBoxLinksTheDocumentUnderTheCheckedNode()
+        NewStructure()
+        Program.DoCommand("ID_FastAttachFileBox", NewFile("plan.txt"))
+        Program.SelectListRows("plan.txt")
+        Program.DoCommand("ID_Multilink")
+        Assert.Equal({"New node"}, Program.LinkInAttachBox("New node"))
+        Program.SelectTreeNode("New node")
+        Assert.Equal(2, Program.ListRows().Count(Function(t) t = "plan.txt"))
+    End Sub
 End Class

@@ -70,4 +70,20 @@ Partial Public Class ProgramDriver
     Public Function AutoFolderName() As String
         Return OnWindowThread(Function() Manager.DocOperations.AutoFolderName)
     End Function
+
+    ''' <summary>
+    ''' In the attach box that is shown, checks the tree's nodes with these texts and clicks Link,
+    ''' as a user does; the texts of its checked nodes.
+    ''' </summary>
+    Public Function LinkInAttachBox(ByVal ParamArray texts As String()) As String()
+        Return OnWindowThread(Function()
+                                  Dim box = Manager.AttachForm
+                                  For Each node In AllNodes(box.StructureControl.TreeView.Nodes).Where(Function(n) texts.Contains(n.Text))
+                                      node.CheckedState = CheckState.Checked
+                                  Next
+                                  Dim checkedTexts As String() = AllNodes(box.StructureControl.TreeView.Nodes).Where(Function(n) n.CheckedState = CheckState.Checked).Select(Function(n) n.Text).ToArray()
+                                  box.LinkButton.PerformClick()
+                                  Return checkedTexts
+                              End Function)
+    End Function
 End Class
