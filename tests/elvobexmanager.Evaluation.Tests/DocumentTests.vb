@@ -150,4 +150,11 @@ Public Class DocumentTests
         Program.SelectTreeNode("New node")
         Assert.Equal(2, Program.ListRows().Count(Function(t) t = "plan.txt"))
     End Sub
+
+    <Fact>
+    Public Sub TheHoverButtonOfAnOpenStructureOpensTheAttachBox()
+        NewStructure()
+        Assert.True(Program.ClickHoverButton())
+        Assert.True(Program.IsAttachBoxShown())
+    End Sub
 End Class

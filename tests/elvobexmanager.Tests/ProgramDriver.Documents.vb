@@ -86,4 +86,23 @@ Partial Public Class ProgramDriver
                                   Return checkedTexts
                               End Function)
     End Function
+
+    ''' <summary>
+    ''' Clicks the middle of the desktop hover button with the left mouse button; whether the
+    ''' button was shown then.
+    ''' </summary>
+    Public Function ClickHoverButton() As Boolean
+        Return OnWindowThread(Function()
+                                  Dim button As Form = AppMain.Hub.HoverButton
+                                  Dim middle As New MouseEventArgs(MouseButtons.Left, 1, button.ClientSize.Width \ 2, button.ClientSize.Height \ 2, 0)
+                                  Dim shown As Boolean = button.Visible
+                                  GetType(Control).GetMethod("OnMouseUp", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(button, {middle})
+                                  Return shown
+                              End Function)
+    End Function
+
+    ''' <summary>Whether the attach box of the active window is shown.</summary>
+    Public Function IsAttachBoxShown() As Boolean
+        Return OnWindowThread(Function() Manager.AttachForm IsNot Nothing AndAlso Manager.AttachForm.Visible)
+    End Function
 End Class
