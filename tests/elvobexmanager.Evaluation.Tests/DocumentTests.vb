@@ -157,4 +157,22 @@ Public Class DocumentTests
         Assert.True(Program.ClickHoverButton())
         Assert.True(Program.IsAttachBoxShown())
     End Sub
+
+    <Fact>
+    Public Sub AnOpenedDocumentBecomesTheCurrentRecentDocument()
+        NewStructure()
+        Program.DoCommand("ID_ItemFileAttach", NewFile("minutes.txt"))
+        Program.DoCommand("ID_ItemFileOpen")
+        Assert.Equal(Program.CurrentDocPath(), Program.CurrentRecentDocPath())
+    End Sub
+
+    <Fact>
+    Public Sub OpeningADocumentWhoseFileIsGoneShowsNotFound()
+        NewStructure()
+        Program.DoCommand("ID_ItemFileAttach", NewFile("lost.txt"))
+        File.Delete(Native(Program.CurrentDocPath()))
+        Program.DoCommand("ID_ItemFileOpen")
+        Assert.Equal("File not found", Program.Messages().Last())
+        Assert.NotEqual(Program.CurrentDocPath(), Program.CurrentRecentDocPath())
+    End Sub
 End Class

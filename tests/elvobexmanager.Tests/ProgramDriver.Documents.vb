@@ -105,4 +105,9 @@ Partial Public Class ProgramDriver
     Public Function IsAttachBoxShown() As Boolean
         Return OnWindowThread(Function() Manager.AttachForm IsNot Nothing AndAlso Manager.AttachForm.Visible)
     End Function
+
+    ''' <summary>The path of the current document of the recent-documents combo ("" for none).</summary>
+    Public Function CurrentRecentDocPath() As String
+        Return OnWindowThread(Function() If(Manager.Form.AttachUi.CurrentDoc Is Nothing, "", Manager.Form.AttachUi.CurrentDoc.DocPath))
+    End Function
 End Class
