@@ -175,4 +175,16 @@ Public Class DocumentTests
         Assert.Equal("File not found", Program.Messages().Last())
         Assert.NotEqual(Program.CurrentDocPath(), Program.CurrentRecentDocPath())
     End Sub
+
+    <Fact>
+    Public Sub AFileDeletedInTheInboxIsGone()
+        NewStructure()
+        Dim inboxFile As String = NewFile("draft.txt")
+        Program.UseFileInbox(Path.GetDirectoryName(inboxFile))
+        Program.ShowListTab("FileInbox")
+        Program.SelectListRows("draft.txt")
+        Program.DoCommandAnswering("ListDocDelete", "Yes")
+        Assert.False(File.Exists(inboxFile))
+        Assert.DoesNotContain("draft.txt", Program.ListRows())
+    End Sub
 End Class
