@@ -187,4 +187,17 @@ Public Class DocumentTests
         Assert.False(File.Exists(inboxFile))
         Assert.DoesNotContain("draft.txt", Program.ListRows())
     End Sub
+
+    <Fact>
+    Public Sub TheExplorerListOpensAFolderAndGoesUpAgain()
+        NewStructure()
+        Program.DoCommand("ID_ItemFileAttach", NewFile("note.txt"))
+        Dim archive As String = Program.AutoFolderName()
+        Program.ShowListTab("Explorer")
+        Program.SelectListRows(archive)
+        Program.DoCommand("ID_ItemFileOpen")
+        Assert.Equal({"note.txt"}, Program.ListRows())
+        Program.DoCommand("ID_FolderUp")
+        Assert.Contains(archive, Program.ListRows())
+    End Sub
 End Class
