@@ -66,6 +66,8 @@ Partial Friend Class MenuManager
                 FindWhatTool = CType(Toolbars.Tools("ID_FindWhat"), ComboBoxTool)
                 EnableLicenseTools()
                 EnableTools(EnableReasonEnum.PdfViewerInstalled, Not Util.IsBlank(apps.AppAcrobat.GetPdfViewerPath()))
+                ' The Send To menu holds the entries of the user's Send To folder (ID_SendToItem1...).
+                InfragisticsHelper.PopulateSendToMenu(CType(Toolbars.Tools("ID_SendToMenu"), PopupMenuTool))
                 EnableBackupTools()
                 InitDb(False)
             Case NfEvent.EventTypeEnum.StartDB
