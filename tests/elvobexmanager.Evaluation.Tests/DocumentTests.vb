@@ -159,11 +159,12 @@ Public Class DocumentTests
     End Sub
 
     <Fact>
-    Public Sub AnOpenedDocumentBecomesTheCurrentRecentDocument()
+    Public Sub AnOpenedDocumentIsInTheHistory()
         NewStructure()
         Program.DoCommand("ID_ItemFileAttach", NewFile("minutes.txt"))
         Program.DoCommand("ID_ItemFileOpen")
-        Assert.Equal(Program.CurrentDocPath(), Program.CurrentRecentDocPath())
+        Program.ShowListTab("History")
+        Assert.Contains("minutes.txt", Program.ListRows())
     End Sub
 
     <Fact>
@@ -193,11 +194,21 @@ Public Class DocumentTests
         NewStructure()
         Program.DoCommand("ID_ItemFileAttach", NewFile("note.txt"))
         Dim archive As String = Program.AutoFolderName()
-        Program.ShowListTab("Explorer")
+        Program.ShowListTab("Explorer", True)
         Program.SelectListRows(archive)
         Program.DoCommand("ID_ItemFileOpen")
         Assert.Equal({"note.txt"}, Program.ListRows())
         Program.DoCommand("ID_FolderUp")
         Assert.Contains(archive, Program.ListRows())
+    End Sub
+
+    <Fact>
+    Public Sub ViewOriginalOpensTheFileTheArchivedCopyCameFrom()
+        NewStructure()
+        Program.DoCommand("ID_FastAttachFileBox", NewFile("source.txt"))
+        Program.SelectListRows("source.txt")
+        Program.DoCommand("ID_ViewOriginal")
+        Program.ShowListTab("ExtHistory")
+        Assert.Contains("source.txt", Program.ListRows())
     End Sub
 End Class

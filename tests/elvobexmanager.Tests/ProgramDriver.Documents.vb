@@ -31,11 +31,14 @@ Partial Public Class ProgramDriver
         End Try
     End Sub
 
-    ''' <summary>Shows the list tab of the key (FileInbox, Explorer, History, DocList...) and chooses it.</summary>
-    Public Sub ShowListTab(ByVal key As String)
+    ''' <summary>
+    ''' Shows the list tab of the key (FileInbox, Explorer, History...) and chooses it; reread: its
+    ''' list is read anew first (a folder list shows the files made since).
+    ''' </summary>
+    Public Sub ShowListTab(ByVal key As String, Optional ByVal reread As Boolean = False)
         OnWindowThread(Function()
+                           If reread Then Manager.Form.ListTabControl.GetList(key).Requery()
                            Manager.Form.ListTabControl.DoShowTabTemp(key)
-                           Manager.Form.ListTabControl.GetList(key).Requery()
                            Return True
                        End Function)
     End Sub
