@@ -211,4 +211,17 @@ Public Class DocumentTests
         Program.ShowListTab("ExtHistory")
         Assert.Contains("source.txt", Program.ListRows())
     End Sub
+
+    <Fact>
+    Public Sub TheDocListShowsEachNodeOfTheDocument()
+        NewStructure()
+        Program.DoCommand("ID_FastAttachFileBox", NewFile("budget.txt"))
+        Program.SelectListRows("budget.txt")
+        Program.DoCommand("ID_Multilink")
+        Program.LinkInAttachBox("New node")
+        Program.SelectTreeNode("New node")
+        Program.SelectListRows("budget.txt")
+        Program.DoCommand("ID_ManageDocument")
+        Assert.Equal({"New node", "New node"}, Program.GroupedListRows())
+    End Sub
 End Class

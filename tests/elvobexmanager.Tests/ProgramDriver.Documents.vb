@@ -113,4 +113,9 @@ Partial Public Class ProgramDriver
     Public Function CurrentRecentDocPath() As String
         Return OnWindowThread(Function() If(Manager.Form.AttachUi.CurrentDoc Is Nothing, "", Manager.Form.AttachUi.CurrentDoc.DocPath))
     End Function
+
+    ''' <summary>The titles of the rows in the groups of the active list (the document list groups its rows by document).</summary>
+    Public Function GroupedListRows() As String()
+        Return OnWindowThread(Function() AllControls(Manager.Form.ActiveListControl).OfType(Of Infragistics.Win.UltraWinGrid.UltraGrid).First().Rows.OfType(Of Infragistics.Win.UltraWinGrid.UltraGridGroupByRow).SelectMany(Function(g) g.Rows.Cast(Of Infragistics.Win.UltraWinGrid.UltraGridRow)).Select(Function(r) CStr(r.Cells("Title").Value)).ToArray())
+    End Function
 End Class
