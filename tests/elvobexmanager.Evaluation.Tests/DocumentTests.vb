@@ -164,7 +164,7 @@ Public Class DocumentTests
         Program.DoCommand("ID_ItemFileAttach", NewFile("minutes.txt"))
         Program.DoCommand("ID_ItemFileOpen")
         Program.ShowListTab("History")
-        Assert.Contains("minutes.txt", Program.ListRows())
+        Assert.Contains("minutes.txt", Program.ListRowsWith("minutes.txt"))
     End Sub
 
     <Fact>
@@ -197,9 +197,9 @@ Public Class DocumentTests
         Program.ShowListTab("Explorer", True)
         Program.SelectListRows(archive)
         Program.DoCommand("ID_ItemFileOpen")
-        Assert.Equal({"note.txt"}, Program.ListRows())
+        Assert.Equal({"note.txt"}, Program.ListRowsWith("note.txt"))
         Program.DoCommand("ID_FolderUp")
-        Assert.Contains(archive, Program.ListRows())
+        Assert.Contains(archive, Program.ListRowsWith(archive))
     End Sub
 
     <Fact>
@@ -209,7 +209,7 @@ Public Class DocumentTests
         Program.SelectListRows("source.txt")
         Program.DoCommand("ID_ViewOriginal")
         Program.ShowListTab("ExtHistory")
-        Assert.Contains("source.txt", Program.ListRows())
+        Assert.Contains("source.txt", Program.ListRowsWith("source.txt"))
     End Sub
 
     <Fact>

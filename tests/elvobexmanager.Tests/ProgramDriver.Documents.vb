@@ -43,8 +43,23 @@ Partial Public Class ProgramDriver
                        End Function)
     End Sub
 
+    ''' <summary>
+    ''' The titles of the active list's rows once they hold title (folder and history lists are
+    ''' read in the background), or as they are after 10 seconds.
+    ''' </summary>
+    Public Function ListRowsWith(ByVal title As String) As String()
+        Dim until As Date = Date.Now.AddSeconds(10)
+        Dim rows As String() = ListRows()
+        While Not rows.Contains(title) AndAlso Date.Now < until
+            Threading.Thread.Sleep(200)
+            rows = ListRows()
+        End While
+        Return rows
+    End Function
+
     ''' <summary>Selects the rows of the active list with these titles, as clicks with Ctrl do.</summary>
     Public Sub SelectListRows(ByVal ParamArray titles As String())
+        ListRowsWith(titles.Last())
         OnWindowThread(Function()
                            Dim grid = AllControls(Manager.Form.ActiveListControl).OfType(Of Infragistics.Win.UltraWinGrid.UltraGrid).First()
                            Dim rows = grid.Rows.Cast(Of Infragistics.Win.UltraWinGrid.UltraGridRow).Where(Function(r) titles.Contains(CStr(r.Cells("Title").Value))).ToList()
