@@ -1,0 +1,175 @@
+Imports System.IO
+
+''' <summary>
+''' The structure file jobs from the main window's commands (File menu and Tools > Compact), on
+''' structures made by the test (File > New from the template: a root "Structure" with one child
+''' "New node").
+''' </summary>
+<Collection("program")>
+Public Class StructureFileTests
+    Implements IDisposable
+
+    Private ReadOnly Program As ProgramDriver
+    Private ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+
+    Public Sub New(ByVal running As RunningProgram)
+        Program = running.Driver
+        Directory.CreateDirectory(Folder)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Program.SetBackupFolder(Nothing, False)
+        If Program.IsStructureOpen() Then Program.DoCommand("ID_Close")
+    End Sub
+
+    ''' <summary>A new structure of that name in the test's folder, open; its path.</summary>
+    Private Function NewStructure(ByVal name As String) As String
+        Dim filePath As String = Path.Combine(Folder, name & ".nf4")
+        Program.DoCommand("ID_New", filePath)
+        Return filePath
+    End Function
+
+    ''' <summary>A new node after "New node", with that title.</summary>
+    Private Sub AddNode(ByVal title As String)
+        Program.SelectNode("Structure", "New node")
+        Program.DoCommand("ID_NodeNew")
+        Program.EndLabelEdit(title)
+    End Sub
+
+    <Fact>
+    Public Sub SaveAsGivesAFileThatOpensWithTheSameNodes()
+        NewStructure("Original")
+        AddNode("Copied")
+        Dim copy As String = Path.Combine(Folder, "Copy.nf4")
+        Program.DoCommand("ID_SaveAs", copy)
+        Assert.Equal(copy, Program.StructureFile())
+        Program.DoCommand("ID_Close")
+        Program.DoCommand("ID_Open", copy)
+        Assert.Equal({"New node", "Copied"}, Program.ChildNodes("Structure"))
+    End Sub
+
+    <Fact>
+    Public Sub BackupMadeOnCloseIsRestored()
+        Dim filePath As String = NewStructure("Backed up")
+        Dim backups As String = Path.Combine(Folder, "Backups")
+        Program.SetBackupFolder(backups, True)
+        AddNode("Kept")
+        Program.DoCommand("ID_Close")
+        Dim backup As String = Path.Combine(backups, "Backed up.nf4")
+        Assert.True(File.Exists(backup))
+
+        File.Delete(filePath)
+        Program.DoCommandAnsweringFiles("ID_RestoreBackup", backup, filePath)
+        Assert.Equal(filePath, Program.StructureFile())
+        Assert.Equal({"New node", "Kept"}, Program.ChildNodes("Structure"))
+    End Sub
+
+    <Fact>
+    Public Sub OpenBackupFolderShowsTheFolder()
+        ' The desktop's opener (xdg-open) shows the folder; here one that notes what it was given.
+        Dim shown As String = Path.Combine(Folder, "shown.txt")
+        File.WriteAllText(Path.Combine(Folder, "xdg-open"), "#!/bin/sh" & vbLf & "echo ""$1"" > """ & shown & """" & vbLf)
+        Diagnostics.Process.Start("chmod", "+x """ & Path.Combine(Folder, "xdg-open") & """").WaitForExit()
+        Dim searchPath As String = Environment.GetEnvironmentVariable("PATH")
+        Environment.SetEnvironmentVariable("PATH", Folder & Path.PathSeparator & searchPath)
+        Try
+            Dim backups As String = Path.Combine(Folder, "Backups")
+            Directory.CreateDirectory(backups)
+            Program.SetBackupFolder(backups, False)
+            NewStructure("Shown")
+            Program.DoCommand("ID_OpenBackupFolder")
+            Dim until As Date = Date.Now.AddSeconds(10)
+            While Not File.Exists(shown) AndAlso Date.Now < until
+                Threading.Thread.Sleep(200)
+            End While
+            Assert.Equal(backups, File.ReadAllText(shown).Trim())
+        Finally
+            Environment.SetEnvironmentVariable("PATH", searchPath)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub CompactionKeepsTheNodes()
+        NewStructure("Compacted")
+        AddNode("Kept")
+        Program.DoCommand("ID_FileCompact")
+        Assert.True(Program.IsStructureOpen())
+        Assert.Equal({"New node", "Kept"}, Program.ChildNodes("Structure"))
+    End Sub
+
+    <Fact>
+    Public Sub ReadOnlyOpenRefusesAnEdit()
+        Dim filePath As String = NewStructure("Read only")
+        Program.DoCommand("ID_Close")
+        Program.DoCommand("ID_OpenReadOnly", filePath)
+        Assert.Contains(languages.GetString(671), Program.WindowCaption())
+        Program.SelectNode("Structure", "New node")
+        Program.DoCommand("ID_NodeNew")
+        Assert.Equal({"New node"}, Program.ChildNodes("Structure"))
+    End Sub
+
+    <Fact>
+    Public Sub RecentFileReopens()
+        Dim first As String = NewStructure("First")
+        Dim second As String = NewStructure("Second")
+        Program.DoCommand("ID_MRU2")
+        Assert.Equal(first, Program.StructureFile())
+        Program.DoCommand("ID_MRU2")
+        Assert.Equal(second, Program.StructureFile())
+    End Sub
+
+    <Fact>
+    Public Sub PasswordIsAskedOnOpen()
+        Dim filePath As String = NewStructure("Locked")
+        Program.DoCommandFillingForms("ID_Password", "PasswordForm", Nothing, {"secret", "secret"})
+        Program.DoCommand("ID_Close")
+        Program.DoCommandFillingForms("ID_Open", "Form", filePath, {"secret"})
+        Assert.True(Program.IsStructureOpen())
+    End Sub
+
+    <Fact>
+    Public Sub WrongPasswordIsAskedAgainAndNoneCancelsTheOpen()
+        Dim filePath As String = NewStructure("Locked")
+        Program.DoCommandFillingForms("ID_Password", "PasswordForm", Nothing, {"secret", "secret"})
+        Program.DoCommand("ID_Close")
+        Program.DoCommandFillingForms("ID_Open", "Form", filePath, {"wrong"}, {""})
+        Assert.False(Program.IsStructureOpen())
+    End Sub
+
+    <Fact>
+    Public Sub PropertiesAreStoredInTheStructure()
+        Dim filePath As String = NewStructure("Described")
+        Program.DoCommandFillingForms("ID_FileProperties", "StructurePropertiesForm", Nothing, {Nothing, "Ann Author"})
+        Program.DoCommand("ID_Close")
+        Program.DoCommand("ID_Open", filePath)
+        Dim shown As String() = Program.DoCommandFillingForms("ID_FileProperties", "StructurePropertiesForm", Nothing, New String() {})
+        Assert.Equal("Ann Author", shown(1))
+    End Sub
+
+    <Fact>
+    Public Sub NextWindowMovesTheFocusToTheNextPane()
+        NewStructure("Panes")
+        Program.SelectNode("Structure", "New node")
+        Assert.Equal("tree", Program.FocusedPane())
+        Program.DoCommand("ID_NextWindow")
+        Assert.NotEqual("tree", Program.FocusedPane())
+    End Sub
+
+    <Fact>
+    Public Sub SecondStructureOpensInAWindowOfItsOwn()
+        Dim first As String = NewStructure("First window")
+        Program.DoCommand("ID_Close")
+        Dim second As String = NewStructure("Second window")
+        Program.DoCommand("ID_Close")
+        Program.DoCommand("ID_Open", first)
+        Assert.True(Program.StartNewWindow({second}))
+        Try
+            Assert.Equal({first, second}, Program.WindowFiles())
+            ' A structure open in a window is not opened a second time: its window comes forward.
+            Program.DoCommand("ID_Open", first)
+            Assert.Equal({first, second}, Program.WindowFiles())
+        Finally
+            Program.CloseOtherWindows()
+        End Try
+    End Sub
+End Class
