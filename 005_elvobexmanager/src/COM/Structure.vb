@@ -620,7 +620,7 @@ EndInetSync:
         StartGetHyperlink(info)
 
         With info
-            itemGUID = .ItemGUID.ToString("B")
+            itemGUID = .ItemGUID?.ToString("B")
             nodeID = .NodeID
             title = .Title
         End With

@@ -2131,8 +2131,8 @@ Friend Class DbListControl
             hi.ItemGUID = GetCurItemGuid()
             ' The node id of the active row.
             hi.NodeID = Me.GetCurNodeID()
-            ' Reads the title from a fresh DI.
-            hi.Title = GetCurrentDI.DisplayName
+            ' Reads the title from a fresh DI (none without an active row).
+            hi.Title = GetCurrentDI()?.DisplayName
         Catch ex As Exception
             StructureOperations.HandleDBException(ex, mm)
         End Try
