@@ -72,10 +72,9 @@ Public Module GlobalDeclarations
             ' Rnd sequence.
             Randomize()
 
-            ' Thread.Name can be assigned only once; a second assignment throws
-            ' InvalidOperationException, which this Catch does not handle. This routine must
-            ' therefore run only once per process.
-            GlobalUIThread.Name = "UIThread"
+            ' Thread.Name can be assigned only once: a thread already named (the one a NormApp made
+            ' through COM starts the program on) keeps its name.
+            If GlobalUIThread.Name Is Nothing Then GlobalUIThread.Name = "UIThread"
 
             ' Must run before the overlay setup below, which reads Images.IconOverlayHardlink
             ' and Images.IconOverlayShortcut.

@@ -5,7 +5,10 @@
 Module ComClient
     Private WithEvents App As NormApp
 
+    <MTAThread>
     Sub Main(ByVal args() As String)
+        ' The program's string table, which its Main loads first, before NormApp's notices need it.
+        elvobex.manager.languages.Initialize()
         App = CType(CreateObject("NormMgr4.NormApp"), NormApp)
         Dim norm As INormApp = App
         ' A structure file is opened as Windows opens one for GetObject(file): a new Structure loads it.

@@ -126,7 +126,11 @@ Namespace COM
          End Try
          If ProcessLaunchedByCOM = True Then
             MsgBox2(Nothing, "Die Anwendung wurde über COM gestartet. Dies ist derzeit nicht vorgesehen. Bitte an Elvobex berichten.", MsgBoxStyle.OkOnly)
-            System.Threading.Thread.CurrentThread.ApartmentState = ApartmentState.STA
+            Try
+               System.Threading.Thread.CurrentThread.ApartmentState = ApartmentState.STA
+            Catch ex As ThreadStateException
+               ' Mono refuses a started thread's apartment change, which the Framework ignores.
+            End Try
             Dim th As New Thread(AddressOf LaunchApp)
             ' A foreground thread keeps the process alive while the application runs, even after
             ' the thread that created this object returns.
