@@ -1,0 +1,100 @@
+Imports System.IO
+
+''' <summary>
+''' Search in the structure and in its documents, import from Word, export to
+''' HTML and to Word, each through the program's commands. Word's key is made as Word's setup does.
+''' </summary>
+<Collection("program")>
+Public Class SearchImportExportTests
+    Implements IDisposable
+
+    Private ReadOnly Program As ProgramDriver
+    Private ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+
+    Public Sub New(ByVal running As RunningProgram)
+        Program = running.Driver
+        Program.RegisterWord()
+        Directory.CreateDirectory(Folder)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If Program.IsStructureOpen() Then Program.DoCommand("ID_Close")
+    End Sub
+
+    ''' <summary>
+    ''' A Word document of three headings at two levels, each with its text: Alpha (text holding
+    ''' "contract") with Beta below it, then Gamma (text holding "contract"); its path.
+    ''' </summary>
+    Private Function ThreeHeadings() As String
+        Dim docPath As String = Path.Combine(Folder, "three.doc")
+        File.WriteAllLines(docPath, {"1" & vbTab & "Alpha", "10" & vbTab & "Alpha text of the contract",
+                                     "2" & vbTab & "Beta", "10" & vbTab & "Beta text",
+                                     "1" & vbTab & "Gamma", "10" & vbTab & "Gamma text of the contract"})
+        Return docPath
+    End Function
+
+    ''' <summary>A new structure, the Word document of three headings inserted under its first node.</summary>
+    Private Sub NewStructureFromWord()
+        Program.DoCommand("ID_New", Path.Combine(Folder, "s.nf4"))
+        Program.SelectTreeNode("New node")
+        Program.ImportFromWord(ThreeHeadings(), False)
+    End Sub
+
+    <Fact>
+    Public Sub WordHeadingsBecomeTheTree()
+        NewStructureFromWord()
+        Assert.Equal({"Structure", "  New node", "    Alpha", "      Beta", "    Gamma"}, Program.TreeNodes())
+    End Sub
+
+    <Fact>
+    Public Sub SearchFindsTheTwoNodesByAWordInTheirNotesAndNoneForAMissingWord()
+        NewStructureFromWord()
+        Program.Search("contract")
+        Assert.Equal("""contract"" (2)", Program.ActiveListTab())
+        Assert.Equal({"Alpha", "Gamma"}, Program.ListRows().OrderBy(Function(t) t))
+        Program.Search("nowhere")
+        Assert.Equal("""nowhere"" (0)", Program.ActiveListTab())
+    End Sub
+
+    <Fact>
+    Public Sub AnEmptySearchTextSearchesNothing()
+        NewStructureFromWord()
+        Program.Search("")
+        Assert.DoesNotContain("(", Program.ActiveListTab())
+    End Sub
+
+    <Fact>
+    Public Sub DocumentSearchFindsTheFileHoldingAWord()
+        Program.DoCommand("ID_New", Path.Combine(Folder, "d.nf4"))
+        Program.SelectTreeNode("New node")
+        Dim outside As String = Path.Combine(Directory.CreateDirectory(Path.Combine(Folder, "outside")).FullName, "zebra.txt")
+        File.WriteAllText(outside, "a letter about the zebra")
+        Program.DoCommand("ID_ItemFileAttach", outside)
+        Program.Search("zebra", True)
+        Assert.Equal("""zebra"" (1)", Program.ActiveListTab())
+        Assert.Equal({"zebra.txt"}, Program.ListRows())
+    End Sub
+
+    <Fact>
+    Public Sub HtmlExportHoldsEveryNodeTitleInTreeOrder()
+        NewStructureFromWord()
+        Dim htmlPath As String = Path.Combine(Folder, "out.htm")
+        Program.Export(True, htmlPath)
+        Dim html As String = File.ReadAllText(htmlPath)
+        Dim positions As Integer() = {"Alpha", "Beta", "Gamma"}.Select(Function(t) html.IndexOf(t)).ToArray()
+        Assert.DoesNotContain(-1, positions)
+        Assert.Equal(positions.OrderBy(Function(p) p), positions)
+    End Sub
+
+    <Fact>
+    Public Sub WordExportReadBackGivesTheHeadings()
+        NewStructureFromWord()
+        Dim docPath As String = Path.Combine(Folder, "out.doc")
+        Program.Export(False, docPath)
+        Program.DoCommand("ID_Close")
+        Program.DoCommand("ID_New", Path.Combine(Folder, "back.nf4"))
+        Program.SelectTreeNode("New node")
+        Program.ImportFromWord(docPath, False)
+        Assert.Equal({"Structure", "  New node", "    New node", "      Alpha", "        Beta", "      Gamma"}, Program.TreeNodes())
+    End Sub
+End Class
