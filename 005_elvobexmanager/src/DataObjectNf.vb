@@ -41,17 +41,23 @@ Friend Class DataObjectNf
         Me.ForDragging = forDragging
     End Sub
 
+    ''' <summary>
+    ''' The data of a format; a format held without data answers with an empty string, not
+    ''' Nothing: Mono's clipboard asks for every format when the object is set, and takes Nothing
+    ''' as "clear the clipboard".
+    ''' </summary>
     Public Overrides Function GetData(ByVal format As String, ByVal autoConvert As Boolean) As Object
         If format = SignalSuccessFormat Then
             RaiseEvent OperationComplete(OperationResultEnum.Success)
-            Return Nothing
+            Return String.Empty
         ElseIf format = SignalFailureFormat Then
             RaiseEvent OperationComplete(OperationResultEnum.Failure)
-            Return Nothing
+            Return String.Empty
         End If
         Dim data As Object = MyBase.GetData(format, autoConvert)
         If data Is Nothing AndAlso GetDataPresent(format, False) Then
             RaiseEvent DataRequested(format, data)
+            If data Is Nothing Then Return String.Empty
         End If
         Return data
     End Function

@@ -589,14 +589,14 @@ Partial Friend Class MainManager
 
 	Public Function IsFocusOnList() As Boolean
 
-		If Form.ActiveForm IsNot Form OrElse Not Form.ListTabControl.ContainsFocus OrElse Form.ActiveListControl.IsEditing Then Return False
+		If Not Form.ContainsFocus OrElse Not Form.ListTabControl.ContainsFocus OrElse Form.ActiveListControl.IsEditing Then Return False
 		Return True
 
 	End Function
 
 	Public Function IsFocusOnTree() As Boolean
 
-		Dim isActive As Boolean = Form Is Form.ActiveForm
+		Dim isActive As Boolean = Form.ContainsFocus
 		Dim textBoxEditLabel As Boolean = Not ActiveStructureControl.IsEditing
 		Dim isActiveTree = Form.ExplorerTabControl.ContainsFocus And Form.ExplorerTabControl.ActiveControl Is ActiveStructureControl
 
@@ -610,7 +610,7 @@ Partial Friend Class MainManager
 
 	Public Function IsFocusOnEditor() As Boolean
 
-		If Form.ActiveForm IsNot Form OrElse Not Me.Form.DetailControl.Editor.ContainsFocus Then Return False
+		If Not Form.ContainsFocus OrElse Not Me.Form.DetailControl.Editor.ContainsFocus Then Return False
 		Return True
 
 	End Function

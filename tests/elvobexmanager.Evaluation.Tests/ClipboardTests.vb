@@ -1,0 +1,76 @@
+Imports System.IO
+
+''' <summary>
+''' Nodes between places: cut, copy and paste of nodes (also between two structures, with their
+''' documents), softlinks and links, and drops onto the tree.
+''' </summary>
+<Collection("program")>
+Public Class ClipboardTests
+    Implements IDisposable
+
+    Private ReadOnly Program As ProgramDriver
+
+    Public Sub New(ByVal running As RunningProgram)
+        Program = running.Driver
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If Program.IsStructureOpen() Then Program.DoCommand("ID_Close")
+    End Sub
+
+    Private Shared Function NewFolder() As String
+        Dim folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+        Directory.CreateDirectory(folder)
+        Return folder
+    End Function
+
+    ''' <summary>A new structure in a folder of its own (root "Structure", child "New node"); its path.</summary>
+    Private Function NewStructure(ByVal name As String) As String
+        Dim structurePath As String = Path.Combine(NewFolder(), name & ".nf4")
+        Program.DoCommand("ID_New", structurePath)
+        Return structurePath
+    End Function
+
+    ''' <summary>A new node after the node at path, titled title.</summary>
+    Private Sub NewNodeAfter(ByVal title As String, ByVal ParamArray path As String())
+        Program.SelectNode(path)
+        Program.DoCommand("ID_NodeNew")
+        Program.EndLabelEdit(title)
+    End Sub
+
+    <Fact>
+    Public Sub NodesCopiedIntoAnotherStructureArriveWithTheirDocuments()
+        Dim target As String = NewStructure("Target")
+        Program.DoCommand("ID_Close")
+        NewStructure("Source")
+        Dim document As String = Path.Combine(NewFolder(), "minutes.txt")
+        File.WriteAllText(document, "text of the minutes")
+        Program.SelectNode("Structure", "New node")
+        Program.DoCommand("ID_ItemFileAttach", document)
+        Program.SelectNode("Structure", "minutes.txt")
+        Program.DoCommand("ID_Copy")
+        Try
+            Assert.True(Program.StartNewWindow({target}))
+            Program.SelectNode("Structure", "New node")
+            Program.DoCommand("ID_PasteNodesSub")
+            Assert.Equal({"minutes.txt"}, Program.ChildNodes("Structure", "New node"))
+            Program.SelectTreeNode("minutes.txt")
+            Dim arrived As String = Program.CurrentDocPath().Replace("\", "/")
+            Assert.StartsWith(Path.GetDirectoryName(target) & "/", arrived)
+            Assert.Equal("text of the minutes", File.ReadAllText(arrived))
+        Finally
+            Program.CloseWindow()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub CopiedNodeIsPastedAsSubNode()
+        NewStructure("Copy")
+        NewNodeAfter("Target", "Structure", "New node")
+        Program.SelectNode("Structure", "New node")
+        Program.DoCommand("ID_Copy")
+        Program.SelectNode("Structure", "Target")
+        Program.DoCommand("ID_PasteNodesSub")
+        Assert.Equal({"New node"}, Program.ChildNodes("Structure", "Target"))
+    End Sub
+End Class
