@@ -1091,9 +1091,9 @@ Friend Class StructureOperation
             di.ProviderID = ProviderEnum.internet
             di.DocType = DocTypeEnum.hyperlink
             If IsInternal Then
-                di.TargetType = TargetTypeEnum.hyperlink
-            Else
                 di.TargetType = TargetTypeEnum.softlink
+            Else
+                di.TargetType = TargetTypeEnum.hyperlink
             End If
             di.Target = ihi.ToString(IsInternal, False)
 

@@ -73,4 +73,58 @@ Public Class ClipboardTests
         Program.DoCommand("ID_PasteNodesSub")
         Assert.Equal({"New node"}, Program.ChildNodes("Structure", "Target"))
     End Sub
+
+    <Fact>
+    Public Sub CutNodeIsMovedByPaste()
+        NewStructure("Cut")
+        NewNodeAfter("Target", "Structure", "New node")
+        Program.SelectNode("Structure", "New node")
+        Program.DoCommand("ID_Cut")
+        Program.SelectNode("Structure", "Target")
+        Program.DoCommand("ID_PasteNodesSub")
+        Assert.Equal({"Target"}, Program.ChildNodes("Structure"))
+        Assert.Equal({"New node"}, Program.ChildNodes("Structure", "Target"))
+    End Sub
+
+    <Fact>
+    Public Sub SoftlinkShowsItsTargetsTitle()
+        Dim structurePath As String = NewStructure("Softlink")
+        NewNodeAfter("Target", "Structure", "New node")
+        Program.SelectNode("Structure", "New node")
+        Program.DoCommand("ID_Copy")
+        Program.SelectNode("Structure", "Target")
+        Program.DoCommand("ID_PasteAsSoftlinkSub")
+        Assert.Equal({"New node"}, Program.ChildNodes("Structure", "Target"))
+        Program.SelectNode("Structure", "New node")
+        Program.TypeInDetail("txtTitle", "Renamed")
+        Program.SelectNode("Structure", "Target")
+        Program.DoCommand("ID_Close")
+        Program.DoCommand("ID_Open", structurePath)
+        Assert.Equal({"Renamed"}, Program.ChildNodes("Structure", "Target"))
+    End Sub
+
+    <Fact>
+    Public Sub LinkedCopyChangesWithItsOriginal()
+        Dim structurePath As String = NewStructure("Link")
+        NewNodeAfter("Target", "Structure", "New node")
+        Program.SelectNode("Structure", "New node")
+        Program.DoCommand("ID_Copy")
+        Program.SelectNode("Structure", "Target")
+        Program.DoCommand("ID_LinkNodesSub")
+        Program.SelectNode("Structure", "Target", "New node")
+        Program.TypeInDetail("txtTitle", "Shared")
+        Program.SelectNode("Structure", "Target")
+        Program.DoCommand("ID_Close")
+        Program.DoCommand("ID_Open", structurePath)
+        Assert.Equal({"Shared", "Target"}, Program.ChildNodes("Structure"))
+    End Sub
+
+    <Fact>
+    Public Sub FileDroppedOnTheTreeBecomesANode()
+        NewStructure("Drop")
+        Dim dropped As String = Path.Combine(NewFolder(), "dropped.txt")
+        File.WriteAllText(dropped, "dropped text")
+        Program.DropFiles({dropped}, "Structure", "New node")
+        Assert.Equal({"dropped.txt"}, Program.ChildNodes("Structure", "New node"))
+    End Sub
 End Class

@@ -19,4 +19,30 @@ Partial Public Class ProgramDriver
                            Return True
                        End Function)
     End Sub
+
+    ''' <summary>
+    ''' Drops the files on the node at path, as a drop from a file manager does: the tree gets
+    ''' DragEnter, DragOver and DragDrop at the node's point, with the files as FileDrop.
+    ''' </summary>
+    Public Sub DropFiles(ByVal files As String(), ByVal ParamArray path As String())
+        DropOnNode(New DataObject(DataFormats.FileDrop, files), path)
+    End Sub
+
+    Private Sub DropOnNode(ByVal data As IDataObject, ByVal path As String())
+        OnWindowThread(Function()
+                           Dim tree As TreeView = Manager.ActiveStructureControl.TreeView
+                           Dim target As Object = NodeAt(path)
+                           Dim shown As TreeNode = AllTreeNodes(tree.Nodes).First(Function(n) n.Tag Is target)
+                           Dim point As Point = tree.PointToScreen(New Point(shown.Bounds.X + 2, shown.Bounds.Y + shown.Bounds.Height \ 2))
+                           Dim e As New DragEventArgs(data, 0, point.X, point.Y, DragDropEffects.Copy Or DragDropEffects.Move Or DragDropEffects.Link, DragDropEffects.None)
+                           For Each handler As String In {"OnDragEnter", "OnDragOver", "OnDragDrop"}
+                               GetType(Control).GetMethod(handler, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(tree, {e})
+                           Next
+                           Return True
+                       End Function)
+    End Sub
+
+    Private Function AllTreeNodes(ByVal nodes As TreeNodeCollection) As IEnumerable(Of TreeNode)
+        Return nodes.Cast(Of TreeNode).SelectMany(Function(n) {n}.Concat(AllTreeNodes(n.Nodes)))
+    End Function
 End Class
