@@ -127,4 +127,33 @@ Public Class ClipboardTests
         Program.DropFiles({dropped}, "Structure", "New node")
         Assert.Equal({"dropped.txt"}, Program.ChildNodes("Structure", "New node"))
     End Sub
+
+    <Fact>
+    Public Sub NodeDraggedOntoAnotherMovesUnderIt()
+        NewStructure("Drag")
+        NewNodeAfter("Target", "Structure", "New node")
+        Program.SelectNode("Structure", "New node")
+        Program.DragNode({"Structure", "New node"}, {"Structure", "Target"})
+        Assert.Equal({"Target"}, Program.ChildNodes("Structure"))
+        Assert.Equal({"New node"}, Program.ChildNodes("Structure", "Target"))
+    End Sub
+
+    <Fact>
+    Public Sub NodeCutAndPastedIntoAnotherStructureLeavesTheFirst()
+        Dim target As String = NewStructure("Target")
+        Program.DoCommand("ID_Close")
+        NewStructure("Source")
+        NewNodeAfter("Moved", "Structure", "New node")
+        Program.SelectNode("Structure", "Moved")
+        Program.DoCommand("ID_Cut")
+        Try
+            Assert.True(Program.StartNewWindow({target}))
+            Program.SelectNode("Structure", "New node")
+            Program.DoCommand("ID_PasteNodesSub")
+            Assert.Equal({"Moved"}, Program.ChildNodes("Structure", "New node"))
+        Finally
+            Program.CloseWindow()
+        End Try
+        Assert.Equal({"New node"}, Program.ChildNodes("Structure"))
+    End Sub
 End Class
