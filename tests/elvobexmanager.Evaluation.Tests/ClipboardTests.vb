@@ -156,4 +156,15 @@ Public Class ClipboardTests
         End Try
         Assert.Equal({"New node"}, Program.ChildNodes("Structure"))
     End Sub
+
+    <Fact>
+    Public Sub NodePastedAsHyperlinkIsTitledWithItsStructure()
+        NewStructure("Hyperlink")
+        NewNodeAfter("Target", "Structure", "New node")
+        Program.SelectNode("Structure", "New node")
+        Program.DoCommand("ID_Copy")
+        Program.SelectNode("Structure", "Target")
+        Program.DoCommand("ID_PasteNfHyperlinkSub")
+        Assert.Equal({"Hyperlink - New node"}, Program.ChildNodes("Structure", "Target"))
+    End Sub
 End Class
