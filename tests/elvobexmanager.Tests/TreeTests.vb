@@ -6,10 +6,16 @@ Imports System.IO
 ''' </summary>
 <Collection("program")>
 Public Class TreeTests
+    Implements IDisposable
+
     Private ReadOnly Program As ProgramDriver
 
     Public Sub New(ByVal running As RunningProgram)
         Program = running.Driver
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If Program.IsStructureOpen() Then Program.DoCommand("ID_Close")
     End Sub
 
     Private Function NewStructure() As String
@@ -86,5 +92,160 @@ Public Class TreeTests
         Program.SelectNode("Structure", "New node")
         Program.DoCommand("ID_ItemNew")
         Assert.Equal({"New node"}, Program.ListRows())
+    End Sub
+    <Fact>
+    Public Sub NewFirstLevelNodeGoesUnderTheRootAndUndoRemovesIt()
+        NewStructure()
+        Program.SelectNode("Structure", "New node")
+        NewNode("ID_NodeNewSub", "Child")
+        Program.SelectNode("Structure", "New node", "Child")
+        NewNode("ID_NodeNewFirstLevel", "New node")
+        Assert.Equal({"New node", "New node"}, Program.ChildNodes("Structure"))
+        Assert.Equal({"Child"}, Program.ChildNodes("Structure", "New node"))
+        Program.DoCommand("ID_TreeUndo")
+        Assert.Equal({"New node"}, Program.ChildNodes("Structure"))
+    End Sub
+
+    <Fact>
+    Public Sub RenameIsStoredAndUndoRestoresTheTitle()
+        Dim filePath As String = NewStructure()
+        Program.ActivateWindow()
+        Program.SelectNode("Structure", "New node")
+        Program.DoCommand("ID_Rename")
+        Program.EndLabelEdit("Renamed")
+        Reopen(filePath)
+        Assert.Equal({"Renamed"}, Program.ChildNodes("Structure"))
+        Program.SelectNode("Structure", "Renamed")
+        Program.DoCommand("ID_Rename")
+        Program.EndLabelEdit("Other")
+        Program.DoCommand("ID_TreeUndo")
+        Assert.Equal({"Renamed"}, Program.ChildNodes("Structure"))
+    End Sub
+
+    <Fact>
+    Public Sub RenameToAnEmptyTitleKeepsTheTitle()
+        Dim filePath As String = NewStructure()
+        Program.ActivateWindow()
+        Program.SelectNode("Structure", "New node")
+        Program.DoCommand("ID_Rename")
+        Program.EndLabelEdit("  ")
+        Reopen(filePath)
+        Assert.Equal({"New node"}, Program.ChildNodes("Structure"))
+    End Sub
+
+    <Fact>
+    Public Sub DeleteRemovesTheNodeAndUndoRestoresIt()
+        Dim filePath As String = NewStructure()
+        Program.SelectNode("Structure", "New node")
+        NewNode("ID_NodeNew", "Second")
+        Program.DoCommand("ID_NodeDelete")
+        Assert.Equal({"New node"}, Program.ChildNodes("Structure"))
+        Program.DoCommand("ID_TreeUndo")
+        Reopen(filePath)
+        Assert.Equal({"New node", "Second"}, Program.ChildNodes("Structure"))
+    End Sub
+
+    <Fact>
+    Public Sub DeletingABranchWithSubNodesAsksAndUndoRestoresIt()
+        Dim filePath As String = NewStructure()
+        Program.SelectNode("Structure", "New node")
+        NewNode("ID_NodeNew", "Second")
+        NewNode("ID_NodeNewSub", "Child")
+        Program.SelectNode("Structure", "Second")
+        Dim before As Integer = Program.Messages().Length
+        Program.DoCommand("ID_NodeDelete")
+        Assert.Equal(before + 1, Program.Messages().Length)
+        Assert.Equal({"New node"}, Program.ChildNodes("Structure"))
+        Program.DoCommand("ID_TreeUndo")
+        Reopen(filePath)
+        Assert.Equal({"Child"}, Program.ChildNodes("Structure", "Second"))
+    End Sub
+
+    <Fact>
+    Public Sub TheOnlyNodeUnderTheRootIsNotDeleted()
+        Dim filePath As String = NewStructure()
+        Program.SelectNode("Structure", "New node")
+        Dim before As Integer = Program.Messages().Length
+        Program.DoCommand("ID_NodeDelete")
+        Assert.Equal(before + 1, Program.Messages().Length)
+        Reopen(filePath)
+        Assert.Equal({"New node"}, Program.ChildNodes("Structure"))
+    End Sub
+
+    <Fact>
+    Public Sub CategoryIsStoredAndClearedAgain()
+        Dim filePath As String = NewStructure()
+        Program.SelectNode("Structure", "New node")
+        Program.DoCommand("CB_3")
+        Reopen(filePath)
+        Assert.Equal(3S, Program.NodeCategory("Structure", "New node"))
+        Program.SelectNode("Structure", "New node")
+        Program.DoCommand("CB_0")
+        Assert.Equal(0S, Program.NodeCategory("Structure", "New node"))
+    End Sub
+
+    <Fact>
+    Public Sub DemotedNodeLeavesTheTreeForItsParentsList()
+        Dim filePath As String = NewStructure()
+        Program.SelectNode("Structure", "New node")
+        NewNode("ID_NodeNewSub", "Child")
+        Program.SelectNode("Structure", "New node", "Child")
+        Program.DoCommand("ID_DemoteNodes")
+        Reopen(filePath)
+        Assert.Empty(Program.ChildNodes("Structure", "New node"))
+        Program.SelectNode("Structure", "New node")
+        Assert.Equal({"New node", "Child"}, Program.ListRows())
+    End Sub
+
+    <Fact>
+    Public Sub BackAndForwardGoThroughTheSelectedNodes()
+        NewStructure()
+        Program.SelectNode("Structure", "New node")
+        NewNode("ID_NodeNew", "Second")
+        Program.SelectNode("Structure", "New node")
+        Program.SelectNode("Structure", "Second")
+        Program.DoCommand("ID_Back")
+        Assert.Equal("New node", Program.ActiveNodeText())
+        Program.DoCommand("ID_Forward")
+        Assert.Equal("Second", Program.ActiveNodeText())
+    End Sub
+
+    <Fact>
+    Public Sub ListIsHiddenAndShownAgain()
+        NewStructure()
+        Program.DoCommand("ID_HideList")
+        Assert.False(Program.IsListShown())
+        Program.DoCommand("ID_ShowList")
+        Assert.True(Program.IsListShown())
+    End Sub
+
+    <Fact>
+    Public Sub ViewCommandsShowAndHideTheListTabs()
+        NewStructure()
+        Dim tabs As String() = {"Explorer", "FileInbox", "MailInbox", "History", "ExtHistory", "SharedNodes", "DocList"}
+        For Each key As String In tabs
+            Dim shown As Boolean = Program.ShownListTabs().Contains(key)
+            Program.ClickTool("ID_Vw" & key)
+            Assert.Equal(Not shown, Program.ShownListTabs().Contains(key))
+            Program.ClickTool("ID_Vw" & key)
+            Assert.Equal(shown, Program.ShownListTabs().Contains(key))
+        Next
+    End Sub
+    <Fact>
+    Public Sub BasicLicenceRefusesToOpenAStructureOverItsNodeLimit()
+        Dim filePath As String = NewStructure()
+        Program.DoCommand("ID_Close")
+        ' The structure's nodes are doubled ten times in the file (over 1000, the Basic limit is 550).
+        Dim connection As New ADODB.Connection With {.ConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & filePath}
+        connection.Open()
+        Const columns As String = "ParentID, Pos, NodeReadOnly, ItemGUID, Fertile, ListChildren, StructChildren, StructElem, ListElem"
+        For i As Integer = 1 To 10
+            connection.Execute("INSERT INTO Nodes (" & columns & ") SELECT " & columns & " FROM Nodes WHERE ParentID <> 0")
+        Next
+        connection.Close()
+        Dim before As Integer = Program.Messages().Length
+        Program.DoCommand("ID_Open", filePath)
+        Assert.False(Program.IsStructureOpen())
+        Assert.Equal(before + 1, Program.Messages().Length)
     End Sub
 End Class

@@ -288,6 +288,8 @@ Friend Class ListTabControl
         Dim tab As UltraTab = GetKeyedTab(key)
         If visible = ListTab.TabPages.Contains(tab.TabPage) Then Return
         If Not visible Then
+            ' Mono's TabControl keeps the index of a removed chosen tab (its focus messages fail).
+            If ListTab.SelectedTab Is tab Then ActivateStructureTab(False)
             ListTab.TabPages.Remove(tab.TabPage)
             Return
         End If
