@@ -59,21 +59,4 @@ Partial Public Class ProgramDriver
                                   Return tabs.Tabs.Cast(Of Infragistics.Win.UltraWinTabControl.UltraTab).Where(Function(t) tabs.TabPages.Contains(t.TabPage)).Select(Function(t) t.Key).ToArray()
                               End Function)
     End Function
-
-    ''' <summary>The key of the chosen list tab.</summary>
-    Public Function ChosenListTab() As String
-        Return OnWindowThread(Function() Manager.Form.ListTabControl.ListTab.SelectedTab.Key)
-    End Function
-
-    ''' <summary>Makes the row at index of the active list its selected and active row, the list having the focus, as a click on it does.</summary>
-    Public Sub SelectListRow(ByVal index As Integer)
-        OnWindowThread(Function()
-                           Dim grid = AllControls(Manager.Form.ActiveListControl).OfType(Of Infragistics.Win.UltraWinGrid.UltraGrid).First()
-                           grid.Focus()
-                           grid.Selected.Rows.Clear()
-                           grid.Rows(index).Selected = True
-                           grid.ActiveRow = grid.Rows(index)
-                           Return True
-                       End Function)
-    End Sub
 End Class

@@ -1,0 +1,45 @@
+Imports System.IO
+
+''' <summary>
+''' The list items of a node (the sibling list), behind the evaluation licence that allows list
+''' editing, on a structure made by the test (a root "Structure" with one child "New node").
+''' </summary>
+<Collection("program")>
+Public Class ListTests
+    Implements IDisposable
+
+    Private ReadOnly Program As ProgramDriver
+
+    Public Sub New(ByVal running As RunningProgram)
+        Program = running.Driver
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If Program.IsStructureOpen() Then Program.DoCommand("ID_Close")
+    End Sub
+
+    Private Function NewFolder() As String
+        Dim folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+        Directory.CreateDirectory(folder)
+        Return folder
+    End Function
+
+    ''' <summary>A new structure, its first node selected; its path.</summary>
+    Private Function NewStructure() As String
+        Dim filePath As String = Path.Combine(NewFolder(), "List.nf4")
+        Program.DoCommand("ID_New", filePath)
+        Program.SelectNode("Structure", "New node")
+        Return filePath
+    End Function
+
+    <Fact>
+    Public Sub NewListItemIsStoredInTheNodesList()
+        Dim filePath As String = NewStructure()
+        Program.DoCommand("ID_ItemNew")
+        Assert.Equal(2, Program.ListRows().Length)
+        Program.DoCommand("ID_Close")
+        Program.DoCommand("ID_Open", filePath)
+        Program.SelectNode("Structure", "New node")
+        Assert.Equal(2, Program.ListRows().Length)
+    End Sub
+End Class
