@@ -97,4 +97,18 @@ Public Class SearchImportExportTests
         Program.ImportFromWord(docPath, False)
         Assert.Equal({"Structure", "  New node", "    New node", "      Alpha", "        Beta", "      Gamma"}, Program.TreeNodes())
     End Sub
+
+    <Fact>
+    Public Sub AFolderOfTwoSubfoldersBecomesTheSameTreeWithTheFilesAttached()
+        Dim tree As String = Directory.CreateDirectory(Path.Combine(Folder, "papers")).FullName
+        File.WriteAllText(Path.Combine(Directory.CreateDirectory(Path.Combine(tree, "letters")).FullName, "letter.txt"), "a letter")
+        File.WriteAllText(Path.Combine(Directory.CreateDirectory(Path.Combine(tree, "bills")).FullName, "bill.txt"), "a bill")
+        ' The import is a new structure in this window, once no structure is open (one was, and closed).
+        Program.DoCommand("ID_New", Path.Combine(Folder, "f.nf4"))
+        Program.DoCommand("ID_Close")
+        Program.ImportFolder(tree, Path.Combine(Folder, "papers.nf4"))
+        Assert.Equal({"Structure", "  papers", "    bills", "      bill.txt", "    letters", "      letter.txt"}, Program.TreeNodes())
+        Program.SelectTreeNode("letter.txt")
+        Assert.Equal("a letter", File.ReadAllText(Program.CurrentDocPath()))
+    End Sub
 End Class

@@ -68,6 +68,20 @@ Partial Public Class ProgramDriver
             End Sub, structurePath)
     End Sub
 
+    ''' <summary>
+    ''' File > Import folder tree: the folder chosen in Mono's folder dialog (the dialog that owns the
+    ''' shown form, then OK), the new structure file answered with structurePath.
+    ''' </summary>
+    Public Sub ImportFolder(ByVal folderPath As String, ByVal structurePath As String)
+        DoCommandAnswering("ID_ImportFileSystemStructure", "DialogForm",
+            Sub(f)
+                Dim owner As Reflection.FieldInfo = f.GetType().GetField("owner", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                CType(owner.GetValue(f), FolderBrowserDialog).SelectedPath = folderPath
+                myFileAnswer = structurePath
+                f.Controls.OfType(Of Button).First(Function(b) b.Text = "OK").PerformClick()
+            End Sub)
+    End Sub
+
     ''' <summary>File > Export of the whole structure to a new HTML (html) or Word document at filePath.</summary>
     Public Sub Export(ByVal html As Boolean, ByVal filePath As String)
         DoCommandAnswering("ID_ExportHTML", "frmExport",

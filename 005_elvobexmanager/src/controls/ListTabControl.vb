@@ -138,6 +138,8 @@ Friend Class ListTabControl
             Case NfEvent.EventTypeEnum.FinishDB
                 ListsActive = False
                 SwitchActiveList(Nothing)
+                ' Leaving the list took its row's reason away; with no structure it holds again as at the start (New from Word, folder import).
+                mm.Menus.EnableTools(EnableReasonEnum.reNode, True)
                 ActivateStructureTab(False)
                 For Each tab As UltraTab In OtherTabs()
                     ListTab.TabPages.Remove(tab.TabPage)
