@@ -87,10 +87,24 @@ Partial Public Class ProgramDriver
         Dim until As Date = Date.Now + Timeout
         While Date.Now < until
             Dim shown As MainForm = Application.OpenForms.OfType(Of MainForm).FirstOrDefault(Function(f) f.Visible)
-            If shown IsNot Nothing AndAlso shown.Manager.StartupComplete Then Return OnWindowThread(Function() shown.Text)
+            If shown IsNot Nothing AndAlso shown.Manager.StartupComplete Then
+                OnWindowThread(Function() StopLeakCheck())
+                Return OnWindowThread(Function() shown.Text)
+            End If
             Thread.Sleep(200)
         End While
         Return Nothing
+    End Function
+
+    ''' <summary>
+    ''' Takes out the debug build's leak check (GarbageCollectionTracker, on each idle of the window's
+    ''' thread): it waits for the finalizers, and under Mono that wait can deadlock when the idle is
+    ''' raised in a modal dialog's loop.
+    ''' </summary>
+    Private Function StopLeakCheck() As Boolean
+        Dim check As Reflection.MethodInfo = GetType(GarbageCollectionTracker).GetMethod("Idle", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+        RemoveHandler Application.Idle, CType([Delegate].CreateDelegate(GetType(EventHandler), check), EventHandler)
+        Return True
     End Function
 
     ''' <summary>The captions of the message boxes answered so far.</summary>
