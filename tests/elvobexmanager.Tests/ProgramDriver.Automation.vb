@@ -3,7 +3,7 @@ Partial Public Class ProgramDriver
     ''' <summary>The node id of the active row of the active list (0 for none).</summary>
     Public Function ActiveListNodeID() As Integer
         Return OnWindowThread(Function()
-                                  Dim row = AllControls(Manager.Form.ActiveListControl).OfType(Of Infragistics.Win.UltraWinGrid.UltraGrid).First().ActiveRow
+                                  Dim row = Descendants(Manager.Form.ActiveListControl).OfType(Of Infragistics.Win.UltraWinGrid.UltraGrid).First().ActiveRow
                                   Return If(row Is Nothing, 0, CInt(row.Cells("NodeID").Value))
                               End Function)
     End Function

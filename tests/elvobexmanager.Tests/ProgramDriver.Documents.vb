@@ -61,7 +61,7 @@ Partial Public Class ProgramDriver
     Public Sub SelectListRows(ByVal ParamArray titles As String())
         ListRowsWith(titles.Last())
         OnWindowThread(Function()
-                           Dim grid = AllControls(Manager.Form.ActiveListControl).OfType(Of Infragistics.Win.UltraWinGrid.UltraGrid).First()
+                           Dim grid = Descendants(Manager.Form.ActiveListControl).OfType(Of Infragistics.Win.UltraWinGrid.UltraGrid).First()
                            Dim rows = grid.Rows.Cast(Of Infragistics.Win.UltraWinGrid.UltraGridRow).Where(Function(r) titles.Contains(CStr(r.Cells("Title").Value))).ToList()
                            grid.ActiveRow = rows.First()
                            rows.ForEach(Sub(r) r.Selected = True)
@@ -131,6 +131,6 @@ Partial Public Class ProgramDriver
 
     ''' <summary>The titles of the rows in the groups of the active list (the document list groups its rows by document).</summary>
     Public Function GroupedListRows() As String()
-        Return OnWindowThread(Function() AllControls(Manager.Form.ActiveListControl).OfType(Of Infragistics.Win.UltraWinGrid.UltraGrid).First().Rows.OfType(Of Infragistics.Win.UltraWinGrid.UltraGridGroupByRow).SelectMany(Function(g) g.Rows.Cast(Of Infragistics.Win.UltraWinGrid.UltraGridRow)).Select(Function(r) CStr(r.Cells("Title").Value)).ToArray())
+        Return OnWindowThread(Function() Descendants(Manager.Form.ActiveListControl).OfType(Of Infragistics.Win.UltraWinGrid.UltraGrid).First().Rows.OfType(Of Infragistics.Win.UltraWinGrid.UltraGridGroupByRow).SelectMany(Function(g) g.Rows.Cast(Of Infragistics.Win.UltraWinGrid.UltraGridRow)).Select(Function(r) CStr(r.Cells("Title").Value)).ToArray())
     End Function
 End Class

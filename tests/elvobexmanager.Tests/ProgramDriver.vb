@@ -241,24 +241,20 @@ Partial Public Class ProgramDriver
 
     ''' <summary>The titles of the rows of the active list.</summary>
     Public Function ListRows() As String()
-        Return OnWindowThread(Function() AllControls(Manager.Form.ActiveListControl).OfType(Of Infragistics.Win.UltraWinGrid.UltraGrid).First().Rows.Cast(Of Infragistics.Win.UltraWinGrid.UltraGridRow).Select(Function(r) CStr(r.Cells("Title").Value)).ToArray())
+        Return OnWindowThread(Function() Descendants(Manager.Form.ActiveListControl).OfType(Of Infragistics.Win.UltraWinGrid.UltraGrid).First().Rows.Cast(Of Infragistics.Win.UltraWinGrid.UltraGridRow).Select(Function(r) CStr(r.Cells("Title").Value)).ToArray())
     End Function
 
     ''' <summary>Types text into the detail pane's box of that name (txtTitle, txtDate), as a user does.</summary>
     Public Sub TypeInDetail(ByVal box As String, ByVal text As String)
         OnWindowThread(Function()
-                           AllControls(Manager.Form).First(Function(c) c.Name = box AndAlso c.Visible).Text = text
+                           Descendants(Manager.Form).First(Function(c) c.Name = box AndAlso c.Visible).Text = text
                            Return True
                        End Function)
     End Sub
 
     ''' <summary>The text of the detail pane's box of that name.</summary>
     Public Function DetailText(ByVal box As String) As String
-        Return OnWindowThread(Function() AllControls(Manager.Form).First(Function(c) c.Name = box AndAlso c.Visible).Text)
-    End Function
-
-    Private Function AllControls(ByVal parent As Control) As IEnumerable(Of Control)
-        Return parent.Controls.Cast(Of Control).SelectMany(Function(c) {c}.Concat(AllControls(c)))
+        Return OnWindowThread(Function() Descendants(Manager.Form).First(Function(c) c.Name = box AndAlso c.Visible).Text)
     End Function
 
     Private Function OnWindowThread(Of T)(ByVal work As Func(Of T)) As T
