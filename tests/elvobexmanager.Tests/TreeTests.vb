@@ -107,7 +107,7 @@ Public Class TreeTests
     End Sub
 
     <Fact>
-    Public Sub RenameIsStoredAndUndoRestoresTheTitle()
+    Public Sub RenameIsStoredAndUndoAndRedoTakeItBackAndForth()
         Dim filePath As String = NewStructure()
         Program.ActivateWindow()
         Program.SelectNode("Structure", "New node")
@@ -120,6 +120,27 @@ Public Class TreeTests
         Program.EndLabelEdit("Other")
         Program.DoCommand("ID_TreeUndo")
         Assert.Equal({"Renamed"}, Program.ChildNodes("Structure"))
+        Program.DoCommand("ID_TreeRedo")
+        Reopen(filePath)
+        Assert.Equal({"Other"}, Program.ChildNodes("Structure"))
+    End Sub
+
+    <Fact>
+    Public Sub UndoOfATitleChangedSinceAsksFirst()
+        Dim filePath As String = NewStructure()
+        Program.ActivateWindow()
+        Program.SelectNode("Structure", "New node")
+        Program.DoCommand("ID_Rename")
+        Program.EndLabelEdit("Renamed")
+        ' Another user changes the title in the file after that.
+        Dim connection As New ADODB.Connection With {.ConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & filePath}
+        connection.Open()
+        connection.Execute("UPDATE Items SET Title = 'Renamed elsewhere' WHERE Title = 'Renamed'")
+        connection.Close()
+        Program.DoCommandAnswering("ID_TreeUndo", "Yes")
+        Assert.Equal("Tree conflict", Program.Messages().Last())
+        Reopen(filePath)
+        Assert.Equal({"New node"}, Program.ChildNodes("Structure"))
     End Sub
 
     <Fact>
@@ -173,7 +194,7 @@ Public Class TreeTests
     End Sub
 
     <Fact>
-    Public Sub CategoryIsStoredAndClearedAgain()
+    Public Sub CategoryIsStoredClearedAndUndoRestoresIt()
         Dim filePath As String = NewStructure()
         Program.SelectNode("Structure", "New node")
         Program.DoCommand("CB_3")
@@ -182,19 +203,27 @@ Public Class TreeTests
         Program.SelectNode("Structure", "New node")
         Program.DoCommand("CB_0")
         Assert.Equal(0S, Program.NodeCategory("Structure", "New node"))
+        Program.DoCommand("ID_TreeUndo")
+        Assert.Equal(3S, Program.NodeCategory("Structure", "New node"))
     End Sub
 
     <Fact>
-    Public Sub DemotedNodeLeavesTheTreeForItsParentsList()
+    Public Sub DemotedNodeLeavesTheTreeForItsParentsListAndUndoBringsItBack()
         Dim filePath As String = NewStructure()
+        Program.SelectNode("Structure", "New node")
+        NewNode("ID_NodeNew", "Second")
         Program.SelectNode("Structure", "New node")
         NewNode("ID_NodeNewSub", "Child")
         Program.SelectNode("Structure", "New node", "Child")
         Program.DoCommand("ID_DemoteNodes")
-        Reopen(filePath)
         Assert.Empty(Program.ChildNodes("Structure", "New node"))
         Program.SelectNode("Structure", "New node")
         Assert.Equal({"New node", "Child"}, Program.ListRows())
+        ' Tree undo asks for a tree node as the list's active row (the demoted node's row is a list item).
+        Program.SelectNode("Structure", "Second")
+        Program.DoCommand("ID_TreeUndo")
+        Reopen(filePath)
+        Assert.Equal({"Child"}, Program.ChildNodes("Structure", "New node"))
     End Sub
 
     <Fact>

@@ -1640,11 +1640,11 @@ ByVal ParentID As Integer, Optional ByVal bReverse As Boolean = False) As Boolea
       Dim nodeID As Integer
       Try
         For Each nodeID In nodeIDs
-          myItemRec = FetchItemForNode(nodeID, DataFeaturesEnum.OnlyImage, CursorType.Dynamic, True)
+          myItemRec = FetchItemForNode(nodeID, DataFeaturesEnum.OnlyImage Or DataFeaturesEnum.createUndoEntries, CursorType.Dynamic, True)
           ' Nodes whose item the user may not edit are skipped.
           If myItemRec Is Nothing Then
           Else
-            myItemRec.TryLock(ReadWriteEnum.Update, False)
+            myItemRec.TryLock(ReadWriteEnum.UndoableWrite, False)
             myItemRec.Icon = iu
             myItemRec.Update(False, False)
             myItemRec.Cursor.Close()

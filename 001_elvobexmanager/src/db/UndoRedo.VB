@@ -543,7 +543,7 @@ Public Class UndoRedo
 	Protected Sub MyCopyValuesToItem(ByVal Values As ListDictionary, Optional ByVal createUndoAction As Boolean = False)
 		itemCursor.MoveToGUID(DirectCast(Values("guid"), GuidString))
 		Trans.UndoActionInfoFlag = UndoActionModeEnum.Change
-		itemCursor.StructureRec.TryLock(GlobalDeclarations.ReadWriteEnum.Write, False)
+		itemCursor.StructureRec.TryLock(GlobalDeclarations.ReadWriteEnum.UndoableWrite, False)
 		If createUndoAction = False Then Trans.UndoLogSuspend()
 		Try
 			itemCursor.StructureRec.RestoreFromDictionary(Values)
