@@ -186,7 +186,7 @@ Public Module GlobalDeclarations
         dbNodesOnly = NoFeatures
         dbStructureRec = NoFeatures
         searchByIndex = NoFeatures
-        OnlyImage = NoFeatures
+        OnlyImage = createUndoEntries
         SuppressNodeSecurity = NoFeatures
         Attach = NoFeatures
     End Enum

@@ -1640,7 +1640,7 @@ ByVal ParentID As Integer, Optional ByVal bReverse As Boolean = False) As Boolea
       Dim nodeID As Integer
       Try
         For Each nodeID In nodeIDs
-          myItemRec = FetchItemForNode(nodeID, DataFeaturesEnum.OnlyImage Or DataFeaturesEnum.createUndoEntries, CursorType.Dynamic, True)
+          myItemRec = FetchItemForNode(nodeID, DataFeaturesEnum.OnlyImage, CursorType.Dynamic, True)
           ' Nodes whose item the user may not edit are skipped.
           If myItemRec Is Nothing Then
           Else
