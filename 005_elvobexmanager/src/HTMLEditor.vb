@@ -44,6 +44,8 @@ Friend Class HTMLEditor
   ' An editor whose text has not been set yet (the browser still loading; under Mono it never
   ' loads) holds the one empty paragraph of ClearText.
   Protected myTextFormat As TextFormat = TextFormat.HtmlFromEdit
+  ' A browser without an engine has no document: the body's markup is held here instead.
+  Private heldHtml As String = ""
 	''' <summary>
 	''' Dirty is cleared on load and set by the first accepted change.
 	''' </summary>
@@ -189,7 +191,7 @@ Friend Class HTMLEditor
     End If
     ' Clearing the flag drops any older deferred value, so this call wins over it.
     isValuePending = False
-    If ReadyState = WebBrowserReadyState.Complete Then
+    If ReadyState = WebBrowserReadyState.Complete OrElse mWB.Document Is Nothing Then
       ' Requires an active tree node; its text becomes the document title.
       DocumentTitle = mm.ActiveStructureControl.TreeView.ActiveNode.Text
       SynchronousSetText(text, format)
@@ -940,10 +942,12 @@ Friend Class HTMLEditor
           Return Me.mWB.Document.Body.InnerHtml
         End If
       End If
-      Return String.Empty
+      Return heldHtml
     End Get
     Set(ByVal Value As String)
-      If Me.mWB.Document.Body IsNot Nothing Then
+      If Me.mWB.Document Is Nothing Then
+        heldHtml = Value
+      ElseIf Me.mWB.Document.Body IsNot Nothing Then
         If myTextFormat <> TextFormat.Original Then
           Me.mWB.Document.Body.InnerHtml = HtmlPasteHelper.RemoveNbsps(Value)
         Else
@@ -975,6 +979,8 @@ Friend Class HTMLEditor
         Catch ex As Exception
         End Try
         Dim textchanged As Boolean = Not currentHtml.Equals(Me.mWB.Document.Body.InnerHtml)
+      ElseIf Me.mWB.Document Is Nothing Then
+        heldHtml = Net.WebUtility.HtmlEncode(value)
       End If
     End Set
   End Property
@@ -1431,7 +1437,7 @@ Friend Class HTMLEditor
 #Region "Concrete Editor Methods"
 	<AppEvents()> _
 	Public Sub RefreshDocument()
-    If Not Me.ParentForm.Visible Then Exit Sub
+    If Not Me.ParentForm.Visible OrElse mWB.Document Is Nothing Then Exit Sub
     mWB.Document.ExecCommand("BrowseMode", False, Nothing)
     mWB.Document.ExecCommand("EditMode", False, Nothing)
     WaitForBrowserInit()
@@ -1528,7 +1534,9 @@ Friend Class HTMLEditor
     ' Silent: sends no change notification, as used while loading text.
     Dirty = False
     myTextFormat = TextFormat.HtmlFromEdit
-    If Me.mWB.Document.Body IsNot Nothing Then
+    If Me.mWB.Document Is Nothing Then
+      heldHtml = "<p>&nbsp;</p>"
+    ElseIf Me.mWB.Document.Body IsNot Nothing Then
       Me.mWB.Document.Body.InnerHtml = "<p>&nbsp;</p>"
     End If
   End Sub

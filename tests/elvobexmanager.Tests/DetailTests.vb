@@ -1,0 +1,46 @@
+Imports System.IO
+
+''' <summary>
+''' The detail pane's notes editor and its commands, on a structure made by the test (File > New:
+''' a root "Structure" with one child "New node"). The WebBrowser has no engine under Mono: the
+''' editor holds its text without showing it.
+''' </summary>
+<Collection("program")>
+Public Class DetailTests
+    Implements IDisposable
+
+    Private ReadOnly Program As ProgramDriver
+
+    Public Sub New(ByVal running As RunningProgram)
+        Program = running.Driver
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If Program.IsStructureOpen() Then Program.DoCommand("ID_Close")
+    End Sub
+
+    Private Function NewStructure() As String
+        Dim folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+        Directory.CreateDirectory(folder)
+        Dim filePath As String = Path.Combine(folder, "Details.nf4")
+        Program.DoCommand("ID_New", filePath)
+        Return filePath
+    End Function
+
+    <Fact>
+    Public Sub StoredNotesAreLoadedIntoTheEditorWhenTheNodeIsSelected()
+        Dim filePath As String = NewStructure()
+        Program.StoreNotes("<p>Stored notes</p>", "Structure", "New node")
+        Program.DoCommand("ID_Close")
+        Program.DoCommand("ID_Open", filePath)
+        Program.SelectNode("Structure", "New node")
+        Assert.Equal("<p>Stored notes</p>", Program.EditorNotes())
+    End Sub
+
+    <Fact>
+    Public Sub TextFindReportsAWordThatIsNotInTheNotes()
+        NewStructure()
+        Program.SelectNode("Structure", "New node")
+        Assert.Equal({"Find"}, Program.FindInNotes("zebra"))
+    End Sub
+End Class
