@@ -1358,7 +1358,7 @@ Friend Class HTMLEditor
         sw.Write(Style.GetStyleSheetString(s))
         sw.Close()
       End Using
-      If mWB.Document.Body IsNot Nothing Then
+      If mWB.Document IsNot Nothing AndAlso mWB.Document.Body IsNot Nothing Then
         mDefaultStyle = s
         'Switch Browse and Edit mode to refresh document and apply all style changes
         RefreshDocument()

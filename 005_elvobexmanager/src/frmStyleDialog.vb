@@ -21,7 +21,7 @@ Friend Class frmStyleDialog
     ''' </summary>
     Public ReadOnly Property Style() As Style
         Get
-            myStyle.Alignment = CType(AlignmentBox.SelectedIndex + 1, TextAlignEnum)
+            myStyle.Alignment = CType(AlignmentBox.SelectedIndex, TextAlignEnum)
             Return myStyle
         End Get
     End Property
@@ -45,7 +45,7 @@ Friend Class frmStyleDialog
         For Each name As String In [Enum].GetNames(GetType(TextAlignEnum))
             AlignmentBox.Items.Add(name)
         Next
-        AlignmentBox.SelectedIndex = Math.Max(0, Math.Min(AlignmentBox.Items.Count - 1, CInt(myStyle.Alignment) - 1))
+        AlignmentBox.SelectedIndex = Math.Max(0, Math.Min(AlignmentBox.Items.Count - 1, CInt(myStyle.Alignment)))
         SampleLabel.SetBounds(10, 80, 340, 45)
         SampleLabel.BorderStyle = BorderStyle.FixedSingle
         SampleLabel.Text = "AaBbCc"

@@ -43,4 +43,14 @@ Public Class DetailTests
         Program.SelectNode("Structure", "New node")
         Assert.Equal({"Find"}, Program.FindInNotes("zebra"))
     End Sub
+
+    <Fact>
+    Public Sub TheNotesStyleChosenInTheStyleDialogIsStoredInTheStructure()
+        Dim filePath As String = NewStructure()
+        Program.SelectNode("Structure", "New node")
+        Program.ChooseNotesStyle("Center")
+        Program.DoCommand("ID_Close")
+        Program.DoCommand("ID_Open", filePath)
+        Assert.Contains("text-align: center", Program.NotesStyle())
+    End Sub
 End Class

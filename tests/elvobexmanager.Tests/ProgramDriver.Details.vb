@@ -34,4 +34,31 @@ Partial Public Class ProgramDriver
                        End Function)
         Return Messages().Skip(before).ToArray()
     End Function
+
+    ''' <summary>
+    ''' Runs Format > Style (ID_Font) and in its dialog picks the alignment (a name of TextAlignEnum)
+    ''' and clicks OK.
+    ''' </summary>
+    Public Sub ChooseNotesStyle(ByVal alignment As String)
+        Dim command As IAsyncResult = Manager.Form.BeginInvoke(New Action(Sub() Manager.Menus.DoCommand("ID_Font", True)))
+        Dim dialog As Form = Nothing
+        Dim until As Date = Date.Now + Timeout
+        While dialog Is Nothing AndAlso Date.Now < until
+            Threading.Thread.Sleep(200)
+            dialog = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.GetType().Name = "frmStyleDialog" AndAlso f.Visible)
+        End While
+        If dialog Is Nothing Then Throw New TimeoutException("frmStyleDialog was not shown; open windows: " & String.Join(", ", OpenWindows()))
+        OnWindowThread(Function()
+                           dialog.Controls.OfType(Of ComboBox).First().SelectedItem = alignment
+                           CType(dialog.AcceptButton, Button).PerformClick()
+                           Return True
+                       End Function)
+        If Not command.AsyncWaitHandle.WaitOne(Timeout) Then Throw New TimeoutException("The window did not answer; open windows: " & String.Join(", ", OpenWindows()))
+        Manager.Form.EndInvoke(command)
+    End Sub
+
+    ''' <summary>The structure's stylesheet of the notes.</summary>
+    Public Function NotesStyle() As String
+        Return OnWindowThread(Function() Manager.db.Properties.CSS)
+    End Function
 End Class
