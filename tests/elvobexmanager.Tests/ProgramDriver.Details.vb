@@ -1,0 +1,64 @@
+''' <summary>The driver's view of the detail pane's notes editor.</summary>
+Partial Public Class ProgramDriver
+    ''' <summary>Stores HTML notes in the item of the node at path through the structure's own records.</summary>
+    Public Sub StoreNotes(ByVal notes As String, ByVal ParamArray path As String())
+        OnWindowThread(Function()
+                           Dim rec = Manager.db.TreeModel.FetchItemForNode(CInt(NodeAt(path).Key), GlobalDeclarations.DataFeaturesEnum.None, GlobalDeclarations.CursorType.UI)
+                           rec.TryLock(GlobalDeclarations.ReadWriteEnum.Write, False)
+                           rec.Note = notes
+                           rec.TextFormat = GlobalDeclarations.TextFormatEnum.Html
+                           rec.Update()
+                           rec.Cursor.Close()
+                           Return True
+                       End Function)
+    End Sub
+
+    ''' <summary>The notes that the detail pane's editor holds, as it hands them on to be saved.</summary>
+    Public Function EditorNotes() As String
+        Return OnWindowThread(Function() Manager.Form.DetailControl.EditorManager.GetContent())
+    End Function
+
+    ''' <summary>
+    ''' Runs the detail pane's Find (ID_TextFind), searches its window for text and closes it; the
+    ''' captions of the message boxes the search showed.
+    ''' </summary>
+    Public Function FindInNotes(ByVal text As String) As String()
+        DoCommand("ID_TextFind")
+        Dim before As Integer = Messages().Length
+        OnWindowThread(Function()
+                           Dim window As Form = Application.OpenForms.Cast(Of Form).First(Function(f) f.GetType().Name = "frmSearch")
+                           window.Controls.OfType(Of TextBox).First().Text = text
+                           CType(window.AcceptButton, Button).PerformClick()
+                           window.Close()
+                           Return True
+                       End Function)
+        Return Messages().Skip(before).ToArray()
+    End Function
+
+    ''' <summary>
+    ''' Runs Format > Style (ID_Font) and in its dialog picks the alignment (a name of TextAlignEnum)
+    ''' and clicks OK.
+    ''' </summary>
+    Public Sub ChooseNotesStyle(ByVal alignment As String)
+        Dim command As IAsyncResult = Manager.Form.BeginInvoke(New Action(Sub() Manager.Menus.DoCommand("ID_Font", True)))
+        Dim dialog As Form = Nothing
+        Dim until As Date = Date.Now + Timeout
+        While dialog Is Nothing AndAlso Date.Now < until
+            Threading.Thread.Sleep(200)
+            dialog = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.GetType().Name = "frmStyleDialog" AndAlso f.Visible)
+        End While
+        If dialog Is Nothing Then Throw New TimeoutException("frmStyleDialog was not shown; open windows: " & String.Join(", ", OpenWindows()))
+        OnWindowThread(Function()
+                           dialog.Controls.OfType(Of ComboBox).First().SelectedItem = alignment
+                           CType(dialog.AcceptButton, Button).PerformClick()
+                           Return True
+                       End Function)
+        If Not command.AsyncWaitHandle.WaitOne(Timeout) Then Throw New TimeoutException("The window did not answer; open windows: " & String.Join(", ", OpenWindows()))
+        Manager.Form.EndInvoke(command)
+    End Sub
+
+    ''' <summary>The structure's stylesheet of the notes.</summary>
+    Public Function NotesStyle() As String
+        Return OnWindowThread(Function() Manager.db.Properties.CSS)
+    End Function
+End Class
