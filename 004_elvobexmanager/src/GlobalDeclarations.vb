@@ -238,6 +238,7 @@ Public Module GlobalDeclarations
         DocTypeStructure = DocStructure
         ntStructure = DocStructure
         NormfachLink = DocStructure
+        hyperlink = DocStructure
         DocAbstract = DocStructure
         HTML = DocHTML
         Web = DocHTML
@@ -247,7 +248,6 @@ Public Module GlobalDeclarations
         fm = DocHTML
         DocTypeWebLink = DocHTML
         DocHyperlink = DocHTML
-        hyperlink = DocHTML
         directory = DocFolder
         DocTypeFolder = DocFolder
         docTypFolder = DocFolder
@@ -599,7 +599,6 @@ Public Module GlobalDeclarations
         prov_Acrobat = FileSystem
         provBrowser = FileSystem
         main = FileSystem
-        internet = URL
         ProviderInternet = URL
         ProvWww = URL
         providerExternal = URL
@@ -611,6 +610,7 @@ Public Module GlobalDeclarations
         ProviderJuris = Juris
         Trainer = NfTrainer
         Remote = NfManager
+        internet = NfManager
         ProviderFolder = NfManager
         ProvUnknown = Unknown
         OLE = Unknown

@@ -2,7 +2,7 @@ Imports System.IO
 
 ''' <summary>
 ''' Nodes between places: cut, copy and paste of nodes (also between two structures, with their
-''' documents), softlinks and links, and drops onto the tree.
+''' documents), softlinks and links, and drops onto the tree and the list.
 ''' </summary>
 <Collection("program")>
 Public Class ClipboardTests
@@ -104,6 +104,20 @@ Public Class ClipboardTests
     End Sub
 
     <Fact>
+    Public Sub SoftlinkTargetIsSelectedFromTheList()
+        NewStructure("ShowTarget")
+        NewNodeAfter("Target", "Structure", "New node")
+        Program.SelectNode("Structure", "New node")
+        Program.DoCommand("ID_Copy")
+        Program.SelectNode("Structure", "Target")
+        Program.DoCommand("ID_PasteAsSoftlinkSub")
+        Program.SelectNode("Structure", "Target", "New node")
+        Program.SelectListRows("New node")
+        Program.DoCommand("ID_ShowSoftlinkTarget")
+        Assert.Equal({"Structure", "New node"}, Program.ActiveNodePath())
+    End Sub
+
+    <Fact>
     Public Sub LinkedCopyChangesWithItsOriginal()
         Dim structurePath As String = NewStructure("Link")
         NewNodeAfter("Target", "Structure", "New node")
@@ -129,11 +143,33 @@ Public Class ClipboardTests
     End Sub
 
     <Fact>
+    Public Sub FileDroppedOnTheListBecomesAListItem()
+        NewStructure("ListDrop")
+        Dim dropped As String = Path.Combine(NewFolder(), "dropped.txt")
+        File.WriteAllText(dropped, "dropped text")
+        Program.SelectNode("Structure", "New node")
+        Program.DropFilesOnList({dropped})
+        Assert.Empty(Program.ChildNodes("Structure", "New node"))
+        Assert.Equal({"New node", "dropped.txt"}, Program.ListRows())
+        Program.SelectListRows("dropped.txt")
+        Assert.EndsWith("dropped.txt", Program.CurrentDocPath())
+    End Sub
+
+    <Fact>
     Public Sub NodeDraggedOntoAnotherMovesUnderIt()
         NewStructure("Drag")
         NewNodeAfter("Target", "Structure", "New node")
         Program.SelectNode("Structure", "New node")
         Program.DragNode({"Structure", "New node"}, {"Structure", "Target"})
+        Assert.Equal({"Target"}, Program.ChildNodes("Structure"))
+        Assert.Equal({"New node"}, Program.ChildNodes("Structure", "Target"))
+    End Sub
+
+    <Fact>
+    Public Sub NodeDroppedOnTheListMovesUnderItsNode()
+        NewStructure("ListDrag")
+        NewNodeAfter("Target", "Structure", "New node")
+        Program.DragNode({"Structure", "New node"}, {"Structure", "Target"}, True)
         Assert.Equal({"Target"}, Program.ChildNodes("Structure"))
         Assert.Equal({"New node"}, Program.ChildNodes("Structure", "Target"))
     End Sub

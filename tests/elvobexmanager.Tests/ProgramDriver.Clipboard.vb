@@ -20,6 +20,19 @@ Partial Public Class ProgramDriver
                        End Function)
     End Sub
 
+    ''' <summary>The texts of the tree's active node and its parents, from the top node down.</summary>
+    Public Function ActiveNodePath() As String()
+        Return OnWindowThread(Function()
+                                  Dim path As New List(Of String)
+                                  Dim node = Manager.ActiveStructureControl.TreeView.ActiveNode
+                                  While node IsNot Nothing
+                                      path.Insert(0, node.Text)
+                                      node = node.Parent
+                                  End While
+                                  Return path.ToArray()
+                              End Function)
+    End Function
+
     ''' <summary>
     ''' Drops the files on the node at path, as a drop from a file manager does: the tree gets
     ''' DragEnter, DragOver and DragDrop at the node's point, with the files as FileDrop.
@@ -28,6 +41,15 @@ Partial Public Class ProgramDriver
         DropOnNode(New DataObject(DataFormats.FileDrop, files), path)
     End Sub
 
+    ''' <summary>Drops the files on the active list, as a drop from a file manager does.</summary>
+    Public Sub DropFilesOnList(ByVal files As String())
+        OnWindowThread(Function() RaiseDrop(New DataObject(DataFormats.FileDrop, files), ListGrid()))
+    End Sub
+
+    Private Function ListGrid() As Control
+        Return Descendants(Manager.Form.ActiveListControl).OfType(Of Infragistics.Win.UltraWinGrid.UltraGrid).First()
+    End Function
+
     Private Sub DropOnNode(ByVal data As IDataObject, ByVal path As String())
         OnWindowThread(Function() RaiseDrop(data, path))
     End Sub
@@ -35,16 +57,20 @@ Partial Public Class ProgramDriver
     ''' <summary>
     ''' Drags the node at source onto the node at target: the tree makes its drag data as its drag
     ''' start does (the drop's grace period left out), and gets the drag events at the target with
-    ''' it, as a drop does (Mono's drag loop waits for the pointer, which Xvfb does not move).
+    ''' it, as a drop does (Mono's drag loop waits for the pointer, which Xvfb does not move);
+    ''' ontoTheList: the target node is selected and the drop goes onto the list that shows it.
     ''' </summary>
-    Public Sub DragNode(ByVal source As String(), ByVal target As String())
+    Public Sub DragNode(ByVal source As String(), ByVal target As String(), Optional ByVal ontoTheList As Boolean = False)
         OnWindowThread(Function()
                            Dim tree = Manager.ActiveStructureControl
                            tree.TreeView.ActiveNode = NodeAt(source)
                            Dim ids As NodeIdList = tree.GetSelectedNodes(False, True, False)
                            AppMain.Hub.SetActiveDragSource(Manager)
                            Try
-                               Return RaiseDrop(Manager.StructureOperations.SetCutData(ids, True, Manager.DocOperations.DocFolder, UIContextEnum.Structure), target)
+                               Dim data As IDataObject = Manager.StructureOperations.SetCutData(ids, True, Manager.DocOperations.DocFolder, UIContextEnum.Structure)
+                               If Not ontoTheList Then Return RaiseDrop(data, target)
+                               tree.TreeView.ActiveNode = NodeAt(target)
+                               Return RaiseDrop(data, ListGrid())
                            Finally
                                AppMain.Hub.SetActiveDragSource(Nothing)
                            End Try
@@ -54,10 +80,15 @@ Partial Public Class ProgramDriver
     Private Function RaiseDrop(ByVal data As IDataObject, ByVal path As String()) As Boolean
         Dim tree As TreeView = Manager.ActiveStructureControl.TreeView
         Dim bounds As Rectangle = Shown(tree, NodeAt(path)).Bounds
-        Dim point As Point = tree.PointToScreen(New Point(bounds.X + 2, bounds.Y + bounds.Height \ 2))
-        Dim e As New DragEventArgs(data, 0, point.X, point.Y, DragDropEffects.Copy Or DragDropEffects.Move Or DragDropEffects.Link, DragDropEffects.None)
+        Return RaiseDrop(data, tree, tree.PointToScreen(New Point(bounds.X + 2, bounds.Y + bounds.Height \ 2)))
+    End Function
+
+    ''' <summary>The drag events of a drop at the point (on the screen) of the control, or at its middle.</summary>
+    Private Function RaiseDrop(ByVal data As IDataObject, ByVal target As Control, Optional ByVal point As Point? = Nothing) As Boolean
+        Dim at As Point = If(point, target.PointToScreen(New Point(target.Width \ 2, target.Height \ 2)))
+        Dim e As New DragEventArgs(data, 0, at.X, at.Y, DragDropEffects.Copy Or DragDropEffects.Move Or DragDropEffects.Link, DragDropEffects.None)
         For Each handler As String In {"OnDragEnter", "OnDragOver", "OnDragDrop"}
-            Raise(tree, handler, e)
+            Raise(target, handler, e)
         Next
         Return True
     End Function

@@ -1166,11 +1166,11 @@ Friend Class StructureControl
     End Function
 
     ''' <summary>
-    ''' Drops the dragged data on the current node (from the sibling list); asSub: under it,
-    ''' else beside it.
+    ''' Drops the dragged data on the current node (from the sibling list); inList: as its list
+    ''' items, else as its sub-nodes.
     ''' </summary>
-    Public Sub DoDropOnCurrentNode(ByVal e As DragEventArgs, ByVal asSub As Boolean)
-        DoDrop(e, TreeView.ActiveNode, asSub)
+    Public Sub DoDropOnCurrentNode(ByVal e As DragEventArgs, ByVal inList As Boolean)
+        DoDrop(e, TreeView.ActiveNode, True, inList)
     End Sub
 
     ''' <summary>
@@ -1224,9 +1224,10 @@ Friend Class StructureControl
     End Function
 
     ''' <summary>
-    ''' Transfers the dropped data to the node (asSub: under it, else after it) and selects it.
+    ''' Transfers the dropped data to the node (asSub: under it, else after it; inList: as its
+    ''' list items) and selects it.
     ''' </summary>
-    Protected Sub DoDrop(ByVal e As DragEventArgs, ByVal target As UltraTreeNode, ByVal asSub As Boolean)
+    Protected Sub DoDrop(ByVal e As DragEventArgs, ByVal target As UltraTreeNode, ByVal asSub As Boolean, Optional ByVal inList As Boolean = False)
         Dim effect As DragDropEffects = GetDropEffect(e, target)
         e.Effect = effect
         If effect = DragDropEffects.None Then Return
@@ -1238,7 +1239,7 @@ Friend Class StructureControl
         op.Data = e.Data
         op.IsDragDrop = True
         op.Origin = Me
-        If Not PrepareTransfer(op, e.Data, OperationTypeEnum.Paste, effect, False) Then Return
+        If Not PrepareTransfer(op, e.Data, OperationTypeEnum.Paste, effect, inList) Then Return
         ' A drop within this window is finished here, not by the drag source.
         If AppMain.Hub.ActiveDragSource Is mm Then mm.StructureOperations.IsExternalDragOperation = False
         If Not op.PerformOperation Then
