@@ -356,9 +356,7 @@ Public Module GlobalDeclarations
         reUserCanEdit = EditStructLicense
         reNode = ActiveRowIsTreeItem
         reTreeItem = ActiveRowIsTreeItem
-        IsStruct = ActiveRowIsTreeItem
         reRename = RecordMarkedEditable
-        reTreeUserItem = TreeNodeEditable
         reTextFocused = RecordActive
         reMultiUser = MultiUserLicense
         reAccessServer = SqlServer
@@ -401,6 +399,8 @@ Public Module GlobalDeclarations
         ClipEmpty = ClipboardHasData
         EditList = EditListLicense
         ParentList = SiblingList
+        ' The sibling list sets it for every row but its top row (the node itself): promote and delete.
+        reTreeUserItem = SiblingList
         ToolEnableExplorerListFile = NoFolderSelected
         ' Meanings no member above has, at indexes the members above leave free.
         reBackupExists = 29
@@ -419,6 +419,8 @@ Public Module GlobalDeclarations
         CanEditFiles = 50
         ToolEnableExplorerList = 51
         ToolEnableExplorerListSelect = 52
+        ' The list's row being a tree node too; reNode and reTreeItem are the tree's node, which a list item's promote and delete need.
+        IsStruct = 56
     End Enum
 
     Public Enum ExportFormatEnum

@@ -42,4 +42,24 @@ Public Class ListTests
         Program.SelectNode("Structure", "New node")
         Assert.Equal(2, Program.ListRows().Length)
     End Sub
+
+    <Fact>
+    Public Sub ClickedListItemIsDeleted()
+        NewStructure()
+        Program.DoCommand("ID_ItemNew")
+        Program.ClickListRow(1)
+        Program.DoCommand("ID_ItemDelete")
+        Assert.Equal(1, Program.ListRows().Length)
+    End Sub
+
+    <Fact>
+    Public Sub ClickedListItemIsPromotedIntoTheTree()
+        NewStructure()
+        Program.DoCommand("ID_ItemNew")
+        Program.ClickListRow(1)
+        Program.DoCommand("ID_PromoteNodes")
+        Assert.Equal(1, Program.ChildNodes("Structure", "New node").Length)
+        Program.SelectNode("Structure", "New node")
+        Assert.Equal(1, Program.ListRows().Length)
+    End Sub
 End Class

@@ -172,4 +172,21 @@ Public Class StructureFileTests
             Program.CloseOtherWindows()
         End Try
     End Sub
+
+    <Fact>
+    Public Sub ExportedBranchOpensAsANewStructure()
+        NewStructure("Source")
+        Program.SelectNode("Structure", "New node")
+        Program.DoCommand("ID_NodeNewSub")
+        Program.EndLabelEdit("Exported")
+        Program.SelectNode("Structure", "New node", "Exported")
+        Dim exported As String = Path.Combine(Folder, "Exported.nf4")
+        Try
+            Program.ExportBranches(exported)
+            Assert.Equal(exported, Program.StructureFile())
+            Assert.Equal({"Exported"}, Program.ChildNodes("Structure"))
+        Finally
+            Program.CloseOtherWindows()
+        End Try
+    End Sub
 End Class

@@ -232,13 +232,11 @@ Partial Friend Class SiblingListControl
 
         With Me.mm.StructureOperations.CreateOp(GlobalDeclarations.OperationTypeEnum.Paste)
             .SourceNodeIDs = CType(IDList, NodeIdList)
+            .TargetParentID = myNodeID
 
-            ' Idea: When we request a move op to move the nodes into the
-            ' parent node of the active list, the operation logic will
-            ' conveniently promote the nodes to our specified level
-            ' to move the nodes to the right thing we just need to set
-            ' the op's target node ID to this control's parent node ID
-            .OpType = GlobalDeclarations.OperationTypeEnum.Move
+            ' The promote op makes the items tree nodes where they are, under the list's node,
+            ' which is the op's target parent.
+            .OpType = GlobalDeclarations.OperationTypeEnum.Promote
             .Internal = True
             .ElemCount = IDList.Count
 

@@ -1,0 +1,32 @@
+''' <summary>The driver's hand on the list pane's rows.</summary>
+Partial Public Class ProgramDriver
+    ''' <summary>
+    ''' Clicks the row of the active list at that index (in the order of ListRows), as a user does:
+    ''' the list takes the focus, and its grid gets the mouse down and up on the row's title.
+    ''' </summary>
+    Public Sub ClickListRow(ByVal index As Integer)
+        OnWindowThread(Function()
+                           Dim grid As DataGridView = Descendants(Manager.Form.ActiveListControl).OfType(Of Infragistics.Win.UltraWinGrid.UltraGrid).First()
+                           Dim title As DataGridViewColumn = grid.Columns.Cast(Of DataGridViewColumn).First(Function(c) TypeOf c.Tag Is Infragistics.Win.UltraWinGrid.UltraGridColumn AndAlso CType(c.Tag, Infragistics.Win.UltraWinGrid.UltraGridColumn).Key = "Title")
+                           Dim bounds As Rectangle = grid.GetCellDisplayRectangle(title.Index, index, False)
+                           Dim e As New MouseEventArgs(MouseButtons.Left, 1, bounds.X + 2, bounds.Y + bounds.Height \ 2, 0)
+                           grid.Focus()
+                           For Each handler As String In {"OnMouseDown", "OnMouseUp", "OnClick", "OnMouseClick"}
+                               Raise(grid, handler, e)
+                           Next
+                           Return True
+                       End Function)
+    End Sub
+End Class
+
+''' <summary>The driver's hand on the export of branches.</summary>
+Partial Public Class ProgramDriver
+    ''' <summary>
+    ''' Tree > Export branches: the selected branches into a new structure file (its file dialog
+    ''' answered with filePath); the closing dialog is left with "keep the branches".
+    ''' </summary>
+    Public Sub ExportBranches(ByVal filePath As String)
+        myFileAnswer = filePath
+        DoCommandInDialog("ID_NodeExport", "ExportBranchFinalizeForm", "NoAction", "Checked", True, "OkButton")
+    End Sub
+End Class
