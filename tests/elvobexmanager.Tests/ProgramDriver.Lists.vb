@@ -1,4 +1,4 @@
-''' <summary>The driver's hand on the list pane's rows.</summary>
+''' <summary>The driver's hand on the list pane's rows and on the export of branches.</summary>
 Partial Public Class ProgramDriver
     ''' <summary>
     ''' Clicks the row of the active list at that index (in the order of ListRows), as a user does:
@@ -17,10 +17,7 @@ Partial Public Class ProgramDriver
                            Return True
                        End Function)
     End Sub
-End Class
 
-''' <summary>The driver's hand on the export of branches.</summary>
-Partial Public Class ProgramDriver
     ''' <summary>
     ''' Tree > Export branches: the selected branches into a new structure file (its file dialog
     ''' answered with filePath); the closing dialog is left with "keep the branches".
