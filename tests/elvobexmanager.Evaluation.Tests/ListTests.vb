@@ -62,4 +62,17 @@ Public Class ListTests
         Program.SelectNode("Structure", "New node")
         Assert.Equal(1, Program.ListRows().Length)
     End Sub
+
+    <Fact>
+    Public Sub GoToNodeFromASearchHitShowsItsNodeWithItsList()
+        NewStructure()
+        Program.DoCommand("ID_NodeNewSub")
+        Program.EndLabelEdit("Target")
+        Program.SelectNode("Structure")
+        Program.Search("Target")
+        Program.ClickListRow(0)
+        Program.DoCommand("ID_GotoThis")
+        Assert.Equal("Structure", Program.ActiveListTab())
+        Assert.Equal("Target", Program.ActiveNodeText())
+    End Sub
 End Class

@@ -1499,8 +1499,9 @@ Friend Class DbListControl
         If Not Record.IsInitialized Then Exit Sub
 
         Try
-            ' Only a read lock is dropped. A write lock, and the edits behind it, are kept.
-            If Not Record.IsLockedForWrite Then
+            ' A read lock, or a write lock without edits (its pending self-assignment would stop the
+            ' cursor moving to the row), is dropped. A write lock with edits, and the edits, are kept.
+            If Not Record.IsLockedForWrite OrElse Not Record.Dirty Then
                 ' Drop potential read-lock so new data can be read in
                 Record.CancelLock()
             End If
