@@ -128,12 +128,13 @@ Friend Class AsyncListCreator
             secondListCtrl.IndicateAsyncWaiting(True)
         End If
         Dim folder As String = listCtrl.CurrentPath
+        Dim baseFolder As String = listCtrl.BasePath
         Dim isFolder As Boolean = listCtrl.IsFolder
         StartWorker(Sub()
                         Dim list As New DocInfoList
                         Dim secondList As New DocInfoList
                         If isFolder Then
-                            list = ReadFolder(folder)
+                            list = ReadFolder(folder, baseFolder)
                         Else
                             ' The common history may still be being read.
                             Do While dlm.CommonHistoryListAsyncWaiting
@@ -163,11 +164,11 @@ Friend Class AsyncListCreator
     End Sub
 
     <NonGuiThread()> _
-    Protected Function ReadFolder(ByVal folder As String) As DocInfoList
+    Protected Function ReadFolder(ByVal folder As String, ByVal baseFolder As String) As DocInfoList
         Dim list As New DocInfoList
         If String.IsNullOrEmpty(folder) OrElse Not Directory.Exists(folder) Then Return list
         For Each entry As String In Directory.GetFileSystemEntries(folder)
-            Dim di As DocInfoManager = DocInfoManager.FromFsPath(mm, entry, False, folder)
+            Dim di As DocInfoManager = DocInfoManager.FromFsPath(mm, entry, False, baseFolder)
             If di.DocType <> DocTypeEnum.Rar Then list.Add(di)
         Next
         Return list

@@ -88,8 +88,8 @@ Friend Class DocListManager
             Case NfEvent.EventTypeEnum.FinishDB
         End Select
 
-        AsyncListCreator.HandleEvent(ev)
         AttachUiManager.HandleEvent(ev)
+        AsyncListCreator.HandleEvent(ev)
     End Sub
 
     ''' <summary>

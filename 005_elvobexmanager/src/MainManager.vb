@@ -46,6 +46,7 @@ Partial Friend Class MainManager
 	Public ServerManager As New ServerManager
 	Public UserAccess As New UserAccessClass()
 	Public UserListForm As New UserListForm
+	Public HoverButtonForm As New HoverButtonForm
 
 	Public ProjectOpts As ProjectOptions
 
@@ -751,6 +752,8 @@ Partial Friend Class MainManager
 			TakeTime(Ticks, type & " StructureOperations")
 			If Not ev.ConfigChanges Is Nothing AndAlso ev.ConfigChanges.ElvobexDesktopButtonVisible_Changed AndAlso HasGui Then AppMain.Hub.HoverButton.HandleEvent(ev)
 			TakeTime(Ticks, type & " HoverButton")
+			If HasGui Then HoverButtonForm.HandleEvent(ev)
+			TakeTime(Ticks, type & " HoverButtonForm")
 			If HasGui Then Clipboard.HandleEvent(ev)
 			TakeTime(Ticks, type & " Clipboard")
 			If HasGui Then Heartbeat.HandleEvent(ev)

@@ -224,4 +224,78 @@ Public Class DocumentTests
         Program.DoCommand("ID_ManageDocument")
         Assert.Equal({"New node", "New node"}, Program.GroupedListRows())
     End Sub
+
+    <Fact>
+    Public Sub TheQuickAttachPanelOffersTheRecentDocumentAndLinksIt()
+        NewStructure()
+        Program.DoCommand("ID_ItemFileAttach", NewFile("quick.txt"))
+        Program.DoCommand("ID_ItemFileOpen")
+        Assert.Contains(Program.HoverOverQuickAttachIcon(), Function(t) t.Contains("quick.txt"))
+        Program.ClickCreateReference()
+        Program.SelectTreeNode("quick.txt")
+        Assert.Contains("quick.txt", Program.ListRows())
+    End Sub
+
+    <Fact>
+    Public Sub TheTrayIconInsteadOfTheDesktopButtonOpensTheAttachBox()
+        NewStructure()
+        Assert.True(Program.ChooseInDesktopButtonMenu("ShowInTaskbar_Item"))
+        Try
+            Assert.True(Program.ClickTrayIcon())
+            Assert.True(Program.IsAttachBoxShown())
+        Finally
+            Program.ChooseInDesktopButtonMenu("HoverMode_Item")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TheDocumentChosenInTheRecentDocumentsIsFastAttached()
+        NewStructure()
+        Dim first As String = NewFile("first.txt")
+        Dim second As String = Path.Combine(Path.GetDirectoryName(first), "second.txt")
+        File.WriteAllText(second, "text of second.txt")
+        Program.DoCommand("ID_FastAttachFileBox", """" & first & """ """ & second & """")
+        For Each title As String In {"first.txt", "second.txt"}
+            Program.SelectListRows(title)
+            Program.DoCommand("ID_ItemFileOpen")
+        Next
+        Assert.Contains("second.txt", Program.RecentDocs().First())
+        Program.ChooseRecentDoc("first.txt")
+        Program.DoCommand("ID_FastAttachList")
+        Assert.Equal(2, Program.ListRows().Count(Function(t) t = "first.txt"))
+    End Sub
+
+    <Fact>
+    Public Sub AFileRenamedInTheExplorerListStaysOnItsNode()
+        Dim structurePath As String = NewStructure()
+        Program.DoCommand("ID_ItemFileAttach", NewFile("draft.txt"))
+        Program.ShowListTab("Explorer", True)
+        Program.SelectListRows(Program.AutoFolderName())
+        Program.DoCommand("ID_ItemFileOpen")
+        Program.SelectListRows("draft.txt")
+        Program.RenameInList("final")
+        Assert.Contains("final.txt", Program.ListRowsWith("final.txt"))
+        Program.DoCommand("ID_Close")
+        Program.DoCommand("ID_Open", structurePath)
+        Program.SelectTreeNode("draft.txt")
+        Assert.EndsWith("final.txt", Program.CurrentDocPath())
+        Assert.True(File.Exists(Native(Program.CurrentDocPath())))
+    End Sub
+
+    <Fact>
+    Public Sub AFileMovedInTheExplorerListStaysOnItsNode()
+        Dim structurePath As String = NewStructure()
+        Dim folder As String = Path.GetDirectoryName(structurePath)
+        Program.DoCommand("ID_ItemFileAttach", NewFile("plan.txt"))
+        Program.ShowListTab("Explorer", True)
+        Program.SelectListRows(Program.AutoFolderName())
+        Program.DoCommand("ID_ItemFileOpen")
+        Program.SelectListRows("plan.txt")
+        Program.MoveInList(folder)
+        Assert.True(File.Exists(Path.Combine(folder, "plan.txt")))
+        Program.DoCommand("ID_Close")
+        Program.DoCommand("ID_Open", structurePath)
+        Program.SelectTreeNode("plan.txt")
+        Assert.Equal(Path.Combine(folder, "plan.txt"), Native(Program.CurrentDocPath()))
+    End Sub
 End Class

@@ -133,4 +133,111 @@ Partial Public Class ProgramDriver
     Public Function GroupedListRows() As String()
         Return OnWindowThread(Function() Descendants(Manager.Form.ActiveListControl).OfType(Of Infragistics.Win.UltraWinGrid.UltraGrid).First().Rows.OfType(Of Infragistics.Win.UltraWinGrid.UltraGridGroupByRow).SelectMany(Function(g) g.Rows.Cast(Of Infragistics.Win.UltraWinGrid.UltraGridRow)).Select(Function(r) CStr(r.Cells("Title").Value)).ToArray())
     End Function
+
+    ''' <summary>
+    ''' Moves the mouse over the tray icon of the active window's quick-attach panel; the texts of
+    ''' the recent documents the panel then offers, or Nothing while it is not shown.
+    ''' </summary>
+    Public Function HoverOverQuickAttachIcon() As String()
+        Return OnWindowThread(Function()
+                                  Dim panel = Manager.HoverButtonForm
+                                  RaiseTrayIconEvent(panel.NotifyIcon, "OnMouseMove", MouseButtons.None)
+                                  If Not panel.Visible Then Return Nothing
+                                  Return panel.RecentDocsCombo.Items.All.Cast(Of Infragistics.Win.ValueListItem).Select(Function(i) i.DisplayText).ToArray()
+                              End Function)
+    End Function
+
+    ''' <summary>Clicks Create Reference in the active window's quick-attach panel.</summary>
+    Public Sub ClickCreateReference()
+        OnWindowThread(Function()
+                           Manager.HoverButtonForm.CreateRefButton.PerformClick()
+                           Return True
+                       End Function)
+    End Sub
+
+    ''' <summary>
+    ''' Chooses the item of that name in the desktop button's context menu (ShowInTaskbar_Item: the
+    ''' tray icon instead of the button; HoverMode_Item: the button again); whether the tray icon
+    ''' is shown then.
+    ''' </summary>
+    Public Function ChooseInDesktopButtonMenu(ByVal item As String) As Boolean
+        Return OnWindowThread(Function()
+                                  Dim button = AppMain.Hub.HoverButton
+                                  Dim raiser As Reflection.MethodInfo = GetType(ToolStrip).GetMethod("OnItemClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                                  raiser.Invoke(button.ContextMenu, {New ToolStripItemClickedEventArgs(button.ContextMenu.Items(item))})
+                                  Return button.NotifyIcon.Visible
+                              End Function)
+    End Function
+
+    ''' <summary>Clicks the desktop button's tray icon with the left mouse button; whether the icon was shown then.</summary>
+    Public Function ClickTrayIcon() As Boolean
+        Return OnWindowThread(Function()
+                                  Dim icon As NotifyIcon = AppMain.Hub.HoverButton.NotifyIcon
+                                  Dim shown As Boolean = icon.Visible
+                                  RaiseTrayIconEvent(icon, "OnMouseClick", MouseButtons.Left)
+                                  Return shown
+                              End Function)
+    End Function
+
+    ''' <summary>Raises a mouse event of a tray icon as the desktop's tray does.</summary>
+    Private Shared Sub RaiseTrayIconEvent(ByVal icon As NotifyIcon, ByVal raiser As String, ByVal button As MouseButtons)
+        GetType(NotifyIcon).GetMethod(raiser, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(icon, {New MouseEventArgs(button, 1, 0, 0, 0)})
+    End Sub
+
+    ''' <summary>The texts of the main window's recent-documents combo, newest first.</summary>
+    Public Function RecentDocs() As String()
+        Return OnWindowThread(Function() RecentDocsCombo().ValueList.ValueListItems.All.Cast(Of Infragistics.Win.ValueListItem).Select(Function(i) i.DisplayText).ToArray())
+    End Function
+
+    ''' <summary>Chooses the first entry of the recent-documents combo whose text holds text, as a pick in its list does.</summary>
+    Public Sub ChooseRecentDoc(ByVal text As String)
+        OnWindowThread(Function()
+                           Dim combo = RecentDocsCombo()
+                           combo.SelectedIndex = Array.FindIndex(combo.ValueList.ValueListItems.All, Function(i) CType(i, Infragistics.Win.ValueListItem).DisplayText.Contains(text))
+                           Return True
+                       End Function)
+    End Sub
+
+    Private Function RecentDocsCombo() As Infragistics.Win.UltraWinToolbars.ComboBoxTool
+        Return CType(Manager.Form.ToolBars.Tools("ID_RecentDocs"), Infragistics.Win.UltraWinToolbars.ComboBoxTool)
+    End Function
+
+    ''' <summary>
+    ''' Renames the selected row of the active list as a user does: the list has the focus,
+    ''' ID_RenameDoc, newName typed into the box that asks for it, then OK.
+    ''' </summary>
+    Public Sub RenameInList(ByVal newName As String)
+        Dim window As Form = Manager.Form
+        Dim command As IAsyncResult = window.BeginInvoke(New Action(
+            Sub()
+                window.Activate()
+                Descendants(Manager.Form.ActiveListControl).OfType(Of Infragistics.Win.UltraWinGrid.UltraGrid).First().Focus()
+                Manager.Menus.DoCommand("ID_RenameDoc", True)
+            End Sub))
+        Dim box As Form = Nothing
+        Dim until As Date = Date.Now + Timeout
+        While box Is Nothing AndAlso Date.Now < until AndAlso Not command.IsCompleted
+            Threading.Thread.Sleep(200)
+            box = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.GetType() Is GetType(Form) AndAlso f.Visible AndAlso TextBoxes(f).Any())
+        End While
+        If box IsNot Nothing Then
+            OnWindowThread(Function()
+                               TextBoxes(box).First().Text = newName
+                               AllButtons(box).First(Function(b) b.Text = "OK").PerformClick()
+                               Return True
+                           End Function)
+        End If
+        If Not command.AsyncWaitHandle.WaitOne(Timeout) Then Throw New TimeoutException("The window did not answer; open windows: " & String.Join(", ", OpenWindows()))
+        window.EndInvoke(command)
+    End Sub
+
+    ''' <summary>Moves the selected files of the explorer list into folder, chosen in Mono's folder dialog (ID_MoveDoc).</summary>
+    Public Sub MoveInList(ByVal folder As String)
+        DoCommandAnswering("ID_MoveDoc", "DialogForm",
+            Sub(f)
+                Dim owner As Reflection.FieldInfo = f.GetType().GetField("owner", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                CType(owner.GetValue(f), FolderBrowserDialog).SelectedPath = folder
+                f.Controls.OfType(Of Button).First(Function(b) b.Text = "OK").PerformClick()
+            End Sub)
+    End Sub
 End Class

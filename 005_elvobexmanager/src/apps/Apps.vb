@@ -264,19 +264,23 @@ Friend Class BrowserFileSystem
 
     Public Function GetGlobalFSPath(ByVal basePath As String, ByVal LocalPath As String) As String
         Dim GlobalPath As String = Util.GetUNCPath(LocalPath)
+        ' The structure keeps a relative path in the form the program joins it, with "\" (the
+        ' file system may give "/").
+        Dim RelativePath As String = Util.GetRelativePath(LocalPath, basePath)
+        If RelativePath IsNot Nothing Then RelativePath = RelativePath.Replace("/", "\")
 
         ' Under Option Compare Text this comparison is case-insensitive.
         If basePath = mm.DocOperations.DocFolder Then
             'if base path of di indicates that LocalPath is in doc folder,
             'check if it is an excluded folder (like export or working directory)
             If Not mm.DocOperations.IsExcludedFolder(GlobalPath) Then
-                Return Util.GetRelativePath(LocalPath, basePath)
+                Return RelativePath
             Else
                 Return Nothing
             End If
         Else
             'not in doc folder, no check whether excluded folder
-            Return Util.GetRelativePath(LocalPath, basePath)
+            Return RelativePath
         End If
     End Function
 
