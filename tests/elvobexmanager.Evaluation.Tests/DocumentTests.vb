@@ -41,6 +41,28 @@ Public Class DocumentTests
         Return filePath.Replace("\", "/")
     End Function
 
+    ''' <summary>Two new files of one folder attached under the selected node by the file box.</summary>
+    Private Sub FastAttachFiles(ByVal first As String, ByVal second As String)
+        Dim firstPath As String = NewFile(first)
+        Dim secondPath As String = Path.Combine(Path.GetDirectoryName(firstPath), second)
+        File.WriteAllText(secondPath, "text of " & second)
+        Program.DoCommand("ID_FastAttachFileBox", """" & firstPath & """ """ & secondPath & """")
+    End Sub
+
+    ''' <summary>
+    ''' A new structure with a new file attached to its node, the explorer list in its archive
+    ''' folder with the file's row selected; the structure's path.
+    ''' </summary>
+    Private Function FileInTheExplorerList(ByVal name As String) As String
+        Dim structurePath As String = NewStructure()
+        Program.DoCommand("ID_ItemFileAttach", NewFile(name))
+        Program.ShowListTab("Explorer", True)
+        Program.SelectListRows(Program.AutoFolderName())
+        Program.DoCommand("ID_ItemFileOpen")
+        Program.SelectListRows(name)
+        Return structurePath
+    End Function
+
     <Fact>
     Public Sub AttachedFileIsFoundOnTheNodeAfterReopening()
         Dim structurePath As String = NewStructure()
@@ -78,10 +100,7 @@ Public Class DocumentTests
     <Fact>
     Public Sub FastAttachMakesANodePerFile()
         NewStructure()
-        Dim first As String = NewFile("one.txt")
-        Dim second As String = Path.Combine(Path.GetDirectoryName(first), "two.txt")
-        File.WriteAllText(second, "text of two.txt")
-        Program.DoCommand("ID_FastAttachFileBox", """" & first & """ """ & second & """")
+        FastAttachFiles("one.txt", "two.txt")
         Assert.Equal({"New node", "one.txt", "two.txt"}, Program.ListRows().OrderBy(Function(t) t))
     End Sub
 
@@ -102,10 +121,7 @@ Public Class DocumentTests
     <Fact>
     Public Sub TheZipExportHoldsTheAttachedFiles()
         NewStructure()
-        Dim first As String = NewFile("a.txt")
-        Dim second As String = Path.Combine(Path.GetDirectoryName(first), "b.txt")
-        File.WriteAllText(second, "text of b.txt")
-        Program.DoCommand("ID_FastAttachFileBox", """" & first & """ """ & second & """")
+        FastAttachFiles("a.txt", "b.txt")
         Program.SelectListRows("a.txt", "b.txt")
         Program.DoCommand("ID_SendToZip")
         Dim zipPath As String = New DirectoryInfo(Program.ExportFolder()).GetFiles("*.zip").OrderBy(Function(f) f.LastWriteTime).Last().FullName
@@ -251,10 +267,7 @@ Public Class DocumentTests
     <Fact>
     Public Sub TheDocumentChosenInTheRecentDocumentsIsFastAttached()
         NewStructure()
-        Dim first As String = NewFile("first.txt")
-        Dim second As String = Path.Combine(Path.GetDirectoryName(first), "second.txt")
-        File.WriteAllText(second, "text of second.txt")
-        Program.DoCommand("ID_FastAttachFileBox", """" & first & """ """ & second & """")
+        FastAttachFiles("first.txt", "second.txt")
         For Each title As String In {"first.txt", "second.txt"}
             Program.SelectListRows(title)
             Program.DoCommand("ID_ItemFileOpen")
@@ -267,12 +280,7 @@ Public Class DocumentTests
 
     <Fact>
     Public Sub AFileRenamedInTheExplorerListStaysOnItsNode()
-        Dim structurePath As String = NewStructure()
-        Program.DoCommand("ID_ItemFileAttach", NewFile("draft.txt"))
-        Program.ShowListTab("Explorer", True)
-        Program.SelectListRows(Program.AutoFolderName())
-        Program.DoCommand("ID_ItemFileOpen")
-        Program.SelectListRows("draft.txt")
+        Dim structurePath As String = FileInTheExplorerList("draft.txt")
         Program.RenameInList("final")
         Assert.Contains("final.txt", Program.ListRowsWith("final.txt"))
         Program.DoCommand("ID_Close")
@@ -284,13 +292,8 @@ Public Class DocumentTests
 
     <Fact>
     Public Sub AFileMovedInTheExplorerListStaysOnItsNode()
-        Dim structurePath As String = NewStructure()
+        Dim structurePath As String = FileInTheExplorerList("plan.txt")
         Dim folder As String = Path.GetDirectoryName(structurePath)
-        Program.DoCommand("ID_ItemFileAttach", NewFile("plan.txt"))
-        Program.ShowListTab("Explorer", True)
-        Program.SelectListRows(Program.AutoFolderName())
-        Program.DoCommand("ID_ItemFileOpen")
-        Program.SelectListRows("plan.txt")
         Program.MoveInList(folder)
         Assert.True(File.Exists(Path.Combine(folder, "plan.txt")))
         Program.DoCommand("ID_Close")
