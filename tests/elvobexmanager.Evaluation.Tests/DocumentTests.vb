@@ -41,6 +41,28 @@ Public Class DocumentTests
         Return filePath.Replace("\", "/")
     End Function
 
+    ''' <summary>Two new files of one folder attached under the selected node by the file box.</summary>
+    Private Sub FastAttachFiles(ByVal first As String, ByVal second As String)
+        Dim firstPath As String = NewFile(first)
+        Dim secondPath As String = Path.Combine(Path.GetDirectoryName(firstPath), second)
+        File.WriteAllText(secondPath, "text of " & second)
+        Program.DoCommand("ID_FastAttachFileBox", """" & firstPath & """ """ & secondPath & """")
+    End Sub
+
+    ''' <summary>
+    ''' A new structure with a new file attached to its node, the explorer list in its archive
+    ''' folder with the file's row selected; the structure's path.
+    ''' </summary>
+    Private Function FileInTheExplorerList(ByVal name As String) As String
+        Dim structurePath As String = NewStructure()
+        Program.DoCommand("ID_ItemFileAttach", NewFile(name))
+        Program.ShowListTab("Explorer", True)
+        Program.SelectListRows(Program.AutoFolderName())
+        Program.DoCommand("ID_ItemFileOpen")
+        Program.SelectListRows(name)
+        Return structurePath
+    End Function
+
     <Fact>
     Public Sub AttachedFileIsFoundOnTheNodeAfterReopening()
         Dim structurePath As String = NewStructure()
@@ -78,10 +100,7 @@ Public Class DocumentTests
     <Fact>
     Public Sub FastAttachMakesANodePerFile()
         NewStructure()
-        Dim first As String = NewFile("one.txt")
-        Dim second As String = Path.Combine(Path.GetDirectoryName(first), "two.txt")
-        File.WriteAllText(second, "text of two.txt")
-        Program.DoCommand("ID_FastAttachFileBox", """" & first & """ """ & second & """")
+        FastAttachFiles("one.txt", "two.txt")
         Assert.Equal({"New node", "one.txt", "two.txt"}, Program.ListRows().OrderBy(Function(t) t))
     End Sub
 
@@ -102,10 +121,7 @@ Public Class DocumentTests
     <Fact>
     Public Sub TheZipExportHoldsTheAttachedFiles()
         NewStructure()
-        Dim first As String = NewFile("a.txt")
-        Dim second As String = Path.Combine(Path.GetDirectoryName(first), "b.txt")
-        File.WriteAllText(second, "text of b.txt")
-        Program.DoCommand("ID_FastAttachFileBox", """" & first & """ """ & second & """")
+        FastAttachFiles("a.txt", "b.txt")
         Program.SelectListRows("a.txt", "b.txt")
         Program.DoCommand("ID_SendToZip")
         Dim zipPath As String = New DirectoryInfo(Program.ExportFolder()).GetFiles("*.zip").OrderBy(Function(f) f.LastWriteTime).Last().FullName
@@ -223,5 +239,66 @@ Public Class DocumentTests
         Program.SelectListRows("budget.txt")
         Program.DoCommand("ID_ManageDocument")
         Assert.Equal({"New node", "New node"}, Program.GroupedListRows())
+    End Sub
+
+    <Fact>
+    Public Sub TheQuickAttachPanelOffersTheRecentDocumentAndLinksIt()
+        NewStructure()
+        Program.DoCommand("ID_ItemFileAttach", NewFile("quick.txt"))
+        Program.DoCommand("ID_ItemFileOpen")
+        Assert.Contains(Program.HoverOverQuickAttachIcon(), Function(t) t.Contains("quick.txt"))
+        Program.ClickCreateReference()
+        Program.SelectTreeNode("quick.txt")
+        Assert.Contains("quick.txt", Program.ListRows())
+    End Sub
+
+    <Fact>
+    Public Sub TheTrayIconInsteadOfTheDesktopButtonOpensTheAttachBox()
+        NewStructure()
+        Assert.True(Program.ChooseInDesktopButtonMenu("ShowInTaskbar_Item"))
+        Try
+            Assert.True(Program.ClickTrayIcon())
+            Assert.True(Program.IsAttachBoxShown())
+        Finally
+            Program.ChooseInDesktopButtonMenu("HoverMode_Item")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TheDocumentChosenInTheRecentDocumentsIsFastAttached()
+        NewStructure()
+        FastAttachFiles("first.txt", "second.txt")
+        For Each title As String In {"first.txt", "second.txt"}
+            Program.SelectListRows(title)
+            Program.DoCommand("ID_ItemFileOpen")
+        Next
+        Assert.Contains("second.txt", Program.RecentDocs().First())
+        Program.ChooseRecentDoc("first.txt")
+        Program.DoCommand("ID_FastAttachList")
+        Assert.Equal(2, Program.ListRows().Count(Function(t) t = "first.txt"))
+    End Sub
+
+    <Fact>
+    Public Sub AFileRenamedInTheExplorerListStaysOnItsNode()
+        Dim structurePath As String = FileInTheExplorerList("draft.txt")
+        Program.RenameInList("final")
+        Assert.Contains("final.txt", Program.ListRowsWith("final.txt"))
+        Program.DoCommand("ID_Close")
+        Program.DoCommand("ID_Open", structurePath)
+        Program.SelectTreeNode("draft.txt")
+        Assert.EndsWith("final.txt", Program.CurrentDocPath())
+        Assert.True(File.Exists(Native(Program.CurrentDocPath())))
+    End Sub
+
+    <Fact>
+    Public Sub AFileMovedInTheExplorerListStaysOnItsNode()
+        Dim structurePath As String = FileInTheExplorerList("plan.txt")
+        Dim folder As String = Path.GetDirectoryName(structurePath)
+        Program.MoveInList(folder)
+        Assert.True(File.Exists(Path.Combine(folder, "plan.txt")))
+        Program.DoCommand("ID_Close")
+        Program.DoCommand("ID_Open", structurePath)
+        Program.SelectTreeNode("plan.txt")
+        Assert.Equal(Path.Combine(folder, "plan.txt"), Native(Program.CurrentDocPath()))
     End Sub
 End Class
