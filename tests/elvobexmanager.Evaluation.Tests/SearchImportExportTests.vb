@@ -47,6 +47,14 @@ Public Class SearchImportExportTests
     End Sub
 
     <Fact>
+    Public Sub WordHeadingsInsertedAsSiblingsKeepTheirOrder()
+        Program.DoCommand("ID_New", Path.Combine(Folder, "b.nf4"))
+        Program.SelectTreeNode("New node")
+        Program.ImportFromWord(ThreeHeadings(), False, asSiblings:=True)
+        Assert.Equal({"Structure", "  New node", "  Alpha", "    Beta", "  Gamma"}, Program.TreeNodes())
+    End Sub
+
+    <Fact>
     Public Sub SearchFindsTheTwoNodesByAWordInTheirNotesAndNoneForAMissingWord()
         NewStructureFromWord()
         Program.Search("contract")
@@ -54,6 +62,21 @@ Public Class SearchImportExportTests
         Assert.Equal({"Alpha", "Gamma"}, Program.ListRows().OrderBy(Function(t) t))
         Program.Search("nowhere")
         Assert.Equal("""nowhere"" (0)", Program.ActiveListTab())
+    End Sub
+
+    <Fact>
+    Public Sub QuickFindSearchesForTheTextOfTheFindBox()
+        NewStructureFromWord()
+        Program.QuickFind("contract")
+        Assert.Equal("""contract"" (2)", Program.ActiveListTab())
+    End Sub
+
+    <Fact>
+    Public Sub FindInBranchFindsNoNodeOutsideTheBranch()
+        NewStructureFromWord()
+        Program.SelectTreeNode("Alpha")
+        Program.Search("contract", key:="ID_FindInBranch")
+        Assert.Equal({"Alpha"}, Program.ListRows())
     End Sub
 
     <Fact>

@@ -13,11 +13,11 @@ Partial Public Class ProgramDriver
     End Sub
 
     ''' <summary>
-    ''' Edit > Find: the text typed into the search tab, the structure data or the documents
-    ''' chosen, then its Search button.
+    ''' Edit > Find (or the command of key, e.g. find in branch): the text typed into the search
+    ''' tab, the structure data or the documents chosen, then its Search button.
     ''' </summary>
-    Public Sub Search(ByVal text As String, Optional ByVal inDocuments As Boolean = False)
-        DoCommand("ID_Find")
+    Public Sub Search(ByVal text As String, Optional ByVal inDocuments As Boolean = False, Optional ByVal key As String = "ID_Find")
+        DoCommand(key)
         OnWindowThread(Function()
                            Dim tab As Control = Manager.Form.ListTabControl.ListTab.ActiveTab.TabPage
                            tab.Controls.Find("FindWhatEdit", True)(0).Text = text
@@ -26,6 +26,15 @@ Partial Public Class ProgramDriver
                            CType(tab.Controls.Find("Search", True)(0), Button).PerformClick()
                            Return True
                        End Function)
+    End Sub
+
+    ''' <summary>Quick find: the text typed into the main bar's find box, then its search button.</summary>
+    Public Sub QuickFind(ByVal text As String)
+        OnWindowThread(Function()
+                           CType(Manager.Form.ToolBars.Tools("ID_FindWhat"), Infragistics.Win.UltraWinToolbars.ComboBoxTool).Text = text
+                           Return True
+                       End Function)
+        DoCommand("ID_QuickFind")
     End Sub
 
     ''' <summary>The caption of the active list tab (a search tab shows "text" (hits)).</summary>
@@ -56,14 +65,15 @@ Partial Public Class ProgramDriver
 
     ''' <summary>
     ''' File > New from Word (newStructure, the new structure file answered with structurePath), or
-    ''' Tree > Insert from Word under the selected node (as its children): the whole document.
+    ''' Tree > Insert from Word at the selected node (as its children, or below it as siblings): the
+    ''' whole document.
     ''' </summary>
-    Public Sub ImportFromWord(ByVal docPath As String, ByVal newStructure As Boolean, Optional ByVal structurePath As String = Nothing)
+    Public Sub ImportFromWord(ByVal docPath As String, ByVal newStructure As Boolean, Optional ByVal structurePath As String = Nothing, Optional ByVal asSiblings As Boolean = False)
         DoCommandAnswering(If(newStructure, "ID_NewFromWord", "ID_InsertFromWord"), "frmImport",
             Sub(f)
                 CObj(f).SourceFile = docPath
                 Check(f, "rbtnSrcCompeleteDoc")
-                If Not newStructure Then Check(f, "rbtnTargetAddAsChildNode")
+                If Not newStructure Then Check(f, If(asSiblings, "rbtnTargetAddBelow", "rbtnTargetAddAsChildNode"))
                 Click(f, "btnOK")
             End Sub, structurePath)
     End Sub
