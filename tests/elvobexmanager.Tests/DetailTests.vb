@@ -38,6 +38,17 @@ Public Class DetailTests
     End Sub
 
     <Fact>
+    Public Sub NotesTypedInTheEditorAreSavedToTheRecord()
+        Dim filePath As String = NewStructure()
+        Program.SelectNode("Structure", "New node")
+        Program.TypeNotes("<p>Typed notes</p>")
+        Program.DoCommand("ID_Close")
+        Program.DoCommand("ID_Open", filePath)
+        Program.SelectNode("Structure", "New node")
+        Assert.Equal("<p>Typed notes</p>", Program.EditorNotes())
+    End Sub
+
+    <Fact>
     Public Sub TextFindReportsAWordThatIsNotInTheNotes()
         NewStructure()
         Program.SelectNode("Structure", "New node")

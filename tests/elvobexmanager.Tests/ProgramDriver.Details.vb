@@ -19,6 +19,20 @@ Partial Public Class ProgramDriver
     End Function
 
     ''' <summary>
+    ''' Puts notes into the detail pane's editor as typing would, with the change notice the
+    ''' browser's engine (none under Mono) gives the editor.
+    ''' </summary>
+    Public Sub TypeNotes(ByVal notes As String)
+        OnWindowThread(Function()
+                           Dim editor As HTMLEditor = Manager.Form.DetailControl.Editor
+                           Dim inside As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+                           GetType(HTMLEditor).GetProperty("BodyHtml", inside).SetValue(editor, notes)
+                           GetType(HTMLEditor).GetMethod("OnTextChanged", inside, Nothing, {GetType(Boolean).MakeByRefType()}, Nothing).Invoke(editor, {False})
+                           Return True
+                       End Function)
+    End Sub
+
+    ''' <summary>
     ''' Runs the detail pane's Find (ID_TextFind), searches its window for text and closes it; the
     ''' captions of the message boxes the search showed.
     ''' </summary>
