@@ -1,7 +1,8 @@
 ' An example automation client: it does a COM client's part for NormMgr4.NormApp and
 ' NormMgr4.Structure. There is no COM server here: CreateObject makes NormApp in this process, and a
 ' NormApp made so starts the program in this process, as when COM loads it into a client.
-' Arguments: [structure file [documents to attach to the current node ...]]
+' Arguments: [structure file [documents to attach to the current node ...]], or /word:<Word document>
+' to import that document into a structure, as Word asks the program to.
 Module ComClient
     Private WithEvents App As NormApp
 
@@ -11,6 +12,10 @@ Module ComClient
         elvobex.manager.languages.Initialize()
         App = CType(CreateObject("NormMgr4.NormApp"), NormApp)
         Dim norm As INormApp = App
+        If args.Length > 0 AndAlso args(0).StartsWith("/word:") Then
+            norm.Word2Structure(args(0).Substring(6), 0, 0)
+            Return
+        End If
         ' A structure file is opened as Windows opens one for GetObject(file): a new Structure loads it.
         If args.Length > 0 Then CType([Structure].SharedGetStructureForIPersistFile(), IPersistFile).Load(args(0), 0)
 

@@ -89,4 +89,46 @@ Public Class AutomationTests
         Assert.Contains("Could not find file '" & missing & "'", Program.CloseErrorWindow())
         Assert.False(Program.IsStructureOpen())
     End Sub
+
+    <Fact>
+    Public Sub GotoNodeOfTheCurrentStructureSelectsTheNodeThatGetCurrentNodeGave()
+        NewStructure()
+        Program.DoCommand("ID_ItemFileAttach", NewFile("notice.txt"))
+        Dim current As Tuple(Of String, Integer) = Program.CurrentNodeThroughCom()
+        Program.SelectTreeNode("Structure")
+        Assert.NotEqual(current.Item2, Program.ActiveListNodeID())
+
+        Program.GotoNodeThroughCom(current.Item1, current.Item2)
+        WaitUntil(Function() Program.ActiveListNodeID() = current.Item2, "the node was not selected")
+    End Sub
+
+    <Fact>
+    Public Sub LoadOfANewStructureOpensTheFile()
+        Dim structurePath As String = NewStructure()
+        Program.DoCommand("ID_Close")
+
+        Program.LoadThroughCom(structurePath)
+        WaitUntil(Function() Program.IsStructureOpen() AndAlso Program.StructureFile() = structurePath, "the file was not opened")
+    End Sub
+
+    <Fact>
+    Public Sub DropOfAStructureFileOnANewStructureOpensTheFile()
+        Dim structurePath As String = NewStructure()
+        Program.DoCommand("ID_Close")
+
+        Program.DropThroughCom(structurePath)
+        WaitUntil(Function() Program.IsStructureOpen() AndAlso Program.StructureFile() = structurePath, "the file was not opened")
+    End Sub
+
+    <Fact>
+    Public Sub Word2StructureMakesANewStructureOfTheDocumentsHeadings()
+        Program.RegisterWord()
+        Dim docPath As String = NewFilePath("headings.doc")
+        File.WriteAllLines(docPath, {"1" & vbTab & "Alpha", "2" & vbTab & "Beta"})
+        Dim structurePath As String = NewFilePath("Headings.nf4")
+
+        Program.Word2StructureThroughCom(docPath, structurePath)
+        WaitUntil(Function() Program.IsStructureOpen() AndAlso Program.StructureFile() = structurePath, "no structure made")
+        Assert.Equal({"Structure", "  Alpha", "    Beta"}, Program.TreeNodes())
+    End Sub
 End Class
