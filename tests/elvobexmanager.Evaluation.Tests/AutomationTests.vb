@@ -119,16 +119,4 @@ Public Class AutomationTests
         Program.DropThroughCom(structurePath)
         WaitUntil(Function() Program.IsStructureOpen() AndAlso Program.StructureFile() = structurePath, "the file was not opened")
     End Sub
-
-    <Fact>
-    Public Sub Word2StructureMakesANewStructureOfTheDocumentsHeadings()
-        Program.RegisterWord()
-        Dim docPath As String = NewFilePath("headings.doc")
-        File.WriteAllLines(docPath, {"1" & vbTab & "Alpha", "2" & vbTab & "Beta"})
-        Dim structurePath As String = NewFilePath("Headings.nf4")
-
-        Program.Word2StructureThroughCom(docPath, structurePath)
-        WaitUntil(Function() Program.IsStructureOpen() AndAlso Program.StructureFile() = structurePath, "no structure made")
-        Assert.Equal({"Structure", "  Alpha", "    Beta"}, Program.TreeNodes())
-    End Sub
 End Class

@@ -43,31 +43,6 @@ Partial Public Class ProgramDriver
     End Sub
 
     ''' <summary>
-    ''' A COM client's NormApp.Word2Structure of the whole document; the import dialog it shows is
-    ''' answered as a user does (the whole document), the new structure's file with structurePath.
-    ''' </summary>
-    Public Sub Word2StructureThroughCom(ByVal docPath As String, ByVal structurePath As String)
-        Dim answering As Timer = OnWindowThread(Function()
-                                                    GlobalDeclarations.Options.RecallWordCommunicationHint = True
-                                                    Return New Timer With {.Interval = 200}
-                                                End Function)
-        AddHandler answering.Tick,
-            Sub()
-                Dim f As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(x) x.GetType().Name = "frmImport" AndAlso x.Visible)
-                If f Is Nothing Then Return
-                answering.Stop()
-                Check(f, "rbtnSrcCompeleteDoc")
-                myFileAnswer = structurePath
-                Click(f, "btnOK")
-            End Sub
-        OnWindowThread(Function()
-                           answering.Start()
-                           Return True
-                       End Function)
-        CType(CreateObject("NormMgr4.NormApp"), elvobex.manager.COM.INormApp).Word2Structure(docPath, 0, 0)
-    End Sub
-
-    ''' <summary>
     ''' Drops the structure file on a new Structure as an OLE drag source (a file manager) does,
     ''' through its IDropTarget: the drag data holds the file's name as "FileNameW" in global memory.
     ''' </summary>
