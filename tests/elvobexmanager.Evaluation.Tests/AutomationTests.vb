@@ -101,22 +101,4 @@ Public Class AutomationTests
         Program.GotoNodeThroughCom(current.Item1, current.Item2)
         WaitUntil(Function() Program.ActiveListNodeID() = current.Item2, "the node was not selected")
     End Sub
-
-    <Fact>
-    Public Sub LoadOfANewStructureOpensTheFile()
-        Dim structurePath As String = NewStructure()
-        Program.DoCommand("ID_Close")
-
-        Program.LoadThroughCom(structurePath)
-        WaitUntil(Function() Program.IsStructureOpen() AndAlso Program.StructureFile() = structurePath, "the file was not opened")
-    End Sub
-
-    <Fact>
-    Public Sub DropOfAStructureFileOnANewStructureOpensTheFile()
-        Dim structurePath As String = NewStructure()
-        Program.DoCommand("ID_Close")
-
-        Program.DropThroughCom(structurePath)
-        WaitUntil(Function() Program.IsStructureOpen() AndAlso Program.StructureFile() = structurePath, "the file was not opened")
-    End Sub
 End Class

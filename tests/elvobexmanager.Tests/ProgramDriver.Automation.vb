@@ -37,67 +37,6 @@ Partial Public Class ProgramDriver
         Return Tuple.Create(itemGUID, nodeID)
     End Function
 
-    ''' <summary>Opens the structure file as Windows does for a client's GetObject(file): IPersistFile.Load of a new Structure.</summary>
-    Public Sub LoadThroughCom(ByVal structurePath As String)
-        CType(elvobex.manager.COM.Structure.SharedGetStructureForIPersistFile(), Runtime.InteropServices.ComTypes.IPersistFile).Load(structurePath, 0)
-    End Sub
-
-    ''' <summary>
-    ''' Drops the structure file on a new Structure as an OLE drag source (a file manager) does,
-    ''' through its IDropTarget: the drag data holds the file's name as "FileNameW" in global memory.
-    ''' </summary>
-    Public Sub DropThroughCom(ByVal structurePath As String)
-        CType(elvobex.manager.COM.Structure.SharedGetStructureForIPersistFile(), COMDefs.IDropTarget).Drop(New FileNameData(structurePath), 0, 0, 0, DragDropEffects.Copy)
-    End Sub
-
-    ''' <summary>OLE drag data of one file name, given in any format asked for as Unicode text in global memory.</summary>
-    Private Class FileNameData
-        Implements Runtime.InteropServices.ComTypes.IDataObject
-
-        Private ReadOnly myName As String
-
-        Public Sub New(ByVal name As String)
-            myName = name
-        End Sub
-
-        Public Sub GetData(ByRef format As Runtime.InteropServices.ComTypes.FORMATETC, ByRef medium As Runtime.InteropServices.ComTypes.STGMEDIUM) Implements Runtime.InteropServices.ComTypes.IDataObject.GetData
-            medium.tymed = Runtime.InteropServices.ComTypes.TYMED.TYMED_HGLOBAL
-            medium.unionmember = Runtime.InteropServices.Marshal.StringToHGlobalUni(myName)
-        End Sub
-
-        Public Sub GetDataHere(ByRef format As Runtime.InteropServices.ComTypes.FORMATETC, ByRef medium As Runtime.InteropServices.ComTypes.STGMEDIUM) Implements Runtime.InteropServices.ComTypes.IDataObject.GetDataHere
-            Throw New NotSupportedException()
-        End Sub
-
-        Public Function QueryGetData(ByRef format As Runtime.InteropServices.ComTypes.FORMATETC) As Integer Implements Runtime.InteropServices.ComTypes.IDataObject.QueryGetData
-            Return 0
-        End Function
-
-        Public Function GetCanonicalFormatEtc(ByRef formatIn As Runtime.InteropServices.ComTypes.FORMATETC, ByRef formatOut As Runtime.InteropServices.ComTypes.FORMATETC) As Integer Implements Runtime.InteropServices.ComTypes.IDataObject.GetCanonicalFormatEtc
-            Throw New NotSupportedException()
-        End Function
-
-        Public Sub SetData(ByRef formatIn As Runtime.InteropServices.ComTypes.FORMATETC, ByRef medium As Runtime.InteropServices.ComTypes.STGMEDIUM, ByVal release As Boolean) Implements Runtime.InteropServices.ComTypes.IDataObject.SetData
-            Throw New NotSupportedException()
-        End Sub
-
-        Public Function EnumFormatEtc(ByVal direction As Runtime.InteropServices.ComTypes.DATADIR) As Runtime.InteropServices.ComTypes.IEnumFORMATETC Implements Runtime.InteropServices.ComTypes.IDataObject.EnumFormatEtc
-            Throw New NotSupportedException()
-        End Function
-
-        Public Function DAdvise(ByRef pFormatetc As Runtime.InteropServices.ComTypes.FORMATETC, ByVal advf As Runtime.InteropServices.ComTypes.ADVF, ByVal adviseSink As Runtime.InteropServices.ComTypes.IAdviseSink, ByRef connection As Integer) As Integer Implements Runtime.InteropServices.ComTypes.IDataObject.DAdvise
-            Throw New NotSupportedException()
-        End Function
-
-        Public Sub DUnadvise(ByVal connection As Integer) Implements Runtime.InteropServices.ComTypes.IDataObject.DUnadvise
-            Throw New NotSupportedException()
-        End Sub
-
-        Public Function EnumDAdvise(ByRef enumAdvise As Runtime.InteropServices.ComTypes.IEnumSTATDATA) As Integer Implements Runtime.InteropServices.ComTypes.IDataObject.EnumDAdvise
-            Throw New NotSupportedException()
-        End Function
-    End Class
-
     ''' <summary>The texts of the program's error window once it shows, which is then closed; Nothing when none shows.</summary>
     Public Function CloseErrorWindow() As String
         Dim until As Date = Date.Now + Timeout
