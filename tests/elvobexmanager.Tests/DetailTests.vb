@@ -28,17 +28,7 @@ Public Class DetailTests
     End Function
 
     <Fact>
-    Public Sub StoredNotesAreLoadedIntoTheEditorWhenTheNodeIsSelected()
-        Dim filePath As String = NewStructure()
-        Program.StoreNotes("<p>Stored notes</p>", "Structure", "New node")
-        Program.DoCommand("ID_Close")
-        Program.DoCommand("ID_Open", filePath)
-        Program.SelectNode("Structure", "New node")
-        Assert.Equal("<p>Stored notes</p>", Program.EditorNotes())
-    End Sub
-
-    <Fact>
-    Public Sub NotesTypedInTheEditorAreSavedToTheRecord()
+    Public Sub NotesTypedInTheEditorAreSavedAndLoadedAgain()
         Dim filePath As String = NewStructure()
         Program.SelectNode("Structure", "New node")
         Program.TypeNotes("<p>Typed notes</p>")

@@ -1,18 +1,5 @@
 ''' <summary>The driver's view of the detail pane's notes editor.</summary>
 Partial Public Class ProgramDriver
-    ''' <summary>Stores HTML notes in the item of the node at path through the structure's own records.</summary>
-    Public Sub StoreNotes(ByVal notes As String, ByVal ParamArray path As String())
-        OnWindowThread(Function()
-                           Dim rec = Manager.db.TreeModel.FetchItemForNode(CInt(NodeAt(path).Key), GlobalDeclarations.DataFeaturesEnum.None, GlobalDeclarations.CursorType.UI)
-                           rec.TryLock(GlobalDeclarations.ReadWriteEnum.Write, False)
-                           rec.Note = notes
-                           rec.TextFormat = GlobalDeclarations.TextFormatEnum.Html
-                           rec.Update()
-                           rec.Cursor.Close()
-                           Return True
-                       End Function)
-    End Sub
-
     ''' <summary>The notes that the detail pane's editor holds, as it hands them on to be saved.</summary>
     Public Function EditorNotes() As String
         Return OnWindowThread(Function() Manager.Form.DetailControl.EditorManager.GetContent())
