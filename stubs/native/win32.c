@@ -353,15 +353,15 @@ int SHFileOperation(struct shfileop *op)
     return failed ? 0x78 : 0;
 }
 
-/* ---- COM and OLE: there is none here, so each call fails with E_NOTIMPL and no object. The
- * active-object table only hands out cookies, as no other process can look the object up. */
+/* ---- COM and OLE: there is none here, so each call fails with E_NOTIMPL and no object (the
+ * desktop folder is made below). The active-object table only hands out cookies, as no other
+ * process can look the object up. */
 
 int CoCreateInstance(void *clsid, void *outer, int context, void *iid, void **object) { *object = NULL; return E_NOTIMPL; }
 int CreateFileMoniker(void *name, void **moniker) { *moniker = NULL; return E_NOTIMPL; }
 int CreateItemMoniker(void *delimiter, void *item, void **moniker) { *moniker = NULL; return E_NOTIMPL; }
 int GetClassFile(void *name, void *clsid) { return E_NOTIMPL; }
 int GetRunningObjectTable(int reserved, void **table) { *table = NULL; return E_NOTIMPL; }
-int SHGetDesktopFolder(void **folder) { *folder = NULL; return E_NOTIMPL; }
 int StgCreateDocfile(void *name, int mode, int reserved, void **storage) { *storage = NULL; return E_NOTIMPL; }
 int StgOpenStorage(void *name, void *priority, int mode, void *exclude, int reserved, void **storage) { *storage = NULL; return E_NOTIMPL; }
 
@@ -567,3 +567,37 @@ int ExtractIconEx(const char *file, int index, intptr_t *large, intptr_t *small,
 
 /* Cursor files are not shipped; the caller then keeps its own cursor. */
 intptr_t LoadCursorFromFile(const char *file) { return 0; }
+
+/* The shell's desktop folder is the managed Shell32.ShellFolder stand-in (Shell32.dll beside this
+ * library), made through Mono's embedding calls; its IUnknown leads the caller back to it. */
+int SHGetDesktopFolder(void **folder)
+{
+    static void *make;
+    void *(*root_domain)(void) = (void *(*)(void))dlsym(RTLD_DEFAULT, "mono_get_root_domain");
+    void *(*invoke)(void *, void *, void **, void **) = (void *(*)(void *, void *, void **, void **))dlsym(RTLD_DEFAULT, "mono_runtime_invoke");
+    void *(*unbox)(void *) = (void *(*)(void *))dlsym(RTLD_DEFAULT, "mono_object_unbox");
+    void *exception = NULL, *result;
+    *folder = NULL;
+    if (!make && root_domain) {
+        void *(*open)(void *, const char *) = (void *(*)(void *, const char *))dlsym(RTLD_DEFAULT, "mono_domain_assembly_open");
+        void *(*image)(void *) = (void *(*)(void *))dlsym(RTLD_DEFAULT, "mono_assembly_get_image");
+        void *(*class_named)(void *, const char *, const char *) = (void *(*)(void *, const char *, const char *))dlsym(RTLD_DEFAULT, "mono_class_from_name");
+        void *(*method_named)(void *, const char *, int) = (void *(*)(void *, const char *, int))dlsym(RTLD_DEFAULT, "mono_class_get_method_from_name");
+        Dl_info self;
+        char path[4096];
+        char *slash;
+        void *assembly, *shell_folder;
+        dladdr((void *)SHGetDesktopFolder, &self);
+        snprintf(path, sizeof path - 12, "%s", self.dli_fname);
+        slash = strrchr(path, '/');
+        strcpy(slash ? slash + 1 : path, "Shell32.dll");
+        assembly = open(root_domain(), path);
+        shell_folder = assembly ? class_named(image(assembly), "Shell32", "ShellFolder") : NULL;
+        make = shell_folder ? method_named(shell_folder, "GetDesktopFolder", 0) : NULL;
+    }
+    if (!make) return E_NOTIMPL;
+    result = invoke(make, NULL, NULL, &exception);
+    if (exception || !result) return E_NOTIMPL;
+    *folder = *(void **)unbox(result);
+    return 0;
+}

@@ -301,4 +301,17 @@ Public Class DocumentTests
         Program.SelectTreeNode("plan.txt")
         Assert.Equal(Path.Combine(folder, "plan.txt"), Native(Program.CurrentDocPath()))
     End Sub
+
+    <Fact>
+    Public Sub AFileCopiedInTheExplorerListIsPastedIntoTheInbox()
+        FileInTheExplorerList("copy.txt")
+        Program.DoCommand("ID_Copy")
+        Dim inbox As String = NewFolder()
+        Program.UseFileInbox(inbox)
+        Program.ShowListTab("FileInbox")
+        Program.DoCommand("ID_Paste")
+        Assert.Equal("text of copy.txt", File.ReadAllText(Path.Combine(inbox, "copy.txt")))
+        Program.ShowListTab("FileInbox", True)
+        Assert.Contains("copy.txt", Program.ListRowsWith("copy.txt"))
+    End Sub
 End Class
