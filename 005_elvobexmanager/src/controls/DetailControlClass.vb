@@ -557,8 +557,8 @@ Partial Friend Class DetailControlClass
     Private Sub DetailControl_Resize(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Resize
         If myIgnoreResize Then Exit Sub
         ' Setting Width or Height raises Resize again, so this pass stops. The minimum size is 300
-        ' by 200.
-        If Me.Width < 300 Or Me.Height < 200 Then
+        ' by 200 while the detail view is shown (hidden, the splitter leaves it no height).
+        If (Me.Width < 300 Or Me.Height < 200) AndAlso (mm Is Nothing OrElse mm.Form.ShowDetailView) Then
             If Me.Width < 300 Then Me.Width = 300
             If Me.Height < 200 Then Me.Height = 200
             Exit Sub
