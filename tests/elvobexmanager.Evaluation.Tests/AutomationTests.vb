@@ -6,22 +6,14 @@ Imports System.IO
 ''' </summary>
 <Collection("program")>
 Public Class AutomationTests
-    Implements IDisposable
-
-    Private ReadOnly Program As ProgramDriver
+    Inherits ProgramTests
 
     Public Sub New(ByVal running As RunningProgram)
-        Program = running.Driver
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        If Program.IsStructureOpen() Then Program.DoCommand("ID_Close")
+        MyBase.New(running)
     End Sub
 
     Private Shared Function NewFilePath(ByVal name As String) As String
-        Dim folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
-        Directory.CreateDirectory(folder)
-        Return Path.Combine(folder, name)
+        Return Path.Combine(NewFolder(), name)
     End Function
 
     Private Shared Function NewFile(ByVal name As String) As String

@@ -6,23 +6,11 @@ Imports System.IO
 ''' </summary>
 <Collection("program")>
 Public Class ClipboardTests
-    Implements IDisposable
-
-    Private ReadOnly Program As ProgramDriver
+    Inherits ProgramTests
 
     Public Sub New(ByVal running As RunningProgram)
-        Program = running.Driver
+        MyBase.New(running)
     End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        If Program.IsStructureOpen() Then Program.DoCommand("ID_Close")
-    End Sub
-
-    Private Shared Function NewFolder() As String
-        Dim folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
-        Directory.CreateDirectory(folder)
-        Return folder
-    End Function
 
     ''' <summary>A new structure in a folder of its own (root "Structure", child "New node"); its path.</summary>
     Private Function NewStructure(ByVal name As String) As String

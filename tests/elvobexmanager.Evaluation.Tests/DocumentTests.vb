@@ -5,23 +5,11 @@ Imports System.IO
 ''' </summary>
 <Collection("program")>
 Public Class DocumentTests
-    Implements IDisposable
-
-    Private ReadOnly Program As ProgramDriver
+    Inherits ProgramTests
 
     Public Sub New(ByVal running As RunningProgram)
-        Program = running.Driver
+        MyBase.New(running)
     End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        If Program.IsStructureOpen() Then Program.DoCommand("ID_Close")
-    End Sub
-
-    Private Shared Function NewFolder() As String
-        Dim folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
-        Directory.CreateDirectory(folder)
-        Return folder
-    End Function
 
     Private Shared Function NewFile(ByVal name As String) As String
         Dim filePath As String = Path.Combine(NewFolder(), name)

@@ -6,19 +6,13 @@ Imports System.IO
 ''' </summary>
 <Collection("program")>
 Public Class SearchImportExportTests
-    Implements IDisposable
+    Inherits ProgramTests
 
-    Private ReadOnly Program As ProgramDriver
-    Private ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+    Private ReadOnly Folder As String = NewFolder()
 
     Public Sub New(ByVal running As RunningProgram)
-        Program = running.Driver
+        MyBase.New(running)
         Program.RegisterWord()
-        Directory.CreateDirectory(Folder)
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        If Program.IsStructureOpen() Then Program.DoCommand("ID_Close")
     End Sub
 
     ''' <summary>

@@ -317,3 +317,28 @@ End Class
 Public Class ProgramCollection
     Implements ICollectionFixture(Of RunningProgram)
 End Class
+
+''' <summary>
+''' A test class of the collection "program": its tests drive the running program, and a structure
+''' that a test leaves open is closed after it.
+''' </summary>
+Public MustInherit Class ProgramTests
+    Implements IDisposable
+
+    Protected ReadOnly Program As ProgramDriver
+
+    Protected Sub New(ByVal running As RunningProgram)
+        Program = running.Driver
+    End Sub
+
+    Public Overridable Sub Dispose() Implements IDisposable.Dispose
+        If Program.IsStructureOpen() Then Program.DoCommand("ID_Close")
+    End Sub
+
+    ''' <summary>A new empty folder under the temporary folder; its path.</summary>
+    Protected Shared Function NewFolder() As String
+        Dim folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+        Directory.CreateDirectory(folder)
+        Return folder
+    End Function
+End Class

@@ -7,19 +7,17 @@ Imports System.IO
 ''' </summary>
 <Collection("program")>
 Public Class StructureFileTests
-    Implements IDisposable
+    Inherits ProgramTests
 
-    Private ReadOnly Program As ProgramDriver
-    Private ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+    Private ReadOnly Folder As String = NewFolder()
 
     Public Sub New(ByVal running As RunningProgram)
-        Program = running.Driver
-        Directory.CreateDirectory(Folder)
+        MyBase.New(running)
     End Sub
 
-    Public Sub Dispose() Implements IDisposable.Dispose
+    Public Overrides Sub Dispose()
         Program.SetBackupFolder(Nothing, False)
-        If Program.IsStructureOpen() Then Program.DoCommand("ID_Close")
+        MyBase.Dispose()
     End Sub
 
     ''' <summary>A new structure of that name in the test's folder, open; its path.</summary>

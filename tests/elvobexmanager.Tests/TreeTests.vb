@@ -6,22 +6,14 @@ Imports System.IO
 ''' </summary>
 <Collection("program")>
 Public Class TreeTests
-    Implements IDisposable
-
-    Private ReadOnly Program As ProgramDriver
+    Inherits ProgramTests
 
     Public Sub New(ByVal running As RunningProgram)
-        Program = running.Driver
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        If Program.IsStructureOpen() Then Program.DoCommand("ID_Close")
+        MyBase.New(running)
     End Sub
 
     Private Function NewStructure() As String
-        Dim folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
-        Directory.CreateDirectory(folder)
-        Dim filePath As String = Path.Combine(folder, "Tree.nf4")
+        Dim filePath As String = Path.Combine(NewFolder(), "Tree.nf4")
         Program.DoCommand("ID_New", filePath)
         Return filePath
     End Function
