@@ -691,6 +691,7 @@ Partial Friend Class MainManager
 			If db.ConnectionOpen = True Then
 				Categories = New CategoriesClass
 				Categories.InitCustomCategories(Options.TypeIconFolder, Util.ConcatPaths(DocOperations.DocFolder, "_Icons"))
+				If HasGui Then Menus.PopulateCategoriesMenu()
 			End If
 		End If
 

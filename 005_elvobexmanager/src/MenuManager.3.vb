@@ -362,6 +362,26 @@ Partial Friend Class MenuManager
             contextMenuList.Tools(key).InstanceProps.Visible = GetDefaultableBoolean(enable)
         Next
     End Sub
+
+    ''' <summary>
+    ''' Fills the categories menu afresh: no category (CB_0), the built-in categories (CB_id),
+    ''' the custom icons (CC_key, read with the structure) and the categories options.
+    ''' </summary>
+    Public Sub PopulateCategoriesMenu()
+        Dim menu As PopupMenuTool = CType(Toolbars.Tools("ID_MenuCategories"), PopupMenuTool)
+        menu.Tools.Clear()
+        Dim categories As New List(Of CategoriesClass.Category)(AppMain.BuiltinCategories.OrderedList)
+        categories.AddRange(mm.Categories.ByKey.Values)
+        categories.Insert(0, CategoriesClass.Category.BlankCategory)
+        For Each c As CategoriesClass.Category In categories
+            Dim key As String = If(c.IsBuiltin, "CB_" & c.Id, "CC_" & c.Key)
+            If Not Toolbars.Tools.Exists(key) Then Toolbars.Tools.Add(New ButtonTool(key))
+            Toolbars.Tools(key).SharedProps.Caption = c.DisplayName
+            Toolbars.Tools(key).SharedProps.AppearancesSmall.Appearance.Image = If(c.Icon Is Nothing, Nothing, c.Icon.GetImage(IconStruct.IconFlavourEnum.Normal))
+            menu.Tools.AddTool(key).InstanceProps.IsFirstInGroup = c.StartNewGroup
+        Next
+        menu.Tools.AddTool("ID_CategoriesOptions").InstanceProps.IsFirstInGroup = True
+    End Sub
 #End Region
 
 End Class

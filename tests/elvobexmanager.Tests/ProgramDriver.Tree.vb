@@ -34,6 +34,19 @@ Partial Public Class ProgramDriver
         Return OnWindowThread(Function() Manager.ActiveStructureControl.TreeView.ActiveNode.Text)
     End Function
 
+    ''' <summary>Adds the node at path to the tree's selection, as a Ctrl+click on it does.</summary>
+    Public Sub AddToSelection(ByVal ParamArray path As String())
+        OnWindowThread(Function()
+                           NodeAt(path).Selected = True
+                           Return True
+                       End Function)
+    End Sub
+
+    ''' <summary>Chooses the item of that caption in the menu of that key, as a click on it does.</summary>
+    Public Sub ChooseInMenu(ByVal menuKey As String, ByVal caption As String)
+        DoCommand(OnWindowThread(Function() CType(Manager.Form.ToolBars.Tools(menuKey), Infragistics.Win.UltraWinToolbars.PopupMenuTool).Tools.Cast(Of Infragistics.Win.UltraWinToolbars.ToolBase).First(Function(t) t.CaptionResolved = caption).Key))
+    End Sub
+
     ''' <summary>The id of the category stored in the item of the node at path (0 for none).</summary>
     Public Function NodeCategory(ByVal ParamArray path As String()) As Short
         Return OnWindowThread(Function()

@@ -200,6 +200,19 @@ Public Class TreeTests
     End Sub
 
     <Fact>
+    Public Sub CategoryChosenInTheMenuForTwoNodesIsStoredAndUndoTakesItBack()
+        NewStructure()
+        Program.SelectNode("Structure", "New node")
+        NewNode("ID_NodeNew", "Second")
+        Program.SelectNode("Structure", "New node")
+        Program.AddToSelection("Structure", "Second")
+        Program.ChooseInMenu("ID_MenuCategories", "Red")
+        Assert.Equal({2S, 2S}, {Program.NodeCategory("Structure", "New node"), Program.NodeCategory("Structure", "Second")})
+        Program.DoCommand("ID_TreeUndo")
+        Assert.Equal({0S, 0S}, {Program.NodeCategory("Structure", "New node"), Program.NodeCategory("Structure", "Second")})
+    End Sub
+
+    <Fact>
     Public Sub DemotedNodeLeavesTheTreeForItsParentsListAndUndoBringsItBack()
         Dim filePath As String = NewStructure()
         Program.SelectNode("Structure", "New node")
