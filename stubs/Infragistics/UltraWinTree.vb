@@ -5,6 +5,7 @@
 ' are shown highlighted. BeforeSelect and AfterSelect report the node as the new selections;
 ' BeforeExpand, AfterCheck, ValidateLabelEdit and AfterLabelEdit report the TreeView's events by
 ' node. A node's first left image is its image key in the TreeView's ImageList.
+' A left press selects the node at once, as the TreeView does only on the release.
 Namespace Infragistics.Win.UltraWinTree
 
     Public Enum ExpandAllType
@@ -474,6 +475,16 @@ Namespace Infragistics.Win.UltraWinTree
 
         Public Shadows Sub ExpandAll(ByVal type As ExpandAllType)
             MyBase.ExpandAll()
+        End Sub
+
+        ''' <summary>
+        ''' A left press (without Ctrl) on a node that is not selected selects it at once, so a drag
+        ''' that follows takes it; the TreeView itself selects on the release.
+        ''' </summary>
+        Protected Overrides Sub OnMouseDown(ByVal e As MouseEventArgs)
+            Dim node As UltraTreeNode = GetNodeFromPoint(e.Location)
+            If e.Button = MouseButtons.Left AndAlso (ModifierKeys And Keys.Control) = 0 AndAlso node IsNot Nothing AndAlso Not node.Selected Then ActiveNode = node
+            MyBase.OnMouseDown(e)
         End Sub
 
         Protected Overrides Sub OnBeforeSelect(ByVal e As TreeViewCancelEventArgs)

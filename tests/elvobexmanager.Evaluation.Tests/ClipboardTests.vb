@@ -144,10 +144,10 @@ Public Class ClipboardTests
     End Sub
 
     <Fact>
-    Public Sub NodeDraggedOntoAnotherMovesUnderIt()
+    Public Sub NodeDraggedOntoTheSelectedOneMovesUnderIt()
         NewStructure("Drag")
         NewNodeAfter("Target", "Structure", "New node")
-        Program.SelectNode("Structure", "New node")
+        Program.SelectNode("Structure", "Target")
         Program.DragNode({"Structure", "New node"}, {"Structure", "Target"})
         Assert.Equal({"Target"}, Program.ChildNodes("Structure"))
         Assert.Equal({"New node"}, Program.ChildNodes("Structure", "Target"))

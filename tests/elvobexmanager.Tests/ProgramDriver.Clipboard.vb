@@ -55,15 +55,17 @@ Partial Public Class ProgramDriver
     End Sub
 
     ''' <summary>
-    ''' Drags the node at source onto the node at target: the tree makes its drag data as its drag
-    ''' start does (the drop's grace period left out), and gets the drag events at the target with
-    ''' it, as a drop does (Mono's drag loop waits for the pointer, which Xvfb does not move);
+    ''' Drags the node at source onto the node at target: the left button is pressed on the source,
+    ''' the tree makes its drag data as its drag start does (the drop's grace period left out), and
+    ''' gets the drag events at the target with it, as a drop does (Mono's drag loop waits for the
+    ''' pointer, which Xvfb does not move);
     ''' ontoTheList: the target node is selected and the drop goes onto the list that shows it.
     ''' </summary>
     Public Sub DragNode(ByVal source As String(), ByVal target As String(), Optional ByVal ontoTheList As Boolean = False)
         OnWindowThread(Function()
                            Dim tree = Manager.ActiveStructureControl
-                           tree.TreeView.ActiveNode = NodeAt(source)
+                           Dim pressed As Rectangle = Shown(tree.TreeView, NodeAt(source)).Bounds
+                           Raise(tree.TreeView, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, pressed.X + 2, pressed.Y + pressed.Height \ 2, 0))
                            Dim ids As NodeIdList = tree.GetSelectedNodes(False, True, False)
                            AppMain.Hub.SetActiveDragSource(Manager)
                            Try
