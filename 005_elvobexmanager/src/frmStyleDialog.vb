@@ -17,7 +17,7 @@ Friend Class frmStyleDialog
     Private CancelBtn As New Button
 
     ''' <summary>
-    ''' The style chosen; a copy of the style given to New until OK.
+    ''' The style chosen; a copy of the style given to New (all that the stylesheet keeps) until OK.
     ''' </summary>
     Public ReadOnly Property Style() As Style
         Get
@@ -28,7 +28,7 @@ Friend Class frmStyleDialog
 
     Public Sub New(ByVal st As Style)
         MyBase.New()
-        myStyle = If(st Is Nothing, New Style, New Style(st.ToString))
+        myStyle = manager.Style.GetStyleFromStyleSheetString(manager.Style.GetStyleSheetString(st))
 
         Text = Languages.GetString("frmStyleDialog")
         FormBorderStyle = FormBorderStyle.FixedDialog

@@ -45,5 +45,6 @@ Public Class DetailTests
         Program.DoCommand("ID_Close")
         Program.DoCommand("ID_Open", filePath)
         Assert.Contains("text-align: center", Program.NotesStyle())
+        Assert.Contains("margin-top: 5pt; margin-bottom: 5pt", Program.NotesStyle())
     End Sub
 End Class
