@@ -482,7 +482,7 @@ Friend Class StructureOperations
 
 		Try
 			' The deletion runs inside the transaction first, so trans.SubNodeCount holds the real
-			' number of affected sub-nodes for the prompt. Declining rolls it all back.
+			' number of deleted nodes (the selected ones and their sub-nodes) for the prompt. Declining rolls it all back.
 			If Not mm.db.TreeModel.DeleteBranches(trans, nodeIDs, treeMode, False, False, Nothing) Then
 				Return False
 			End If
@@ -490,7 +490,7 @@ Friend Class StructureOperations
 			subNodeCount = trans.SubNodeCount
 
 			If Not dontConfirm Then
-				' No prompt is shown when no sub-nodes are affected, even if confirmation was
+				' No prompt is shown when no nodes are affected, even if confirmation was
 				' requested.
 				If subNodeCount <> 0 Then
 					' The count picks the wording: 1 gives the singular text and title, 5 the
