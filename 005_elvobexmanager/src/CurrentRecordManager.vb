@@ -87,18 +87,23 @@ Friend Class CurrentRecordManager
 
     ''' <summary>
     ''' Takes the write lock of the current record for an edit by editor; undoName names the edit
-    ''' in the undo list (Nothing: the usual name). False when the record cannot be locked (the
-    ''' user has been told by the data layer) or is read-only.
+    ''' in the undo list (Nothing: the usual name). An edit's lock keeps the old values (a lock
+    ''' without edits, as the list takes on its active row, gives way to it), and unless a
+    ''' transaction runs the edit's own is prepared, in which the record's update (whoever calls
+    ''' it) makes the undo entry. False when the record cannot be locked (the user has been told
+    ''' by the data layer) or is read-only.
     ''' </summary>
     Public Function LockForEditWrite(ByVal editor As Object, ByVal undoName As String) As Boolean
         If myRecord Is Nothing OrElse mm.UserAccess.ReadOnly Then Return False
-        If myRecord.IsLockedForWrite Then
+        If myRecord.IsLockedForWrite AndAlso myRecord.Dirty Then
             RestartUnlockTimer()
             Return True
         End If
         Try
             If undoName IsNot Nothing Then mm.UndoActionName = undoName
-            myRecord.TryLock(ReadWriteEnum.Write)
+            If myRecord.IsLockedForWrite Then myRecord.CancelLock()
+            If Not mm.db.IsTransactionRunning Then mm.db.PrepareTransaction(New UIActionInfo(mm.UndoActionName, Nothing))
+            myRecord.TryLock(ReadWriteEnum.UndoableWrite)
         Catch ex As Exception
             RaiseEvent RecordHasError(Me, ex)
             Return False
@@ -116,23 +121,15 @@ Friend Class CurrentRecordManager
     End Sub
 
     ''' <summary>
-    ''' Writes the changes of the current record and gives its write lock back. Changes go in as
-    ''' one undoable action named by the edit (LockForEditWrite), in a transaction of its own
-    ''' unless one runs; a lock without changes is only given back (no undo entry).
+    ''' Writes the changes of the current record and gives its write lock back; a lock without
+    ''' changes is only given back (no undo entry).
     ''' </summary>
     Public Sub PersistData()
         UnlockTimer.Stop()
         If myRecord Is Nothing OrElse Not myRecord.IsLockedForWrite Then Return
-        Dim trans As Transaction = Nothing
         Try
-            If myRecord.Dirty AndAlso Not mm.db.IsTransactionRunning Then
-                trans = mm.db.PrepareTransaction(New UIActionInfo(mm.UndoActionName, Nothing))
-                trans.Begin()
-            End If
             myRecord.Update(False, False)
-            If trans IsNot Nothing Then trans.Commit()
         Catch ex As Exception
-            If trans IsNot Nothing AndAlso trans.Running Then trans.Rollback()
             RaiseEvent RecordHasError(Me, ex)
         End Try
     End Sub

@@ -79,6 +79,17 @@ Public Class TreeTests
     End Sub
 
     <Fact>
+    Public Sub UndoBringsBackTheTitleTypedOverInTheDetailPane()
+        Dim filePath As String = NewStructure()
+        Program.SelectNode("Structure", "New node")
+        Program.TypeInDetail("txtTitle", "Harbour ledger")
+        Program.SelectNode("Structure")
+        Program.DoCommand("ID_TreeUndo")
+        Reopen(filePath)
+        Assert.Equal({"New node"}, Program.ChildNodes("Structure"))
+    End Sub
+
+    <Fact>
     Public Sub BasicLicenceKeepsTheListReadOnly()
         NewStructure()
         Program.SelectNode("Structure", "New node")
