@@ -987,7 +987,7 @@ Friend Class StructureOperation
                 di.SpecialDisplayName = ""
             End If
             di.ProviderID = ProviderEnum.none
-            di.DocType = DocTypeEnum.none
+            di.DocType = DocTypeEnum.DocNone
             di.SpecialIcon = Me.SpecialIcon
             ' Only list-only blank nodes receive today's date.
             If Me.ShowInList And Not Me.ShowInTree Then

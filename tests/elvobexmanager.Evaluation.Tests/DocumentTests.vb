@@ -64,6 +64,18 @@ Public Class DocumentTests
     End Sub
 
     <Fact>
+    Public Sub AFileIsAttachedToATitledNewEntryWithoutAQuestionOrAnError()
+        NewStructure()
+        Program.DoCommand("ID_ItemNew")
+        Program.ClickListRow(1)
+        Program.TypeInDetail("txtTitle", "Harbour ledger")
+        Dim asked As Integer = Program.Messages().Length
+        Assert.Null(Program.DoCommandShowingError("ID_ItemFileAttach", NewFile("ledger.txt")))
+        Assert.Equal(asked, Program.Messages().Length)
+        Assert.EndsWith("ledger.txt", Program.CurrentDocPath())
+    End Sub
+
+    <Fact>
     Public Sub AttachingAFileFromOutsideArchivesItInTheStructureFolder()
         Dim structurePath As String = NewStructure()
         Dim outside As String = NewFile("letter.txt")

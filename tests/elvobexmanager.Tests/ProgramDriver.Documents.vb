@@ -32,6 +32,24 @@ Partial Public Class ProgramDriver
     End Sub
 
     ''' <summary>
+    ''' Runs the command of the tool key (a file dialog answered with fileAnswer); the texts of the
+    ''' program's error window that it showed, which is closed, or Nothing when none showed.
+    ''' </summary>
+    Public Function DoCommandShowingError(ByVal key As String, Optional ByVal fileAnswer As String = Nothing) As String
+        myFileAnswer = fileAnswer
+        Dim command As IAsyncResult = Manager.Form.BeginInvoke(New Action(Sub() Manager.Menus.DoCommand(key, True)))
+        Dim texts As String = Nothing
+        Dim until As Date = Date.Now + Timeout
+        While Not command.IsCompleted AndAlso Date.Now < until
+            If Application.OpenForms.OfType(Of ErrorDisplayForm).Any(Function(f) f.Visible) Then texts = CloseErrorWindow()
+            Threading.Thread.Sleep(200)
+        End While
+        If Not command.IsCompleted Then Throw New TimeoutException("The window did not answer; open windows: " & String.Join(", ", OpenWindows()))
+        Manager.Form.EndInvoke(command)
+        Return texts
+    End Function
+
+    ''' <summary>
     ''' Shows the list tab of the key (FileInbox, Explorer, History...) and chooses it; reread: its
     ''' list is read anew first (a folder list shows the files made since).
     ''' </summary>
