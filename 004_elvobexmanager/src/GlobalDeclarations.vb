@@ -601,13 +601,13 @@ Public Module GlobalDeclarations
         prov_Acrobat = FileSystem
         provBrowser = FileSystem
         main = FileSystem
+        MsgFileProvider = FileSystem ' a .msg file on disk, and the attachments extracted from it
         ProviderInternet = URL
         ProvWww = URL
         providerExternal = URL
         Out = MAPI
         Outlook = MAPI
         OutlookBackwardProvider = MAPI
-        MsgFileProvider = MAPI
         ProvMapi = MAPI
         ProviderJuris = Juris
         Trainer = NfTrainer
