@@ -181,7 +181,10 @@ Namespace ADODB
                 Case Kind.Int8 : Return Convert.ToByte(value, CultureInfo.InvariantCulture)
                 Case Kind.Dbl : Return Convert.ToDouble(value, CultureInfo.InvariantCulture)
                 Case Kind.Sgl : Return Convert.ToSingle(value, CultureInfo.InvariantCulture)
-                Case Kind.Dat : Return If(TypeOf value Is String, DateTime.Parse(CStr(value), CultureInfo.InvariantCulture), Convert.ToDateTime(value))
+                Case Kind.Dat
+                    ' Dates are stored to the second: a date given keeps no more than a read gives.
+                    Dim d As DateTime = If(TypeOf value Is String, DateTime.Parse(CStr(value), CultureInfo.InvariantCulture), Convert.ToDateTime(value))
+                    Return d.AddTicks(-(d.Ticks Mod TimeSpan.TicksPerSecond))
                 Case Kind.Text : Return If(TypeOf value Is Byte(), value, Convert.ToString(value, CultureInfo.InvariantCulture))
                 Case Kind.Other
                     If TypeOf value Is Long AndAlso CLng(value) >= Integer.MinValue AndAlso CLng(value) <= Integer.MaxValue Then Return CInt(value)

@@ -64,7 +64,7 @@ Public Class DocumentTests
     End Sub
 
     <Fact>
-    Public Sub AFileIsAttachedToATitledNewEntryWithoutAQuestionOrAnError()
+    Public Sub AFileIsAttachedToATitledNewEntryAndUndoneWithoutAQuestionOrAnError()
         NewStructure()
         Program.DoCommand("ID_ItemNew")
         Program.ClickListRow(1)
@@ -73,6 +73,9 @@ Public Class DocumentTests
         Assert.Null(Program.DoCommandShowingError("ID_ItemFileAttach", NewFile("ledger.txt")))
         Assert.Equal(asked, Program.Messages().Length)
         Assert.EndsWith("ledger.txt", Program.CurrentDocPath())
+        Program.DoCommand("ID_TreeUndo")
+        Assert.Equal(asked, Program.Messages().Length)
+        Assert.Equal("", Program.CurrentDocPath())
     End Sub
 
     <Fact>
