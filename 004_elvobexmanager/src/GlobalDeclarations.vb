@@ -377,7 +377,6 @@ Public Module GlobalDeclarations
         reExportContext = DocExportAllowed
         reNavigationBack = TreeBack
         reNavigationForward = TreeForward
-        reList = ActiveRowIsListItem
         IsStructureSibling = ActiveRowIsListItem
         reTreeUserFile = RecordNotLocked
         toolEnableReasonReadOnly = RecordNotLocked
@@ -421,6 +420,8 @@ Public Module GlobalDeclarations
         ToolEnableExplorerListSelect = 52
         ' The list's row being a tree node too; reNode and reTreeItem are the tree's node, which a list item's promote and delete need.
         IsStruct = 56
+        ' The active list has rows selected, which the list's commands take (export, remove...).
+        reList = 57
     End Enum
 
     Public Enum ExportFormatEnum

@@ -391,6 +391,14 @@ Partial Friend Class DocListControl : Inherits elvobex.manager.controls.DbListCo
         RefreshDocListRow()
     End Sub
 
+    ''' <summary>
+    ''' The list's commands take its document, whichever row (an entry or its group) is selected.
+    ''' </summary>
+    Public Overrides Sub AdaptMenuBySelection()
+        MyBase.AdaptMenuBySelection()
+        mm.Menus.EnableTools(EnableReasonEnum.reList, myDocInfo IsNot Nothing)
+    End Sub
+
     Public Overrides Sub RestoreMenu()
         MyBase.RestoreMenu()
     End Sub

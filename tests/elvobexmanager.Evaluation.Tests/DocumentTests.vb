@@ -138,7 +138,9 @@ Public Class DocumentTests
     Public Sub ExportedDocumentsAreCopiedIntoADatedFolder()
         NewStructure()
         Program.DoCommand("ID_FastAttachFileBox", NewFile("offer.txt"))
+        Program.Search("offer")
         Program.SelectListRows("offer.txt")
+        Assert.True(Program.IsEnabled("ID_ExportDocs"))
         Program.DoCommand("ID_ExportDocs")
         Dim folder As DirectoryInfo = New DirectoryInfo(Program.ExportFolder()).GetDirectories(Date.Today.ToString("yyyyMMdd") & "*").OrderBy(Function(d) d.LastWriteTime).Last()
         Assert.Equal("text of offer.txt", File.ReadAllText(Path.Combine(folder.FullName, "offer.txt")))
@@ -227,6 +229,7 @@ Public Class DocumentTests
         Program.SelectListRows("budget.txt")
         Program.DoCommand("ID_ManageDocument")
         Assert.Equal({"New node", "New node"}, Program.GroupedListRows())
+        Assert.True(Program.IsEnabled("ListManageDocRemove"))
     End Sub
 
     <Fact>

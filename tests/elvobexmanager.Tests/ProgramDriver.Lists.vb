@@ -18,6 +18,11 @@ Partial Public Class ProgramDriver
                        End Function)
     End Sub
 
+    ''' <summary>Whether the tool of that key is enabled, as its menu entries and buttons show it.</summary>
+    Public Function IsEnabled(ByVal key As String) As Boolean
+        Return OnWindowThread(Function() Manager.Menus.IsEnabled(key))
+    End Function
+
     ''' <summary>
     ''' Tree > Export branches: the selected branches into a new structure file (its file dialog
     ''' answered with filePath); the closing dialog is left with "keep the branches".

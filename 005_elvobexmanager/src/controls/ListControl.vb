@@ -469,13 +469,13 @@ Friend MustInherit Class ListControl
 
     ''' <summary>
     ''' Adapts the menu tools to the selected rows: the document commands need a document at the
-    ''' current row; the rows of the memory lists are documents that the list commands take.
+    ''' current row; the list commands (export, send to, remove, delete...) take the selected rows.
     ''' </summary>
     Public Overridable Sub AdaptMenuBySelection()
         If mm Is Nothing Then Return
         Dim di As DocInfoManager = GetCurrentDI()
         mm.Menus.EnableTools(EnableReasonEnum.AttachedDoc, di IsNot Nothing AndAlso di.GetResolvedDi().ProviderID <> ProviderEnum.NoProvider)
-        If TypeOf Me Is MemoryListControl Then mm.Menus.EnableTools(EnableReasonEnum.reList, GetSelectedRows().Count > 0)
+        mm.Menus.EnableTools(EnableReasonEnum.reList, GetSelectedRows().Count > 0)
     End Sub
 
     ''' <summary>
@@ -484,7 +484,7 @@ Friend MustInherit Class ListControl
     Public Overridable Sub RestoreMenu()
         mm.Menus.ToolSetCaption("ID_ItemFileOpen", languages.Languages.GetString(708))
         mm.Menus.EnableTools(EnableReasonEnum.AttachedDoc, False)
-        If TypeOf Me Is MemoryListControl Then mm.Menus.EnableTools(EnableReasonEnum.reList, False)
+        mm.Menus.EnableTools(EnableReasonEnum.reList, False)
     End Sub
 
     ''' <summary>
