@@ -253,6 +253,9 @@ Partial Friend Class DocListControl : Inherits elvobex.manager.controls.DbListCo
             Dim nodeId As Integer = mm.db.TreeModel.GetStructureAncestor(GetCurNodeID())
             mm.ActiveStructureControl.LocateNode(CStr(nodeId), True, Nothing)
         End If
+        ' Go to node takes each row that can be located, as in the search list (reading the row set
+        ' its reason reHasOriginal by the record's original document).
+        mm.Menus.EnableTools(New EnableReasonEnum() {EnableReasonEnum.reIsManagerNode, EnableReasonEnum.reHasOriginal}, locEnabled)
 
         ' Deleting the file and editing files exclude each other, depending on DocType. myDocInfo
         ' must be set before any row is activated.

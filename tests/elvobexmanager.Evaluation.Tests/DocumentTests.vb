@@ -230,6 +230,7 @@ Public Class DocumentTests
         Program.DoCommand("ID_ManageDocument")
         Assert.Equal({"New node", "New node"}, Program.GroupedListRows())
         Assert.True(Program.IsEnabled("ListManageDocRemove"))
+        Assert.True(Program.IsEnabled("ID_GotoThis"))
     End Sub
 
     <Fact>

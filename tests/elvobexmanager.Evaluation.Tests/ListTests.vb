@@ -54,13 +54,16 @@ Public Class ListTests
     <Fact>
     Public Sub GoToNodeFromASearchHitShowsItsNodeWithItsList()
         NewStructure()
-        Program.DoCommand("ID_NodeNewSub")
-        Program.EndLabelEdit("Target")
+        Dim target As String = Path.Combine(NewFolder(), "target.txt")
+        File.WriteAllText(target, "")
+        Program.DoCommand("ID_FastAttachFileBox", target)
         Program.SelectNode("Structure")
-        Program.Search("Target")
+        Program.Search("target")
         Program.ClickListRow(0)
+        Dim hit As Integer = Program.ActiveListNodeID()
         Program.DoCommand("ID_GotoThis")
         Assert.Equal("Structure", Program.ActiveListTab())
-        Assert.Equal("Target", Program.ActiveNodeText())
+        Assert.Equal("New node", Program.ActiveNodeText())
+        Assert.Equal(hit, Program.ActiveListNodeID())
     End Sub
 End Class

@@ -406,6 +406,9 @@ Partial Friend Class SiblingListControl
             ' Cleared before fetching, so repeated calls load only once per node change. If the
             ' fetch throws, it is not retried until the next node change.
             RefreshPending = False
+            ' The fetch reads the rows anew; a requery still pending (a forced refresh of the node)
+            ' would read them once more and drop the selection queued for them (Go to node).
+            RequeryPending = False
             Try
                 ' this is where the automatic regular source refresh takes place
                 WriteCursor.FetchChildren(myNodeID, True, Nothing, False, Not GlobalDeclarations.Options.ShowNodesInListView, (myNodeID <> mm.db.TreeModel.RootID), False, GlobalDeclarations.Options.ShowNodesInListView)
