@@ -49,7 +49,7 @@ Partial Friend Class MainForm
     Public ProgressForm As ProgressIndicatorForm
     Public ProgressUIThread As Thread
     Public AllContainingPanel As System.Windows.Forms.Panel
-    Public ofd As OpenFileDialog
+    Public ofd As New OpenFileDialog
     Public sfd As SaveFileDialog
 
     Public Const GridLineHeight As Integer = 20
