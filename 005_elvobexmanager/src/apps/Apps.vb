@@ -94,7 +94,7 @@ Friend Class BrowserFileSystem
     End Function
 
     Public Shared Sub ShowExportFolder(ByVal DocPath As String)
-        ' As in ShowInExplorer, a failure ends the call silently (there is no Explorer outside Windows).
+        ' A failure ends the call silently (there is no Explorer outside Windows: the folder is not shown).
         Try
             Shell("explorer.exe """ & DocPath & """", AppWinStyle.NormalFocus)
         Catch ex As IO.FileNotFoundException
@@ -115,7 +115,7 @@ Friend Class BrowserFileSystem
         Dim count, index As Integer
         Dim shellObj As Object
 
-        ' Every failure ends the call silently, and the caller gets no result.
+        ' Every failure but a missing Explorer ends the call silently, and the caller gets no result.
         Try
             switches = ""
             If showFolders Then
@@ -167,6 +167,10 @@ Friend Class BrowserFileSystem
                 ActivateFolderItem(explorerWnd, fileName)
                 Util.bringToFront(New IntPtr(explorerWnd.HWND))
             End If
+        Catch ex As IO.FileNotFoundException
+            ' No Explorer to start (outside Windows): the shell opens the document's folder in the
+            ' desktop's file manager, as it opens the backup folder.
+            WinAPI.ShellExecute(0, "explore", folder, Nothing, Nothing, WinAPI.SW_SHOWNORMAL)
         Catch ex As Exception
         End Try
     End Sub
