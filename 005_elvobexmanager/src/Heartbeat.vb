@@ -51,7 +51,8 @@ Friend Class Heartbeat
     Protected Sub Watch(ByVal folder As String, ByVal filter As String, ByVal handler As FileSystemEventHandler)
         If String.IsNullOrEmpty(folder) OrElse Not Directory.Exists(folder) Then Return
         Try
-            Dim w As New FileSystemWatcher(folder, filter)
+            ' The program joins paths with "\"; a watcher on such a path raises nothing under Mono.
+            Dim w As New FileSystemWatcher(folder.Replace("\"c, Path.DirectorySeparatorChar), filter)
             w.SynchronizingObject = mm.Form
             AddHandler w.Created, handler
             AddHandler w.Deleted, handler

@@ -214,14 +214,14 @@ Friend Class ListTabControl
 
     ''' <summary>
     ''' The key of the folder list (inboxes, explorer) that shows the folder path ("" when none
-    ''' does).
+    ''' does); "\" and "/" count as the same separator.
     ''' </summary>
     Public Function GetListForPath(ByVal path As String) As String
         If String.IsNullOrEmpty(path) Then Return ""
         For Each key As String In New String() {"FileInbox", "MailInbox", "Explorer"}
             Dim folder As String = TabLists(key).CurrentPath
             If String.IsNullOrEmpty(folder) Then Continue For
-            If String.Compare(folder.TrimEnd("\"c, "/"c), path.TrimEnd("\"c, "/"c), True) = 0 Then Return key
+            If String.Compare(folder.Replace("\"c, "/"c).TrimEnd("/"c), path.Replace("\"c, "/"c).TrimEnd("/"c), True) = 0 Then Return key
         Next
         Return ""
     End Function
