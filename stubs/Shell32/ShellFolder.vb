@@ -104,7 +104,10 @@ Namespace Shell32
             Return 0
         End Function
 
-        ''' <summary>A file whose name is taken in the folder already is left where it is.</summary>
+        ''' <summary>
+        ''' A file whose name is taken in the folder already is left where it is; one that is no
+        ''' longer there (moved in by an earlier paste) is left out.
+        ''' </summary>
         Public Function Drop(ByVal pDataObj As ComTypes.IDataObject, ByVal grfKeyState As Integer, ByVal pt1 As Integer, ByVal pt2 As Integer, ByRef pdwEffect As DragDropEffects) As Integer Implements COMDefs.IDropTarget.Drop
             Data = TryCast(pDataObj, System.Windows.Forms.IDataObject)
             Dim effect As DragDropEffects = ChooseEffect(pdwEffect)
@@ -113,6 +116,7 @@ Namespace Shell32
                 For Each source As String In CType(Data.GetData(DataFormats.FileDrop), IEnumerable)
                     Dim target As String = System.IO.Path.Combine(FolderPath, System.IO.Path.GetFileName(source))
                     If System.IO.File.Exists(target) OrElse System.IO.Directory.Exists(target) Then Continue For
+                    If Not System.IO.File.Exists(source) AndAlso Not System.IO.Directory.Exists(source) Then Continue For
                     If System.IO.Directory.Exists(source) Then
                         If effect = DragDropEffects.Move Then My.Computer.FileSystem.MoveDirectory(source, target) Else My.Computer.FileSystem.CopyDirectory(source, target)
                     ElseIf effect = DragDropEffects.Move Then
