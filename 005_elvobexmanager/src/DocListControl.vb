@@ -253,6 +253,9 @@ Partial Friend Class DocListControl : Inherits elvobex.manager.controls.DbListCo
             Dim nodeId As Integer = mm.db.TreeModel.GetStructureAncestor(GetCurNodeID())
             mm.ActiveStructureControl.LocateNode(CStr(nodeId), True, Nothing)
         End If
+        ' Go to node takes each row that can be located, as in the search list (reading the row set
+        ' its reason reHasOriginal by the record's original document).
+        mm.Menus.EnableTools(New EnableReasonEnum() {EnableReasonEnum.reIsManagerNode, EnableReasonEnum.reHasOriginal}, locEnabled)
 
         ' Deleting the file and editing files exclude each other, depending on DocType. myDocInfo
         ' must be set before any row is activated.
@@ -389,6 +392,14 @@ Partial Friend Class DocListControl : Inherits elvobex.manager.controls.DbListCo
         ' This reapplies the row-dependent tool states after the base menu reset. It is skipped
         ' when the grid is empty.
         RefreshDocListRow()
+    End Sub
+
+    ''' <summary>
+    ''' The list's commands take its document, whichever row (an entry or its group) is selected.
+    ''' </summary>
+    Public Overrides Sub AdaptMenuBySelection()
+        MyBase.AdaptMenuBySelection()
+        mm.Menus.EnableTools(EnableReasonEnum.reList, myDocInfo IsNot Nothing)
     End Sub
 
     Public Overrides Sub RestoreMenu()

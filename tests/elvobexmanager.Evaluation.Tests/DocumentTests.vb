@@ -153,7 +153,9 @@ Public Class DocumentTests
     Public Sub ExportedDocumentsAreCopiedIntoADatedFolder()
         NewStructure()
         Program.DoCommand("ID_FastAttachFileBox", NewFile("offer.txt"))
+        Program.Search("offer")
         Program.SelectListRows("offer.txt")
+        Assert.True(Program.IsEnabled("ID_ExportDocs"))
         Program.DoCommand("ID_ExportDocs")
         Dim folder As DirectoryInfo = New DirectoryInfo(Program.ExportFolder()).GetDirectories(Date.Today.ToString("yyyyMMdd") & "*").OrderBy(Function(d) d.LastWriteTime).Last()
         Assert.Equal("text of offer.txt", File.ReadAllText(Path.Combine(folder.FullName, "offer.txt")))
@@ -242,6 +244,8 @@ Public Class DocumentTests
         Program.SelectListRows("budget.txt")
         Program.DoCommand("ID_ManageDocument")
         Assert.Equal({"New node", "New node"}, Program.GroupedListRows())
+        Assert.True(Program.IsEnabled("ListManageDocRemove"))
+        Assert.True(Program.IsEnabled("ID_GotoThis"))
     End Sub
 
     <Fact>
