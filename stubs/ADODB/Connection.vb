@@ -91,6 +91,8 @@ Namespace ADODB
         Friend FilePath As String
         Friend Locks As FileLocks
         Friend Level As Integer
+        ''' <summary>How many statements that may change data have run (see Recordset.GetValue).</summary>
+        Friend Writes As Integer
         ''' <summary>Columns and base tables of the queries run, by the shape of their text.</summary>
         Friend ReadOnly Shapes As New Dictionary(Of String, RowStore)
 
@@ -239,6 +241,7 @@ Namespace ADODB
         End Sub
 
         Friend Sub NonQuery(ByVal statement As String, ParamArray args() As Object)
+            Writes += 1
             Using cmd As SqliteCommand = Command(statement, args)
                 cmd.ExecuteNonQuery()
             End Using

@@ -1,8 +1,10 @@
 ' Stand-in for ADO (ADODB): Recordset, Fields and Field over SQLite. Every cursor behaves as a
 ' keyset: Open reads all rows with the row ids of their base tables, so positions, RecordCount and
 ' bookmarks are stable; Clone shares the rows. Writes go back to the base tables, also through
-' joins. A pessimistic recordset locks a row when its first field is written (the row is read anew
-' then) and frees it at Update or CancelUpdate; other sessions then fail with "locked".
+' joins. As in a keyset cursor, what the connection has changed since a row was read shows at the
+' row's next read (it is read anew). A pessimistic recordset locks a row when its first field is
+' written (the row is read anew then) and frees it at Update or CancelUpdate; other sessions then
+' fail with "locked".
 
 Namespace ADODB
 
@@ -25,6 +27,8 @@ Namespace ADODB
         Friend Values() As Object
         Friend Ids() As Long?
         Friend Deleted As Boolean
+        ''' <summary>The connection's Writes when the row was read.</summary>
+        Friend Read As Integer
     End Class
 
     ''' <summary>The rows of one Open, shared by the recordset and its clones.</summary>
@@ -369,7 +373,7 @@ Namespace ADODB
                         mConn.Shapes(shape) = New RowStore With {.Columns = store.Columns, .Tables = store.Tables, .Ordinals = store.Ordinals}
                     End If
                     While reader.Read()
-                        Dim row As New Row With {.Values = New Object(store.Ordinals.Count - 1) {}, .Ids = New Long?(store.Tables.Count - 1) {}}
+                        Dim row As New Row With {.Values = New Object(store.Ordinals.Count - 1) {}, .Ids = New Long?(store.Tables.Count - 1) {}, .Read = mConn.Writes}
                         For c As Integer = 0 To store.Ordinals.Count - 1
                             row.Values(c) = ReadValue(reader, store.Ordinals(c), store.Columns(c).Kind)
                         Next
@@ -670,6 +674,7 @@ Namespace ADODB
         Friend Function GetValue(ByVal c As Integer) As Object
             Dim row As Row = CurrentRow()
             If mBuffer IsNot Nothing AndAlso mBuffer.ContainsKey(c) Then Return mBuffer(c)
+            If mEdit = EditModeEnum.adEditNone AndAlso row.Read < mConn.Writes AndAlso mConn.Db IsNot Nothing Then Reread(row)
             Return row.Values(c)
         End Function
 
@@ -773,6 +778,7 @@ Namespace ADODB
                     Next
                 End Using
             Next
+            row.Read = mConn.Writes
         End Sub
 
         Public Sub Resync(Optional ByVal AffectRecords As AffectEnum = AffectEnum.adAffectCurrent, Optional ByVal ResyncValues As ResyncEnum = ResyncEnum.adResyncAllValues)

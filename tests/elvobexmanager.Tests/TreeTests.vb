@@ -129,6 +129,15 @@ Public Class TreeTests
     End Sub
 
     <Fact>
+    Public Sub TheDetailPaneShowsTheTitleRenamedInTheTree()
+        NewStructure()
+        Program.SelectNode("Structure", "New node")
+        Program.DoCommand("ID_Rename")
+        Program.EndLabelEdit("Renamed")
+        Assert.Equal("Renamed", Program.DetailText("txtTitle"))
+    End Sub
+
+    <Fact>
     Public Sub UndoOfATitleChangedSinceAsksFirst()
         Dim filePath As String = NewStructure()
         Program.ActivateWindow()
