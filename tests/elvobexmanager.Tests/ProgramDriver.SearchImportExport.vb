@@ -21,8 +21,8 @@ Partial Public Class ProgramDriver
         OnWindowThread(Function()
                            Dim tab As Control = Manager.Form.ListTabControl.ListTab.ActiveTab.TabPage
                            tab.Controls.Find("FindWhatEdit", True)(0).Text = text
-                           CObj(tab.Controls.Find("SearchOptionStructuredata", True)(0)).Checked = Not inDocuments
                            CObj(tab.Controls.Find("SearchOptionDocuments", True)(0)).Checked = inDocuments
+                           CObj(tab.Controls.Find("SearchOptionStructuredata", True)(0)).Checked = Not inDocuments
                            CType(tab.Controls.Find("Search", True)(0), Button).PerformClick()
                            Return True
                        End Function)

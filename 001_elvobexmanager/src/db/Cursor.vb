@@ -1277,8 +1277,8 @@ L0:
             Try
                 ' Only the first case-insensitive occurrence of DocsLocation plus the path separator is removed.
                 ' If it is absent, IndexOf gives -1, Remove throws, and the path is kept as
-                ' returned.
-                strName = strName.Remove(strName.IndexOf(DocsLocation & IO.Path.DirectorySeparatorChar, StringComparison.CurrentCultureIgnoreCase), DocsLocation.Length + 1)
+                ' returned. The rest is matched as the structure keeps a relative path, with "\".
+                strName = strName.Remove(strName.IndexOf(DocsLocation & IO.Path.DirectorySeparatorChar, StringComparison.CurrentCultureIgnoreCase), DocsLocation.Length + 1).Replace(IO.Path.DirectorySeparatorChar, "\"c)
 			Catch ex As System.Exception
             End Try
             strName = strName.Replace("'", "''")
