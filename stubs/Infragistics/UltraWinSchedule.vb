@@ -12,6 +12,16 @@ Namespace Infragistics.Win.UltraWinSchedule
 
         Public Property NonAutoSizeHeight() As Integer
 
+        ''' <summary>The date chosen, without the time of day that the picker keeps.</summary>
+        Public Shadows Property Value() As Date
+            Get
+                Return MyBase.Value.Date
+            End Get
+            Set(ByVal value As Date)
+                MyBase.Value = value
+            End Set
+        End Property
+
         Public Sub BeginInit() Implements ISupportInitialize.BeginInit
         End Sub
 

@@ -59,6 +59,19 @@ Public Class SearchImportExportTests
     End Sub
 
     <Fact>
+    Public Sub SearchInADateSpanFindsOnlyTheFileDatedInIt()
+        Program.DoCommand("ID_New", Path.Combine(Folder, "t.nf4"))
+        Program.SelectTreeNode("New node")
+        Dim older As String = Path.Combine(Folder, "older.txt"), newer As String = Path.Combine(Folder, "newer.txt")
+        File.WriteAllText(older, "")
+        File.WriteAllText(newer, "")
+        File.SetLastWriteTime(older, #6/15/2023#)
+        Program.DoCommand("ID_FastAttachFileBox", """" & older & """ """ & newer & """")
+        Program.Search("txt", fromDay:=#1/1/2022#, toDay:=#12/31/2024#)
+        Assert.Equal({"older.txt"}, Program.ListRows())
+    End Sub
+
+    <Fact>
     Public Sub QuickFindSearchesForTheTextOfTheFindBox()
         NewStructureFromWord()
         Program.QuickFind("contract")

@@ -14,15 +14,22 @@ Partial Public Class ProgramDriver
 
     ''' <summary>
     ''' Edit > Find (or the command of key, e.g. find in branch): the text typed into the search
-    ''' tab, the structure data or the documents chosen, then its Search button.
+    ''' tab, the structure data or the documents chosen, the days from and to picked (when given) in
+    ''' the date combos' calendars, which keep the time of day; then its Search button.
     ''' </summary>
-    Public Sub Search(ByVal text As String, Optional ByVal inDocuments As Boolean = False, Optional ByVal key As String = "ID_Find")
+    Public Sub Search(ByVal text As String, Optional ByVal inDocuments As Boolean = False, Optional ByVal key As String = "ID_Find",
+                      Optional ByVal fromDay As Date = Nothing, Optional ByVal toDay As Date = Nothing)
         DoCommand(key)
         OnWindowThread(Function()
                            Dim tab As Control = Manager.Form.ListTabControl.ListTab.ActiveTab.TabPage
                            tab.Controls.Find("FindWhatEdit", True)(0).Text = text
                            CObj(tab.Controls.Find("SearchOptionDocuments", True)(0)).Checked = inDocuments
                            CObj(tab.Controls.Find("SearchOptionStructuredata", True)(0)).Checked = Not inDocuments
+                           If fromDay <> Nothing Then
+                               CObj(tab.Controls.Find("SearchOptionFindInDateRange", True)(0)).Checked = True
+                               PickDay(tab, "FromDate", fromDay)
+                               PickDay(tab, "ToDate", toDay)
+                           End If
                            CType(tab.Controls.Find("Search", True)(0), Button).PerformClick()
                            Return True
                        End Function)
@@ -106,6 +113,11 @@ Partial Public Class ProgramDriver
 
     Private Shared Sub Check(ByVal f As Form, ByVal name As String)
         CType(f.Controls.Find(name, True)(0), RadioButton).Checked = True
+    End Sub
+
+    Private Shared Sub PickDay(ByVal owner As Control, ByVal name As String, ByVal day As Date)
+        Dim combo As DateTimePicker = CType(owner.Controls.Find(name, True)(0), DateTimePicker)
+        combo.Value = day + combo.Value.TimeOfDay
     End Sub
 
     Private Shared Sub Click(ByVal f As Form, ByVal name As String)
