@@ -235,12 +235,12 @@ Namespace Word97
             End Get
         End Property
 
-        ''' <summary>Keeps the paragraphs for Paste and puts the text on the clipboard.</summary>
+        ''' <summary>Keeps the paragraphs for Paste and puts the text on the clipboard (an empty range empties it).</summary>
         Public Sub Copy()
             copiedText = Text
             copiedLevels = Doc.Levels.GetRange(Document.Marks(Doc.Text.Substring(0, Start)), Document.Marks(copiedText))
             Try
-                System.Windows.Forms.Clipboard.SetText(copiedText.Replace(vbCr, vbCrLf))
+                If copiedText = "" Then System.Windows.Forms.Clipboard.Clear() Else System.Windows.Forms.Clipboard.SetText(copiedText.Replace(vbCr, vbCrLf))
             Catch ex As Exception
             End Try
         End Sub

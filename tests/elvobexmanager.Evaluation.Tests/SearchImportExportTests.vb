@@ -41,6 +41,18 @@ Public Class SearchImportExportTests
     End Sub
 
     <Fact>
+    Public Sub AWordHeadingFollowedByAHeadingGetsNoNotes()
+        Program.DoCommand("ID_New", Path.Combine(Folder, "e.nf4"))
+        Program.SelectTreeNode("New node")
+        Dim docPath As String = Path.Combine(Folder, "bare.doc")
+        File.WriteAllLines(docPath, {"1" & vbTab & "Alpha", "10" & vbTab & "Alpha text", "1" & vbTab & "Beta", "1" & vbTab & "Gamma"})
+        Program.ImportFromWord(docPath, False)
+        Program.SelectTreeNode("Beta")
+        ' The editor's empty notes.
+        Assert.Equal("<p>&nbsp;</p>", Program.EditorNotes())
+    End Sub
+
+    <Fact>
     Public Sub WordHeadingsInsertedAsSiblingsKeepTheirOrder()
         Program.DoCommand("ID_New", Path.Combine(Folder, "b.nf4"))
         Program.SelectTreeNode("New node")
