@@ -409,6 +409,9 @@ Friend Class ServerManager
             End If
 
             Dim target As DbMain = SqliteProj.Db
+            ' The server's nodes and items, its root included, take the place of the new file's empty root.
+            target.AdoCon.Execute("DELETE FROM Items;")
+            target.AdoCon.Execute("DELETE FROM Nodes;")
 
             Dim scursor As Cursor = source.CreateCursor(DataFeaturesEnum.searchByIndex, CursorType.dynaCursor)
             Dim tcursor As Cursor = target.CreateCursor(DataFeaturesEnum.searchByIndex, CursorType.smallCursor)
