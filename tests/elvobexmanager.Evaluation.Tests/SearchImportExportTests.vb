@@ -41,6 +41,18 @@ Public Class SearchImportExportTests
     End Sub
 
     <Fact>
+    Public Sub AWordHeadingFollowedByAHeadingGetsNoNotes()
+        Program.DoCommand("ID_New", Path.Combine(Folder, "e.nf4"))
+        Program.SelectTreeNode("New node")
+        Dim docPath As String = Path.Combine(Folder, "bare.doc")
+        File.WriteAllLines(docPath, {"1" & vbTab & "Alpha", "10" & vbTab & "Alpha text", "1" & vbTab & "Beta", "1" & vbTab & "Gamma"})
+        Program.ImportFromWord(docPath, False)
+        Program.SelectTreeNode("Beta")
+        ' The editor's empty notes.
+        Assert.Equal("<p>&nbsp;</p>", Program.EditorNotes())
+    End Sub
+
+    <Fact>
     Public Sub WordHeadingsInsertedAsSiblingsKeepTheirOrder()
         Program.DoCommand("ID_New", Path.Combine(Folder, "b.nf4"))
         Program.SelectTreeNode("New node")
@@ -56,6 +68,19 @@ Public Class SearchImportExportTests
         Assert.Equal({"Alpha", "Gamma"}, Program.ListRows().OrderBy(Function(t) t))
         Program.Search("nowhere")
         Assert.Equal("""nowhere"" (0)", Program.ActiveListTab())
+    End Sub
+
+    <Fact>
+    Public Sub SearchInADateSpanFindsOnlyTheFileDatedInIt()
+        Program.DoCommand("ID_New", Path.Combine(Folder, "t.nf4"))
+        Program.SelectTreeNode("New node")
+        Dim older As String = Path.Combine(Folder, "older.txt"), newer As String = Path.Combine(Folder, "newer.txt")
+        File.WriteAllText(older, "")
+        File.WriteAllText(newer, "")
+        File.SetLastWriteTime(older, #6/15/2023#)
+        Program.DoCommand("ID_FastAttachFileBox", """" & older & """ """ & newer & """")
+        Program.Search("txt", fromDay:=#1/1/2022#, toDay:=#12/31/2024#)
+        Assert.Equal({"older.txt"}, Program.ListRows())
     End Sub
 
     <Fact>
