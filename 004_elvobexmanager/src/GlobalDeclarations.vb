@@ -661,8 +661,9 @@ Public Module GlobalDeclarations
         ' Names the callers use for the members above.
         LuceneNet = LuceneSearch
         SearchEngineGoolag = LuceneSearch
-        SqlSearch = MSSearch
-        SearchEngineBlekko = MSSearch
+        ' The options dialog's second choice, the Indexing Service.
+        SqlSearch = MSIndexingService
+        SearchEngineBlekko = MSIndexingService
         JetEngine = MSSearch
         MSSearchServiceAPI = MSIndexingService
         SearchEngineMS = MSIndexingService

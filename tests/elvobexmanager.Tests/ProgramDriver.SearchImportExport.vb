@@ -23,9 +23,6 @@ Partial Public Class ProgramDriver
         OnWindowThread(Function()
                            Dim tab As Control = Manager.Form.ListTabControl.ListTab.ActiveTab.TabPage
                            tab.Controls.Find("FindWhatEdit", True)(0).Text = text
-                           ' Documents are searched through the Indexing Service, the options' default; the options
-                           ' dialog's OK (its engine choice hidden) stores another engine.
-                           If inDocuments Then GlobalDeclarations.Options.SearchEngine = GlobalDeclarations.SearchEngineTypeEnum.SearchEngineMS
                            CObj(tab.Controls.Find("SearchOptionDocuments", True)(0)).Checked = inDocuments
                            CObj(tab.Controls.Find("SearchOptionStructuredata", True)(0)).Checked = Not inDocuments
                            If fromDay <> Nothing Then

@@ -21,9 +21,11 @@ Public Class SettingsLicenceAndStartTests
     Public Sub OptionSetInTheDialogIsReadBackAfterARestart()
         Dim before As Integer = CInt(Program.OptionAfterRestart("ExportFolderKeepDays"))
         Dim changed As Integer = before Mod 300 + 7
+        Dim engine As Object = Program.OptionAfterRestart("SearchEngine")
         SetExportKeepDaysInDialog(changed)
         Try
             Assert.Equal(changed, CInt(Program.OptionAfterRestart("ExportFolderKeepDays")))
+            Assert.Equal(engine, Program.OptionAfterRestart("SearchEngine"))
         Finally
             SetExportKeepDaysInDialog(before)
         End Try
