@@ -92,6 +92,8 @@ Partial Friend Class MenuManager
 						mm.ServerManager.DoOpen(Nothing)
 					Case "ID_OpenReadOnly"
 						mm.ProjectFileManager.DoOpen(True, Nothing)
+					Case "ID_OpenPrivileged"
+						mm.ProjectFileManager.DoOpen(False, Nothing, True)
 					Case "ID_Close"
 						mm.DoClose()
 					Case "ID_RestoreBackup"

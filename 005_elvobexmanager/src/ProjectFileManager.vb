@@ -27,11 +27,11 @@ Friend Class ProjectFileManager
 
 #Region " File menu "
     ''' <summary>
-    ''' File > Open (readOnlyFlag: File > Open read-only): asks for a structure file when filePath
-    ''' is Nothing and opens it in pr's window. Returns the MainManager it opened in, Nothing when
-    ''' cancelled or failed.
+    ''' File > Open (readOnlyFlag: File > Open read-only, privileged: File > Open privileged): asks
+    ''' for a structure file when filePath is Nothing and opens it in pr's window. Returns the
+    ''' MainManager it opened in, Nothing when cancelled or failed.
     ''' </summary>
-    Public Function DoOpen(ByVal readOnlyFlag As Boolean, ByVal filePath As String) As MainManager
+    Public Function DoOpen(ByVal readOnlyFlag As Boolean, ByVal filePath As String, Optional ByVal privileged As Boolean = False) As MainManager
         If Util.IsBlank(filePath) Then
             Dim ofd As New OpenFileDialog
             ofd.Title = GetString(291)
@@ -40,7 +40,7 @@ Friend Class ProjectFileManager
             If AppServices.ShowModalDialog(pr.Gui, ofd) <> DialogResult.OK Then Return Nothing
             filePath = ofd.FileName
         End If
-        Return pr.mm.OpenStructureFile(filePath, False, readOnlyFlag)
+        Return pr.mm.OpenStructureFile(filePath, privileged, readOnlyFlag)
     End Function
 
     ''' <summary>

@@ -10,6 +10,11 @@ Partial Public Class ProgramDriver
         Return OnWindowThread(Function() Manager.Form.Text)
     End Function
 
+    ''' <summary>The caption of the tool of that key in the active window's menus.</summary>
+    Public Function ToolCaption(ByVal key As String) As String
+        Return OnWindowThread(Function() Manager.Form.ToolBars.Tools(key).SharedProps.Caption)
+    End Function
+
     ''' <summary>The file open in each main window, in the order they were opened ("" for none).</summary>
     Public Function WindowFiles() As String()
         Return OnWindowThread(Function() Application.OpenForms.OfType(Of MainForm).Select(Function(f) If(f.Manager.IsProjectLoaded(), f.Manager.db.DBFile, "")).ToArray())

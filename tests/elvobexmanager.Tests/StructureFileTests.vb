@@ -126,6 +126,16 @@ Public Class StructureFileTests
     End Sub
 
     <Fact>
+    Public Sub PrivilegedOpenAsksThePasswordAndIsListedAsPrivileged()
+        Dim filePath As String = NewStructure("Privileged")
+        Program.DoCommandFillingForms("ID_Password", "PasswordForm", Nothing, {"secret", "secret"})
+        Program.DoCommand("ID_Close")
+        Program.DoCommandFillingForms("ID_OpenPrivileged", "Form", filePath, {"secret"})
+        Assert.Equal(filePath, Program.StructureFile())
+        Assert.EndsWith("[" & languages.GetString(971) & "]", Program.ToolCaption("ID_MRU1"))
+    End Sub
+
+    <Fact>
     Public Sub WrongPasswordIsAskedAgainAndNoneCancelsTheOpen()
         Dim filePath As String = NewStructure("Locked")
         Program.DoCommandFillingForms("ID_Password", "PasswordForm", Nothing, {"secret", "secret"})
