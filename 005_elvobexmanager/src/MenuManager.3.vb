@@ -99,12 +99,14 @@ Partial Friend Class MenuManager
     End Sub
 
     ''' <summary>
-    ''' Sets the reasons of the backup commands: the backup folder exists, and holds a backup.
+    ''' Sets the reasons of the backup commands: the backup folder (of the options, else the
+    ''' temporary folder) exists, and holds a backup.
     ''' </summary>
     Protected Sub EnableBackupTools()
-        Dim folderExists As Boolean = Not Util.IsBlank(Options.BackupFolder) AndAlso IO.Directory.Exists(Options.BackupFolder)
+        Dim folder As String = mm.ProjectFileManager.GetBackupFolder()
+        Dim folderExists As Boolean = Not Util.IsBlank(folder) AndAlso IO.Directory.Exists(folder)
         EnableTools(EnableReasonEnum.reBackupFolderExists, folderExists)
-        EnableTools(EnableReasonEnum.reBackupExists, folderExists AndAlso IO.Directory.GetFiles(Options.BackupFolder).Length > 0)
+        EnableTools(EnableReasonEnum.reBackupExists, folderExists AndAlso IO.Directory.GetFiles(folder).Length > 0)
     End Sub
 
     Private Sub Toolbars_ToolClick(ByVal sender As Object, ByVal e As ToolClickEventArgs) Handles Toolbars.ToolClick

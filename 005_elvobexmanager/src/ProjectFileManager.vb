@@ -195,7 +195,7 @@ Friend Class ProjectFileManager
     ''' Backups go into the backup folder of the options, else into the temporary folder (where
     ''' MainManager takes files for backups too).
     ''' </summary>
-    Private Function GetBackupFolder() As String
+    Public Function GetBackupFolder() As String
         If Options.UseBackupFolder Then Return Options.BackupFolder
         Return My.Computer.FileSystem.SpecialDirectories.Temp
     End Function

@@ -48,12 +48,12 @@ Public Class StructureFileTests
 
     <Fact>
     Public Sub BackupMadeOnCloseIsRestored()
+        ' With the default option (no backup folder of its own) backups go to the temporary folder.
         Dim filePath As String = NewStructure("Backed up")
-        Dim backups As String = Path.Combine(Folder, "Backups")
-        Program.SetBackupFolder(backups, True)
+        Program.SetBackupFolder(Nothing, True)
         AddNode("Kept")
         Program.DoCommand("ID_Close")
-        Dim backup As String = Path.Combine(backups, "Backed up.nf4")
+        Dim backup As String = Path.Combine(Path.GetTempPath(), "Backed up.nf4")
         Assert.True(File.Exists(backup))
 
         File.Delete(filePath)
