@@ -460,27 +460,13 @@ Public Module AppServices
     ''' restore in reverse order.
     ''' </summary>
     Private ModalMessageInfoStack As New Stack
-    Private Delegate Sub MsgBox2AsyncDelegate(ByVal Prompt As String, ByVal Buttons As MsgBoxStyle, ByVal Title As String)
     Public Sub MsgBox2Async(ByVal Prompt As String, Optional ByVal Buttons As MsgBoxStyle = MsgBoxStyle.OkOnly, Optional ByVal Title As String = Nothing)
-        Dim asyncDelegate As New MsgBox2AsyncDelegate(AddressOf MsgBox2AsyncGui)
-        ' Returns at once without a result; the box runs on a thread-pool thread.
-        asyncDelegate.BeginInvoke(Prompt, Buttons, Title, Nothing, Nothing)
+        ' Returns at once without a result; the box (no owner) is shown by the message loop of
+        ' the first window's thread. Under Mono a message loop of its own on another thread takes
+        ' the X events that the window's thread waits for, and that thread hangs.
+        Dim window As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.IsHandleCreated)
+        If window IsNot Nothing Then window.BeginInvoke(New ParameterlessDelegate(Sub() MsgBox2(Nothing, Prompt, Buttons, Title)))
     End Sub
-
-    Private Sub MsgBox2AsyncGui(ByVal Prompt As String, ByVal Buttons As MsgBoxStyle, ByVal Title As String)
-        Application.Run(New MsgBox2AsyncContext(Prompt, Buttons, Title))
-    End Sub
-
-    ' Needed for async and modal to primitive operations
-    Private Class MsgBox2AsyncContext
-        Inherits ApplicationContext
-        Public Sub New(ByVal prompt As String, ByVal buttons As MsgBoxStyle, ByVal title As String)
-            ' The box is shown from the constructor with no owner, blocking this worker thread
-            ' until dismissed.
-            MsgBox2(Nothing, prompt, buttons, title)
-            Application.ExitThread()
-        End Sub
-    End Class
 
     Public Function MsgBox2(ByVal owner As Form, ByVal Prompt As String, Optional ByVal Buttons As MsgBoxStyle = MsgBoxStyle.OkOnly, Optional ByVal Title As String = Nothing) As MsgBoxResult
         ' Uses the deepest modal form owned by owner, so the box is not placed under an open modal

@@ -54,10 +54,10 @@ Friend Class HubClass
 
 	Public ReadOnly Property ActiveStructure() As MainManager
 		Get
-			' Searches from the most recently active window, so the newest window with a loaded
-			' project wins.
+			' Searches from the most recently active window, so the newest window with an opened
+			' structure wins; one still opening (StartDB not finished) is not handed out.
 			For i as integer = MainManagers.Count-1 to 0 step -1
-				If MainManagers(i).IsProjectLoaded Then Return MainManagers(i)
+				If MainManagers(i).FullStructureUiPresent Then Return MainManagers(i)
 			Next
 			Return Nothing
 		End Get

@@ -93,4 +93,14 @@ Public Class AutomationTests
         Program.GotoNodeThroughCom(current.Item1, current.Item2)
         WaitUntil(Function() Program.ActiveListNodeID() = current.Item2, "the node was not selected")
     End Sub
+
+    <Fact>
+    Public Sub AddReferenceWhileAStructureOpensThroughComAttachesOnceItIsOpen()
+        Dim structurePath As String = NewStructure()
+        Program.DoCommand("ID_Close")
+
+        Program.LoadThroughCom(structurePath)
+        Program.AddReferenceThroughCom(NewFile("letter.txt"))
+        WaitUntil(Function() Program.ListRows().Contains("letter.txt"), "nothing attached")
+    End Sub
 End Class

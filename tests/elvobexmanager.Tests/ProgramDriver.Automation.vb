@@ -18,11 +18,21 @@ Partial Public Class ProgramDriver
 
     ''' <summary>
     ''' Does a COM client's part from this (not the window's) thread: makes NormMgr4.NormApp with
-    ''' CreateObject and adds the document to its current structure.
+    ''' CreateObject, waits as the example client does until it hands out a current structure, and
+    ''' adds the document to it.
     ''' </summary>
     Public Sub AddReferenceThroughCom(ByVal document As String)
         Dim app = CType(CreateObject("NormMgr4.NormApp"), elvobex.manager.COM.INormApp)
+        Dim until As Date = Date.Now + Timeout
+        While app.GetCurrentStructure() Is Nothing AndAlso Date.Now < until
+            Threading.Thread.Sleep(10)
+        End While
         app.GetCurrentStructure().AddReference(DocPath:=document)
+    End Sub
+
+    ''' <summary>Opens the structure file as Windows does for a client's GetObject(file): IPersistFile.Load of a new Structure.</summary>
+    Public Sub LoadThroughCom(ByVal structurePath As String)
+        CType(elvobex.manager.COM.Structure.SharedGetStructureForIPersistFile(), Runtime.InteropServices.ComTypes.IPersistFile).Load(structurePath, 0)
     End Sub
 
     ''' <summary>A COM client's Structure.GotoNode, to the node (and its item) that GetCurrentNode gave.</summary>

@@ -287,8 +287,10 @@ Namespace COM
                   mm = GetMainManager(cmd)
                End If
                ' Polls every 10 ms until a window exists with a created handle and finished
-               ' startup; Form.Invoke needs the handle.
-               If mm IsNot Nothing AndAlso mm.Form IsNot Nothing AndAlso mm.Form.IsHandleCreated AndAlso mm.StartupComplete Then
+               ' startup (Form.Invoke needs the handle), and a structure's command until its
+               ' structure is open and no command or event holds the menus: the menus would only
+               ' queue it.
+               If mm IsNot Nothing AndAlso mm.Form IsNot Nothing AndAlso mm.Form.IsHandleCreated AndAlso mm.StartupComplete AndAlso (cmd.ComStructure Is Nothing OrElse mm.ReadyForComCommand) Then
                   ' While a modal dialog is open the command is dropped with a message, not
                   ' queued.
                   If mm.Form.ModalityManager.FormDisabled Then

@@ -500,12 +500,14 @@ EndInetSync:
 
     <NonGuiThread> _
     Private Sub LoadAsync(ByVal fileName As String)
-        ' Polls every 300 until the active main form has a handle. It gives up silently once 45000
-        ' have passed on Util.GetTickCount, and the file is not opened.
+        ' Polls every 300 until the active main form has a handle and has started (while its
+        ' handle is being made, Invoke would run PerformLoad on this thread). It gives up silently
+        ' once 45000 have passed on Util.GetTickCount, and the file is not opened.
         Dim tm As Long = Util.GetTickCount
         Do While AppMain.Hub.ActiveMainManager Is Nothing OrElse _
            AppMain.Hub.ActiveMainManager.Form Is Nothing OrElse _
-           Not AppMain.Hub.ActiveMainManager.Form.IsHandleCreated
+           Not AppMain.Hub.ActiveMainManager.Form.IsHandleCreated OrElse _
+           Not AppMain.Hub.ActiveMainManager.StartupComplete
             If Util.GetTickCount - tm > 45000 Then Return
             WinAPI.Sleep(300)
         Loop
