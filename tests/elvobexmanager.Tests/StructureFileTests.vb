@@ -27,6 +27,14 @@ Public Class StructureFileTests
         Return filePath
     End Function
 
+    ''' <summary>A new structure given the password "secret" (File > Password), then closed; its path.</summary>
+    Private Function ClosedStructureWithPassword(ByVal name As String) As String
+        Dim filePath As String = NewStructure(name)
+        Program.DoCommandFillingForms("ID_Password", "PasswordForm", Nothing, {"secret", "secret"})
+        Program.DoCommand("ID_Close")
+        Return filePath
+    End Function
+
     ''' <summary>A new node after "New node", with that title.</summary>
     Private Sub AddNode(ByVal title As String)
         Program.SelectNode("Structure", "New node")
@@ -118,18 +126,14 @@ Public Class StructureFileTests
 
     <Fact>
     Public Sub PasswordIsAskedOnOpen()
-        Dim filePath As String = NewStructure("Locked")
-        Program.DoCommandFillingForms("ID_Password", "PasswordForm", Nothing, {"secret", "secret"})
-        Program.DoCommand("ID_Close")
+        Dim filePath As String = ClosedStructureWithPassword("Locked")
         Program.DoCommandFillingForms("ID_Open", "Form", filePath, {"secret"})
         Assert.True(Program.IsStructureOpen())
     End Sub
 
     <Fact>
     Public Sub PrivilegedOpenAsksThePasswordAndIsListedAsPrivileged()
-        Dim filePath As String = NewStructure("Privileged")
-        Program.DoCommandFillingForms("ID_Password", "PasswordForm", Nothing, {"secret", "secret"})
-        Program.DoCommand("ID_Close")
+        Dim filePath As String = ClosedStructureWithPassword("Privileged")
         Program.DoCommandFillingForms("ID_OpenPrivileged", "Form", filePath, {"secret"})
         Assert.Equal(filePath, Program.StructureFile())
         Assert.EndsWith("[" & languages.GetString(971) & "]", Program.ToolCaption("ID_MRU1"))
@@ -137,9 +141,7 @@ Public Class StructureFileTests
 
     <Fact>
     Public Sub WrongPasswordIsAskedAgainAndNoneCancelsTheOpen()
-        Dim filePath As String = NewStructure("Locked")
-        Program.DoCommandFillingForms("ID_Password", "PasswordForm", Nothing, {"secret", "secret"})
-        Program.DoCommand("ID_Close")
+        Dim filePath As String = ClosedStructureWithPassword("Locked")
         Program.DoCommandFillingForms("ID_Open", "Form", filePath, {"wrong"}, {""})
         Assert.False(Program.IsStructureOpen())
     End Sub

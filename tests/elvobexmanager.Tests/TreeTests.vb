@@ -23,6 +23,14 @@ Public Class TreeTests
         Program.EndLabelEdit(title)
     End Sub
 
+    ''' <summary>A new structure with a second first-level node "Second" made after "New node"; its path.</summary>
+    Private Function NewStructureWithSecondNode() As String
+        Dim filePath As String = NewStructure()
+        Program.SelectNode("Structure", "New node")
+        NewNode("ID_NodeNew", "Second")
+        Return filePath
+    End Function
+
     Private Sub Reopen(ByVal filePath As String)
         Program.DoCommand("ID_Close")
         Program.DoCommand("ID_Open", filePath)
@@ -168,9 +176,7 @@ Public Class TreeTests
 
     <Fact>
     Public Sub DeleteRemovesTheNodeAndUndoRestoresIt()
-        Dim filePath As String = NewStructure()
-        Program.SelectNode("Structure", "New node")
-        NewNode("ID_NodeNew", "Second")
+        Dim filePath As String = NewStructureWithSecondNode()
         Program.DoCommand("ID_NodeDelete")
         Assert.Equal({"New node"}, Program.ChildNodes("Structure"))
         Program.DoCommand("ID_TreeUndo")
@@ -180,9 +186,7 @@ Public Class TreeTests
 
     <Fact>
     Public Sub DeletingABranchWithSubNodesAsksAndUndoRestoresIt()
-        Dim filePath As String = NewStructure()
-        Program.SelectNode("Structure", "New node")
-        NewNode("ID_NodeNew", "Second")
+        Dim filePath As String = NewStructureWithSecondNode()
         NewNode("ID_NodeNewSub", "Child")
         Program.SelectNode("Structure", "Second")
         Dim before As Integer = Program.Messages().Length
@@ -221,9 +225,7 @@ Public Class TreeTests
 
     <Fact>
     Public Sub CategoryChosenInTheMenuForTwoNodesIsStoredAndUndoTakesItBack()
-        NewStructure()
-        Program.SelectNode("Structure", "New node")
-        NewNode("ID_NodeNew", "Second")
+        NewStructureWithSecondNode()
         Program.SelectNode("Structure", "New node")
         Program.AddToSelection("Structure", "Second")
         Program.ChooseInMenu("ID_MenuCategories", "Red")
@@ -234,9 +236,7 @@ Public Class TreeTests
 
     <Fact>
     Public Sub DemotedNodeLeavesTheTreeForItsParentsListAndUndoBringsItBack()
-        Dim filePath As String = NewStructure()
-        Program.SelectNode("Structure", "New node")
-        NewNode("ID_NodeNew", "Second")
+        Dim filePath As String = NewStructureWithSecondNode()
         Program.SelectNode("Structure", "New node")
         NewNode("ID_NodeNewSub", "Child")
         Program.SelectNode("Structure", "New node", "Child")
@@ -253,9 +253,7 @@ Public Class TreeTests
 
     <Fact>
     Public Sub BackAndForwardGoThroughTheSelectedNodes()
-        NewStructure()
-        Program.SelectNode("Structure", "New node")
-        NewNode("ID_NodeNew", "Second")
+        NewStructureWithSecondNode()
         Program.SelectNode("Structure", "New node")
         Program.SelectNode("Structure", "Second")
         Program.DoCommand("ID_Back")
