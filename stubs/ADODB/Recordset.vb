@@ -369,7 +369,7 @@ Namespace ADODB
                         store.Tables = known.Tables
                         store.Ordinals = known.Ordinals
                     Else
-                        Describe(reader, store)
+                        Describe(reader, store, text)
                         mConn.Shapes(shape) = New RowStore With {.Columns = store.Columns, .Tables = store.Tables, .Ordinals = store.Ordinals}
                     End If
                     While reader.Read()
@@ -390,7 +390,7 @@ Namespace ADODB
         End Function
 
         ''' <summary>Reads the columns of a result: name, type, and the base table and column.</summary>
-        Private Sub Describe(ByVal reader As SqliteDataReader, ByVal store As RowStore)
+        Private Sub Describe(ByVal reader As SqliteDataReader, ByVal store As RowStore, ByVal text As String)
             Dim schema As System.Data.DataTable = Nothing
             Try
                 schema = reader.GetSchemaTable()
@@ -409,6 +409,19 @@ Namespace ADODB
                 End If
                 store.Columns.Add(col)
                 store.Ordinals.Add(i)
+            Next
+            ' The schema names a column's table, not the alias it was read through: a column that the
+            ' select list reads through an alias of a table joined twice (Nodes_1.ID AS NodeID2) is of
+            ' that alias's row. The list's items before the first * are the first columns.
+            Dim c As Integer = 0
+            For Each item As String In Regex.Match(text, "^\s*SELECT\s+(.*?)\s+FROM\b", RegexOptions.IgnoreCase Or RegexOptions.Singleline).Groups(1).Value.Split(","c)
+                If item.Contains("*") OrElse c >= store.Columns.Count Then Exit For
+                Dim m As Match = Regex.Match(item, "^\s*(\[[^\]]+\]|\w+)\.(\[[^\]]+\]|\w+)")
+                Dim col As Column = store.Columns(c)
+                Dim t As Integer = store.Tables.FindIndex(Function(b) m.Success AndAlso b.Alias.Equals(m.Groups(1).Value.Trim("["c, "]"c), StringComparison.OrdinalIgnoreCase))
+                If t >= 0 AndAlso col.Table >= 0 AndAlso store.Tables(t).Name.Equals(store.Tables(col.Table).Name, StringComparison.OrdinalIgnoreCase) AndAlso
+                        m.Groups(2).Value.Trim("["c, "]"c).Equals(col.Base, StringComparison.OrdinalIgnoreCase) Then col.Table = t
+                c += 1
             Next
             For t As Integer = 0 To store.Tables.Count - 1
                 If store.Tables(t).RowIdOrdinal < 0 Then store.Tables(t).KeyColumn = KeyColumn(store, t)

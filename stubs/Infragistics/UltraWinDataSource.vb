@@ -267,6 +267,9 @@ Namespace Infragistics.Win.UltraWinDataSource
                 Return DBNull.Value
             End Get
             Set(ByVal value As Object)
+                ' A number given as text is kept as the number its column holds.
+                Dim type As Type = Band.Columns(Band.Columns.IndexOf(ColumnKey(column))).DataType
+                If TypeOf value Is String AndAlso type.IsPrimitive Then value = Convert.ChangeType(value, type)
                 values(ColumnKey(column)) = value
                 DataSource.OnChanged(Me)
             End Set

@@ -249,6 +249,16 @@ Public Class DocumentTests
     End Sub
 
     <Fact>
+    Public Sub RemoveFromTheDocListRemovesTheDocumentsEntryOnly()
+        NewStructure()
+        Program.DoCommand("ID_FastAttachFileBox", NewFile("memo.txt"))
+        Program.SelectListRows("memo.txt")
+        Program.DoCommand("ID_ManageDocument")
+        Program.DoCommandAnswering("ListManageDocRemove", "Yes")
+        Assert.Equal({"New node"}, Program.ListRows())
+    End Sub
+
+    <Fact>
     Public Sub TheQuickAttachPanelOffersTheRecentDocumentAndLinksIt()
         NewStructure()
         Program.DoCommand("ID_ItemFileAttach", NewFile("quick.txt"))

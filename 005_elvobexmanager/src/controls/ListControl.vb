@@ -427,13 +427,15 @@ Friend MustInherit Class ListControl
 #Region " Activation, menus and toolbar "
     ''' <summary>
     ''' Makes this list the active list of the main form (ListTabControl, when its tab is chosen):
-    ''' shows its toolbar, adapts the menus and calls OnListActivate.
+    ''' shows its toolbar, adapts the menus and calls OnListActivate; then the menus follow the
+    ''' selection, as the list holds it once its pending requery has run.
     ''' </summary>
     Friend Sub ActivateList()
         myActivated = True
         ShowToolbar(True)
         AdaptMenu()
         OnListActivate()
+        AdaptMenuBySelection()
     End Sub
 
     ''' <summary>
@@ -449,11 +451,9 @@ Friend MustInherit Class ListControl
     End Sub
 
     ''' <summary>
-    ''' Called when the list becomes the active list of the main form: the menus follow its
-    ''' selection.
+    ''' Called when the list becomes the active list of the main form.
     ''' </summary>
     Public Overridable Sub OnListActivate()
-        AdaptMenuBySelection()
     End Sub
 
     ''' <summary>
