@@ -27,12 +27,13 @@ Namespace Infragistics.Win.UltraWinToolTip
         Public Property ContainingControl() As ContainerControl
         Public Property DisplayStyle() As ToolTipDisplayStyle
 
+        ''' <summary>0: the tooltip stays while the pointer rests (the standard tooltip's longest time).</summary>
         Public Property AutoPopDelay() As Integer
             Get
                 Return tip.AutoPopDelay
             End Get
             Set(ByVal value As Integer)
-                tip.AutoPopDelay = value
+                tip.AutoPopDelay = If(value > 0, value, 32767)
             End Set
         End Property
 
