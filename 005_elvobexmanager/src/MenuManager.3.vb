@@ -100,13 +100,13 @@ Partial Friend Class MenuManager
 
     ''' <summary>
     ''' Sets the reasons of the backup commands: the backup folder (of the options, else the
-    ''' temporary folder) exists, and holds a backup.
+    ''' temporary folder) exists, and holds a backup (a structure file).
     ''' </summary>
     Protected Sub EnableBackupTools()
         Dim folder As String = mm.ProjectFileManager.GetBackupFolder()
         Dim folderExists As Boolean = Not Util.IsBlank(folder) AndAlso IO.Directory.Exists(folder)
         EnableTools(EnableReasonEnum.reBackupFolderExists, folderExists)
-        EnableTools(EnableReasonEnum.reBackupExists, folderExists AndAlso IO.Directory.GetFiles(folder).Length > 0)
+        EnableTools(EnableReasonEnum.reBackupExists, folderExists AndAlso IO.Directory.GetFiles(folder, "*" & GlobalDefaultSuffix).Length > 0)
     End Sub
 
     Private Sub Toolbars_ToolClick(ByVal sender As Object, ByVal e As ToolClickEventArgs) Handles Toolbars.ToolClick
