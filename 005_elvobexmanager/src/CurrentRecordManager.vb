@@ -100,9 +100,8 @@ Friend Class CurrentRecordManager
             Return True
         End If
         Try
-            If undoName IsNot Nothing Then mm.UndoActionName = undoName
             If myRecord.IsLockedForWrite Then myRecord.CancelLock()
-            If Not mm.db.IsTransactionRunning Then mm.db.PrepareTransaction(New UIActionInfo(mm.UndoActionName, Nothing))
+            If Not mm.db.IsTransactionRunning Then mm.db.PrepareTransaction(New UIActionInfo(If(undoName, mm.UndoActionName), Nothing))
             myRecord.TryLock(ReadWriteEnum.UndoableWrite)
         Catch ex As Exception
             RaiseEvent RecordHasError(Me, ex)

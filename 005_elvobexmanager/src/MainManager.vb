@@ -963,6 +963,11 @@ SkipProviderTest:
 		AlertUserRecordNotLockable(lockEx)
 	End Sub
 
+	' Names the newest action in the undo tools, also for an edit of a record that no command completes
+	Private Sub DB_ActionPerformed(ByVal trans As db.Transaction, ByVal undoObj As db.UndoListObject) Handles db.ActionPerformed
+		If HasGui Then Form.AdaptUndoUI()
+	End Sub
+
 	Public Shared Sub DoShowHelp(ByVal frm As Form, ByVal activeCommandKey As String)
 		Dim HelpFile As String
 		Dim HelpContext As String

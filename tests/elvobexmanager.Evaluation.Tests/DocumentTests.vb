@@ -249,6 +249,18 @@ Public Class DocumentTests
     End Sub
 
     <Fact>
+    Public Sub TheTreeUndoToolNamesTheAttachThenTheTitleTypedAfterIt()
+        NewStructure()
+        Program.DoCommand("ID_ItemNew")
+        Program.ClickListRow(1)
+        Program.DoCommand("ID_ItemFileAttach", NewFile("ledger.txt"))
+        Assert.Equal("Undo tree change: Attach document", Program.ToolCaption("ID_TreeUndo"))
+        Program.TypeInDetail("txtTitle", "Harbour ledger")
+        Program.ClickListRow(0)
+        Assert.Equal("Undo tree change: Undo", Program.ToolCaption("ID_TreeUndo"))
+    End Sub
+
+    <Fact>
     Public Sub RemoveFromTheDocListRemovesTheDocumentsEntryOnly()
         NewStructure()
         Program.DoCommand("ID_FastAttachFileBox", NewFile("memo.txt"))
