@@ -267,10 +267,11 @@ Namespace Infragistics.Win.UltraWinDataSource
                 Return DBNull.Value
             End Get
             Set(ByVal value As Object)
+                Dim key As String = ColumnKey(column)
                 ' A number given as text is kept as the number its column holds.
-                Dim type As Type = Band.Columns(Band.Columns.IndexOf(ColumnKey(column))).DataType
+                Dim type As Type = Band.Columns(Band.Columns.IndexOf(key)).DataType
                 If TypeOf value Is String AndAlso type.IsPrimitive Then value = Convert.ChangeType(value, type)
-                values(ColumnKey(column)) = value
+                values(key) = value
                 DataSource.OnChanged(Me)
             End Set
         End Property
