@@ -86,11 +86,11 @@ Friend Class Structure2Word
     End Sub
 
     Private Sub OpenWord(ByVal filename As String)
-        If WordExchange.IsWordInstalled Then Process.Start(filename)
+        If WordExchange.IsWordInstalled Then FilterSupport.AutomaticOpen(mm.Form, filename)
     End Sub
 
     Private Sub OpenHTML(ByVal filename As String)
-        Process.Start(filename)
+        FilterSupport.AutomaticOpen(mm.Form, filename)
     End Sub
 
     Private Sub WriteFileWordNew(ByVal filename As String, ByVal content As String, ByVal bookMarkName As String, ByVal exportStyle As Boolean)

@@ -34,7 +34,7 @@ Namespace Acrobat
         Public Function Open(ByVal szFullPath As String, ByVal szTempTitle As String) As Boolean
             If Not IO.File.Exists(szFullPath) Then Return False
             Try
-                Process.Start(IO.Path.GetFullPath(szFullPath))
+                Process.Start("xdg-open", """" & IO.Path.GetFullPath(szFullPath) & """")
             Catch ex As ComponentModel.Win32Exception
                 Return False
             End Try

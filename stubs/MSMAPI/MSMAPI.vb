@@ -39,7 +39,7 @@ Namespace MSMAPI
         Public Sub Send(Optional ByVal dialog As Boolean = False)
             Dim address As String = "mailto:" & Uri.EscapeDataString(RecipDisplayName) & _
                 "?subject=" & Uri.EscapeDataString(MsgSubject) & "&body=" & Uri.EscapeDataString(MsgNoteText)
-            Process.Start(address)
+            Process.Start("xdg-open", address)
         End Sub
     End Class
 

@@ -211,7 +211,7 @@ Namespace Outlook2000
 
         ''' <summary>Shows the item with the desktop's opener for its file.</summary>
         Public Sub Display(Optional ByVal Modal As Object = Nothing)
-            Process.Start(file)
+            Process.Start("xdg-open", """" & file & """")
         End Sub
     End Class
 

@@ -16,7 +16,7 @@ Namespace SHDocVw
         Public Sub Navigate(ByVal URL As String, Optional ByVal Flags As Object = Nothing, Optional ByVal TargetFrameName As Object = Nothing,
                             Optional ByVal PostData As Object = Nothing, Optional ByVal Headers As Object = Nothing)
             _LocationURL = URL
-            Process.Start(URL)
+            Process.Start("xdg-open", """" & URL & """")
         End Sub
     End Class
 
