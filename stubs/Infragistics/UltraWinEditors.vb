@@ -47,6 +47,20 @@ Namespace Infragistics.Win.UltraWinEditors
             End Set
         End Property
 
+        ''' <summary>
+        ''' Text set by the program starts a new undo history, as in the edit control (Mono's TextBox
+        ''' keeps the loads as steps to undo).
+        ''' </summary>
+        Public Overrides Property Text() As String
+            Get
+                Return MyBase.Text
+            End Get
+            Set(ByVal value As String)
+                MyBase.Text = value
+                ClearUndo()
+            End Set
+        End Property
+
         Protected Overrides Sub OnTextChanged(ByVal e As EventArgs)
             MyBase.OnTextChanged(e)
             RaiseEvent ValueChanged(Me, e)
