@@ -1607,6 +1607,17 @@ Namespace Infragistics.Win.UltraWinGrid
             If column IsNot Nothing Then column.Editor.OnAfterExitEditMode()
         End Sub
 
+        ''' <summary>
+        ''' Escape cancels an edit through its column's editor, which raises the exit of edit mode; the
+        ''' grid keeps the focus, as after an edit that ends normally.
+        ''' </summary>
+        Protected Overrides Function ProcessDataGridViewKey(ByVal e As KeyEventArgs) As Boolean
+            If e.KeyCode <> Keys.Escape OrElse Not IsCurrentCellInEditMode OrElse ActiveCell Is Nothing Then Return MyBase.ProcessDataGridViewKey(e)
+            ActiveCell.Column.Editor.ExitEditMode(True, False)
+            Focus()
+            Return True
+        End Function
+
 #End Region
 
 #Region "Events raised by the rows"

@@ -488,11 +488,16 @@ Namespace Infragistics.Win
             End Get
         End Property
 
-        ''' <summary>Leaves edit mode, keeping the text unless cancelled; force leaves it even when the text is not valid.</summary>
+        ''' <summary>
+        ''' Leaves edit mode, keeping the text unless cancelled; force leaves it even when the text is
+        ''' not valid. Mono's grid raises CellEndEdit only for an edit that ends normally, so the exit
+        ''' of a cancelled edit is raised here.
+        ''' </summary>
         Public Sub ExitEditMode(ByVal cancelEdit As Boolean, ByVal force As Boolean)
             If Not IsInEditMode Then Return
-            If cancelEdit Then grid.CancelEdit()
-            If Not grid.EndEdit() AndAlso force Then grid.CancelEdit()
+            If Not cancelEdit AndAlso (grid.EndEdit() OrElse Not force) Then Return
+            grid.CancelEdit()
+            OnAfterExitEditMode()
         End Sub
 
         Friend Function OnBeforeExitEditMode(ByVal cancelling As Boolean) As Boolean

@@ -41,6 +41,16 @@ Public Class ListTests
     End Sub
 
     <Fact>
+    Public Sub DelRemovesAnItemWhoseCellEditWasLeftWithEscape()
+        NewStructure()
+        Program.DoCommand("ID_ItemNew")
+        Program.ClickListRow(1)
+        Program.TypeInCellAndEscape("Draft")
+        Program.PressKey(Keys.Delete)
+        Assert.Equal(1, Program.ListRows().Length)
+    End Sub
+
+    <Fact>
     Public Sub ClickedListItemIsPromotedIntoTheTree()
         NewStructure()
         Program.DoCommand("ID_ItemNew")

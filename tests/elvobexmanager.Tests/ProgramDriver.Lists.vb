@@ -18,6 +18,27 @@ Partial Public Class ProgramDriver
                        End Function)
     End Sub
 
+    ''' <summary>
+    ''' Opens the editor of the active list's current cell as F2 does, types text into it and leaves
+    ''' the edit with Escape, the key going to the editor as a key press does.
+    ''' </summary>
+    Public Sub TypeInCellAndEscape(ByVal text As String)
+        OnWindowThread(Function()
+                           Dim grid As DataGridView = Descendants(Manager.Form.ActiveListControl).OfType(Of Infragistics.Win.UltraWinGrid.UltraGrid).First()
+                           grid.BeginEdit(True)
+                           grid.EditingControl.Text = text
+                           Return grid.EditingControl.PreProcessMessage(Message.Create(grid.EditingControl.Handle, &H100, New IntPtr(Keys.Escape), IntPtr.Zero))
+                       End Function)
+    End Sub
+
+    ''' <summary>Presses the key in the program's window, which sees every key first (KeyPreview).</summary>
+    Public Sub PressKey(ByVal key As Keys)
+        OnWindowThread(Function()
+                           Raise(Manager.Form, "OnKeyDown", New KeyEventArgs(key))
+                           Return True
+                       End Function)
+    End Sub
+
     ''' <summary>Whether the tool of that key is enabled, as its menu entries and buttons show it.</summary>
     Public Function IsEnabled(ByVal key As String) As Boolean
         Return OnWindowThread(Function() Manager.Menus.IsEnabled(key))
