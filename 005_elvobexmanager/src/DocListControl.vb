@@ -44,14 +44,8 @@ Partial Friend Class DocListControl : Inherits elvobex.manager.controls.DbListCo
     ' "SetDoc" bewirkt, dass die Einträge eines Dokuments angezeigt werden
     Public Sub SetDoc(ByVal di As DocInfoManager)
         Try
-            ' Paths are compared ignoring case, so "C:\A.doc" and "c:\a.doc" count as the same
-            ' document.
-            If Not Me.myDocInfo Is Nothing AndAlso _
-               String.Compare(Me.myDocInfo.GlobalDocPath, di.GlobalDocPath, True) = 0 Then
-                Exit Sub
-            End If
-            ' myDocInfo is replaced before the fetch. If the fetch throws, a later SetDoc with the
-            ' same path is still skipped by the check above.
+            ' The nodes are read on every call, also for the document shown already, so that the
+            ' nodes attached or deleted since show. myDocInfo is replaced before the fetch.
             myDocInfo = di
 
             Dim curCursor As db.Cursor = Me.WriteCursor
@@ -69,9 +63,9 @@ Partial Friend Class DocListControl : Inherits elvobex.manager.controls.DbListCo
             ShowDocMenuCommands(True)
 
         Finally
-            ' The Finally block also runs after the early Exit Sub and when the fetch throws, so a
-            ' queued deletion is handled even if the document did not change. The flag is cleared
-            ' first, so the request is used up even if the removal throws.
+            ' The Finally block also runs when the fetch throws, so a queued deletion is handled
+            ' then too. The flag is cleared first, so the request is used up even if the removal
+            ' throws.
             If mm.Form.ListTabControl.DeleteQueuedForDLC Then
                 mm.Form.ListTabControl.DeleteQueuedForDLC = False
                 DoRemoveNodes(True)

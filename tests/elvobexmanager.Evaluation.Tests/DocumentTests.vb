@@ -249,6 +249,24 @@ Public Class DocumentTests
     End Sub
 
     <Fact>
+    Public Sub TheDocListIsShownAndReadAgainAfterAnotherTab()
+        NewStructure()
+        Program.DoCommand("ID_FastAttachFileBox", NewFile("budget.txt"))
+        Program.SelectListRows("budget.txt")
+        Program.DoCommand("ID_Multilink")
+        Program.LinkInAttachBox("New node")
+        Program.SelectTreeNode("New node")
+        Program.SelectListRows("budget.txt")
+        Program.DoCommand("ID_ManageDocument")
+        Program.ShowListTab("Structure")
+        Program.ClickListRow(2)
+        Program.DoCommand("ID_ItemDelete")
+        Program.SelectListRows("budget.txt")
+        Program.DoCommand("ID_ManageDocument")
+        Assert.Equal({"New node"}, Program.GroupedListRows())
+    End Sub
+
+    <Fact>
     Public Sub TheTreeUndoToolNamesTheAttachThenTheTitleTypedAfterIt()
         NewStructure()
         Program.DoCommand("ID_ItemNew")
