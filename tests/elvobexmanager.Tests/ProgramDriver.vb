@@ -64,7 +64,8 @@ Partial Public Class ProgramDriver
                 SyncLock myMessages
                     myMessages.Add(f.Text)
                 End SyncLock
-                Call If(buttons.FirstOrDefault(Function(b) b.Text.Replace("&", "") = myButtonAnswer), buttons.Last()).PerformClick()
+                ' On the box's own thread: a box a COM client's thread shows has a message loop of its own.
+                f.Invoke(New Action(AddressOf If(buttons.FirstOrDefault(Function(b) b.Text.Replace("&", "") = myButtonAnswer), buttons.Last()).PerformClick))
             ElseIf f.GetType().Name = "DialogForm" AndAlso f.Visible AndAlso myFileAnswer IsNot Nothing Then
                 f.Controls.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = myFileAnswer
                 myFileAnswer = Nothing
