@@ -233,8 +233,8 @@ Public Class DocumentTests
         Assert.Contains("source.txt", Program.ListRowsWith("source.txt"))
     End Sub
 
-    <Fact>
-    Public Sub TheDocListShowsEachNodeOfTheDocument()
+    ''' <summary>A document on the node's own row and on a new entry linked to it; its document list shown.</summary>
+    Private Sub ShowTheDocListOfADocumentOnTwoNodes()
         NewStructure()
         Program.DoCommand("ID_FastAttachFileBox", NewFile("budget.txt"))
         Program.SelectListRows("budget.txt")
@@ -243,6 +243,11 @@ Public Class DocumentTests
         Program.SelectTreeNode("New node")
         Program.SelectListRows("budget.txt")
         Program.DoCommand("ID_ManageDocument")
+    End Sub
+
+    <Fact>
+    Public Sub TheDocListShowsEachNodeOfTheDocument()
+        ShowTheDocListOfADocumentOnTwoNodes()
         Assert.Equal({"New node", "New node"}, Program.GroupedListRows())
         Assert.True(Program.IsEnabled("ListManageDocRemove"))
         Assert.True(Program.IsEnabled("ID_GotoThis"))
@@ -250,14 +255,7 @@ Public Class DocumentTests
 
     <Fact>
     Public Sub TheDocListIsShownAndReadAgainAfterAnotherTab()
-        NewStructure()
-        Program.DoCommand("ID_FastAttachFileBox", NewFile("budget.txt"))
-        Program.SelectListRows("budget.txt")
-        Program.DoCommand("ID_Multilink")
-        Program.LinkInAttachBox("New node")
-        Program.SelectTreeNode("New node")
-        Program.SelectListRows("budget.txt")
-        Program.DoCommand("ID_ManageDocument")
+        ShowTheDocListOfADocumentOnTwoNodes()
         Program.ShowListTab("Structure")
         Program.ClickListRow(2)
         Program.DoCommand("ID_ItemDelete")
