@@ -22,7 +22,9 @@ for dll in tests/*/bin/Debug/net48/*.Tests.dll; do
     # window thread is aborted in a message): once the summary is out, it gets 30 s to end.
     while kill -0 $! 2>/dev/null && ! grep -q 'Total: [0-9]' "$log"; do sleep 1; done
     for second in $(seq 30); do kill -0 $! 2>/dev/null && sleep 1; done
-    pkill -g $! -f xunit.console   # timeout leads a process group of its own
+    # timeout leads a process group of its own. A hung Mono ignores SIGTERM, and a runner left
+    # behind keeps the program's pipe: the next assembly's program would hand its start to it.
+    pkill -KILL -g $! -f xunit.console
     wait $!
     out=$(cat "$log")
     echo "$out"
