@@ -398,6 +398,15 @@ Partial Friend Class DocListControl : Inherits elvobex.manager.controls.DbListCo
 
     Public Overrides Sub RestoreMenu()
         MyBase.RestoreMenu()
+        ' The reason the list's rows set (Grid_AfterRowActivate) holds again for the other lists.
+        mm.Menus.EnableTools(EnableReasonEnum.reIsManagerNode, True)
+    End Sub
+
+    ''' <summary>
+    ''' The list's popup has no Open command to name: its tools follow the selection only.
+    ''' </summary>
+    Protected Overrides Sub OnContextMenu(ByVal e As Infragistics.Win.UltraWinToolbars.BeforeToolDropdownEventArgs)
+        AdaptMenuBySelection()
     End Sub
 
 

@@ -233,8 +233,8 @@ Public Class DocumentTests
         Assert.Contains("source.txt", Program.ListRowsWith("source.txt"))
     End Sub
 
-    ''' <summary>A document on the node's own row and on a new entry linked to it; its document list shown.</summary>
-    Private Sub ShowTheDocListOfADocumentOnTwoNodes()
+    <Fact>
+    Public Sub TheDocListShowsEachNodeOfTheDocument()
         NewStructure()
         Program.DoCommand("ID_FastAttachFileBox", NewFile("budget.txt"))
         Program.SelectListRows("budget.txt")
@@ -243,11 +243,6 @@ Public Class DocumentTests
         Program.SelectTreeNode("New node")
         Program.SelectListRows("budget.txt")
         Program.DoCommand("ID_ManageDocument")
-    End Sub
-
-    <Fact>
-    Public Sub TheDocListShowsEachNodeOfTheDocument()
-        ShowTheDocListOfADocumentOnTwoNodes()
         Assert.Equal({"New node", "New node"}, Program.GroupedListRows())
         Assert.True(Program.IsEnabled("ListManageDocRemove"))
         Assert.True(Program.IsEnabled("ID_GotoThis"))
@@ -255,13 +250,20 @@ Public Class DocumentTests
 
     <Fact>
     Public Sub TheDocListIsShownAndReadAgainAfterAnotherTab()
-        ShowTheDocListOfADocumentOnTwoNodes()
-        Program.ShowListTab("Structure")
-        Program.ClickListRow(2)
-        Program.DoCommand("ID_ItemDelete")
-        Program.SelectListRows("budget.txt")
+        NewStructure()
+        Program.DoCommand("ID_ItemFileAttach", NewFile("budget.txt"))
+        Program.SelectNode("Structure", "budget.txt")
+        Program.DoCommand("ID_Copy")
+        Program.SelectNode("Structure")
+        Program.DoCommand("ID_LinkNodesSub")
+        Program.SelectNode("Structure", "budget.txt")
         Program.DoCommand("ID_ManageDocument")
-        Assert.Equal({"New node"}, Program.GroupedListRows())
+        Assert.Equal({"Structure", "Structure"}, Program.GroupedListRows())
+        Program.ShowListTab("Structure")
+        Program.DoCommand("ID_NodeDelete")
+        Program.SelectNode("Structure", "budget.txt")
+        Program.DoCommand("ID_ManageDocument")
+        Assert.Equal({"Structure"}, Program.GroupedListRows())
     End Sub
 
     <Fact>

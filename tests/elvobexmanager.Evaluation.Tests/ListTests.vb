@@ -62,7 +62,7 @@ Public Class ListTests
     End Sub
 
     <Fact>
-    Public Sub GoToNodeFromASearchHitShowsItsNodeWithItsList()
+    Public Sub GoToNodeFromASearchHitShownAgainShowsItsNodeWithItsList()
         NewStructure()
         Dim target As String = Path.Combine(NewFolder(), "target.txt")
         File.WriteAllText(target, "")
@@ -71,6 +71,9 @@ Public Class ListTests
         Program.Search("target")
         Program.ClickListRow(0)
         Dim hit As Integer = Program.ActiveListNodeID()
+        Dim searchTab As String = Program.ActiveListTab()
+        Program.ShowListTab("Structure")
+        Program.ShowListTab(searchTab)
         Program.DoCommand("ID_GotoThis")
         Assert.Equal("Structure", Program.ActiveListTab())
         Assert.Equal("New node", Program.ActiveNodeText())

@@ -50,13 +50,17 @@ Partial Public Class ProgramDriver
     End Function
 
     ''' <summary>
-    ''' Shows the list tab of the key (FileInbox, Explorer, History...) and chooses it; reread: its
-    ''' list is read anew first (a folder list shows the files made since).
+    ''' Shows the list tab of the key (FileInbox, Explorer, History...) and chooses it, or chooses
+    ''' the shown tab of that caption (a search tab); reread: its list is read anew first (a folder
+    ''' list shows the files made since).
     ''' </summary>
     Public Sub ShowListTab(ByVal key As String, Optional ByVal reread As Boolean = False)
         OnWindowThread(Function()
                            If reread Then Manager.Form.ListTabControl.GetList(key).Requery()
                            Manager.Form.ListTabControl.DoShowTabTemp(key)
+                           For Each tab As Infragistics.Win.UltraWinTabControl.UltraTab In Manager.Form.ListTabControl.ListTab.Tabs
+                               If tab.Text = key Then Manager.Form.ListTabControl.ListTab.SelectedTab = tab
+                           Next
                            Return True
                        End Function)
     End Sub

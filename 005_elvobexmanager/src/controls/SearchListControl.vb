@@ -107,6 +107,8 @@ Partial Friend Class SearchListControl
     ''' </summary>
     Public Overrides Sub OnListActivate()
         MyBase.OnListActivate()
+        ' The hit's reasons, which leaving the list gave back (RestoreMenu), hold again.
+        If Grid.ActiveRow IsNot Nothing Then mm.Menus.EnableTools(New EnableReasonEnum() {EnableReasonEnum.reIsManagerNode, EnableReasonEnum.reHasOriginal}, True)
         ' locate item in structure and active record
         Dim ParentID As Integer
         ParentID = mm.db.TreeModel.GetStructureAncestor(Me.GetCurNodeID)
