@@ -330,6 +330,8 @@ Friend Class DocInfoManager
 
     Public Sub ProvideDocInfo(ByRef di As DocInfoManager) Implements StructureOperation.INewNodeInfoProvider.ProvideDocInfo
         di = CType(CreateClone(False), DocInfoManager)
+        ' The copy (the new node's entry, then a recent document) is no provider used up yet.
+        di.myProvided = False
     End Sub
 
     Public Function GetNext() As Boolean Implements StructureOperation.INewNodeInfoProvider.GetNext

@@ -249,6 +249,19 @@ Public Class DocumentTests
     End Sub
 
     <Fact>
+    Public Sub TheAttachBoxLinksTheRecentDocumentAgainOnItsNextOpening()
+        NewStructure()
+        Program.DoCommand("ID_ItemFileAttach", NewFile("budget.txt"))
+        Program.DoCommand("ID_ItemFileOpen")
+        For Each opening As Integer In {1, 2}
+            Program.DoCommand("ID_MultilinkGlobal")
+            Program.LinkInAttachBox("Structure")
+        Next
+        Program.SelectNode("Structure")
+        Assert.Equal(2, Program.ListRows().Count(Function(t) t = "budget.txt"))
+    End Sub
+
+    <Fact>
     Public Sub TheDocListIsShownAndReadAgainAfterAnotherTab()
         NewStructure()
         Program.DoCommand("ID_ItemFileAttach", NewFile("budget.txt"))
