@@ -35,7 +35,7 @@ NEUTRAL(GetCaretPos) NEUTRAL(GetDlgCtrlID) NEUTRAL(GetForegroundWindow) NEUTRAL(
 NEUTRAL(GetWindowLongA) NEUTRAL(GetWindowPlacement) NEUTRAL(GetWindowTextLength)
 NEUTRAL(PostMessageA) NEUTRAL(ReleaseCapture) NEUTRAL(SendMessage) NEUTRAL(SendMessageA)
 NEUTRAL(SetFocus) NEUTRAL(SetWindowLongA) NEUTRAL(SetWindowPos) NEUTRAL(ShowWindow)
-NEUTRAL(WindowFromPoint) NEUTRAL(SHAddToRecentDocs) NEUTRAL(CreateToolhelp32Snapshot)
+NEUTRAL(WindowFromPoint) NEUTRAL(CreateToolhelp32Snapshot)
 NEUTRAL(LoadLibrary) NEUTRAL(LoadLibraryA) NEUTRAL(FreeLibrary) NEUTRAL(GetProcAddress)
 NEUTRAL(ReleaseStgMedium) NEUTRAL(CreateDCA)
 /* COM class objects: registering answers S_OK and registers nothing (there is no COM here). */
@@ -351,6 +351,52 @@ int SHFileOperation(struct shfileop *op)
         free(path);
     }
     return failed ? 0x78 : 0;
+}
+
+/* Adds a document to the shell's recent documents folder: a shell link (.lnk, the shell link
+ * binary format) named after the file, pointing at its local path. The path is a string as the
+ * others (SHARD_PATHA 2, SHARD_PATHW 3: Mono hands VB's strings over as UTF-8 with either); a
+ * missing file adds nothing. */
+void SHAddToRecentDocs(int flags, const char *data)
+{
+    static const unsigned char clsid[16] = { 1, 0x14, 2, 0, 0, 0, 0, 0, 0xC0, 0, 0, 0, 0, 0, 0, 0x46 };
+    char *path, *target, folder[2048], link[4096], *name;
+    unsigned char header[0x4C] = { 0x4C };
+    int32_t field[12] = { 0 }, info = 0x1C + 17, length;
+    struct stat status;
+    FILE *f;
+    if (!data || (flags != 2 && flags != 3)) return;
+    path = unix_path(data);
+    target = realpath(path, NULL);
+    free(path);
+    if (!target || stat(target, &status) != 0 || !(name = strrchr(target, '/')) || !name[1]) { free(target); return; }
+    SHGetFolderPathA(0, 8, 0, 0, folder);
+    snprintf(link, sizeof link, "%s/%s.lnk", folder, name + 1);
+    length = strlen(target) + 1;
+    /* Header: its size, the class id, HasLinkInfo, the file attributes and ShowCommand normal. */
+    memcpy(header + 4, clsid, 16);
+    header[0x14] = 2;
+    header[0x18] = S_ISDIR(status.st_mode) ? 0x10 : 0x20;
+    header[0x3C] = 1;
+    /* LinkInfo: its size, header size, VolumeIDAndLocalBasePath, the offsets of the volume id,
+     * the local base path and the (empty) common path suffix; a fixed drive without a label. */
+    field[0] = info + length + 1;
+    field[1] = 0x1C;
+    field[2] = 1;
+    field[3] = 0x1C;
+    field[4] = info;
+    field[6] = info + length;
+    field[7] = 17;
+    field[8] = 3;
+    field[10] = 0x10;
+    if ((f = fopen(link, "wb"))) {
+        fwrite(header, 1, sizeof header, f);
+        fwrite(field, 1, info, f);
+        fwrite(target, 1, length, f);
+        fwrite("\0\0\0\0\0", 1, 5, f);
+        fclose(f);
+    }
+    free(target);
 }
 
 /* ---- COM and OLE: there is none here, so each call fails with E_NOTIMPL and no object (the

@@ -117,7 +117,9 @@ Partial Public Class ProgramDriver
 
     ''' <summary>
     ''' Runs the command of the tool key as a click on the tool does; a file dialog that it shows
-    ''' is answered with fileAnswer.
+    ''' is answered with fileAnswer. A structure that it opens has its recent documents read in
+    ''' the background, which a user's next click comes after: a document opened while they are
+    ''' read is not kept in them.
     ''' </summary>
     Public Sub DoCommand(ByVal key As String, Optional ByVal fileAnswer As String = Nothing)
         myFileAnswer = fileAnswer
@@ -125,6 +127,10 @@ Partial Public Class ProgramDriver
                            Manager.Menus.DoCommand(key, True)
                            Return True
                        End Function)
+        Dim until As Date = Date.Now.AddSeconds(10)
+        While Manager IsNot Nothing AndAlso OnWindowThread(Function() Manager.DocOperations.DocListManager.CommonHistoryListAsyncWaiting) AndAlso Date.Now < until
+            Threading.Thread.Sleep(100)
+        End While
     End Sub
 
     ''' <summary>
@@ -341,5 +347,28 @@ Public MustInherit Class ProgramTests
         Dim folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
         Directory.CreateDirectory(folder)
         Return folder
+    End Function
+
+    ''' <summary>
+    ''' Does the work with a desktop opener (xdg-open) that notes what it was given; that, or ""
+    ''' when it was not called within 10 s.
+    ''' </summary>
+    Protected Shared Function ShownByOpener(ByVal work As Action) As String
+        Dim folder As String = NewFolder()
+        Dim shown As String = Path.Combine(folder, "shown.txt")
+        File.WriteAllText(Path.Combine(folder, "xdg-open"), "#!/bin/sh" & vbLf & "echo ""$1"" > """ & shown & """" & vbLf)
+        Diagnostics.Process.Start("chmod", "+x """ & Path.Combine(folder, "xdg-open") & """").WaitForExit()
+        Dim searchPath As String = Environment.GetEnvironmentVariable("PATH")
+        Environment.SetEnvironmentVariable("PATH", folder & Path.PathSeparator & searchPath)
+        Try
+            work()
+            Dim until As Date = Date.Now.AddSeconds(10)
+            While Not File.Exists(shown) AndAlso Date.Now < until
+                Threading.Thread.Sleep(200)
+            End While
+            Return If(File.Exists(shown), File.ReadAllText(shown).Trim(), "")
+        Finally
+            Environment.SetEnvironmentVariable("PATH", searchPath)
+        End Try
     End Function
 End Class
