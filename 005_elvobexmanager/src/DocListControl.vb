@@ -403,6 +403,13 @@ Partial Friend Class DocListControl : Inherits elvobex.manager.controls.DbListCo
     End Sub
 
     ''' <summary>
+    ''' A row is a node the document hangs under: the list's own document is shown.
+    ''' </summary>
+    Public Overrides Sub DoLocateInBrowser()
+        If myDocInfo IsNot Nothing Then mm.DocOperations.LocateDocInBrowser(CType(myDocInfo.GetResolvedDi(), DocInfoManager))
+    End Sub
+
+    ''' <summary>
     ''' The list's popup has no Open command to name: its tools follow the selection only.
     ''' </summary>
     Protected Overrides Sub OnContextMenu(ByVal e As Infragistics.Win.UltraWinToolbars.BeforeToolDropdownEventArgs)

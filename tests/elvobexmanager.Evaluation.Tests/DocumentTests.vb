@@ -51,6 +51,23 @@ Public Class DocumentTests
         Return structurePath
     End Function
 
+    ''' <summary>
+    ''' A new structure with a new file attached to its node and linked under its root too, the
+    ''' document list of the file shown; the file's folder as the program has it.
+    ''' </summary>
+    Private Function DocListOfAFileOnTwoNodes(ByVal name As String) As String
+        NewStructure()
+        Program.DoCommand("ID_ItemFileAttach", NewFile(name))
+        Dim folder As String = Path.GetDirectoryName(Native(Program.CurrentDocPath()))
+        Program.SelectNode("Structure", name)
+        Program.DoCommand("ID_Copy")
+        Program.SelectNode("Structure")
+        Program.DoCommand("ID_LinkNodesSub")
+        Program.SelectNode("Structure", name)
+        Program.DoCommand("ID_ManageDocument")
+        Return folder
+    End Function
+
     <Fact>
     Public Sub AttachedFileIsFoundOnTheNodeAfterReopening()
         Dim structurePath As String = NewStructure()
@@ -263,20 +280,41 @@ Public Class DocumentTests
 
     <Fact>
     Public Sub TheDocListIsShownAndReadAgainAfterAnotherTab()
-        NewStructure()
-        Program.DoCommand("ID_ItemFileAttach", NewFile("budget.txt"))
-        Program.SelectNode("Structure", "budget.txt")
-        Program.DoCommand("ID_Copy")
-        Program.SelectNode("Structure")
-        Program.DoCommand("ID_LinkNodesSub")
-        Program.SelectNode("Structure", "budget.txt")
-        Program.DoCommand("ID_ManageDocument")
+        DocListOfAFileOnTwoNodes("budget.txt")
         Assert.Equal({"Structure", "Structure"}, Program.GroupedListRows())
         Program.ShowListTab("Structure")
         Program.DoCommand("ID_NodeDelete")
         Program.SelectNode("Structure", "budget.txt")
         Program.DoCommand("ID_ManageDocument")
         Assert.Equal({"Structure"}, Program.GroupedListRows())
+    End Sub
+
+    <Fact>
+    Public Sub ShowInFileManagerInTheDocListShowsTheFolderOfItsDocument()
+        Dim folder As String = DocListOfAFileOnTwoNodes("survey.txt")
+        Assert.Equal(folder, ShownByOpener(Sub() Program.DoCommand("ListExplorer")))
+    End Sub
+
+    <Fact>
+    Public Sub TheOpenedDocumentsAreRecentAgainWhenTheStructureIsOpenedAgain()
+        ' The shell names a recent document's link after the file: names of this run alone.
+        Dim names As String() = {"agenda " & Path.GetRandomFileName() & ".txt", "minutes " & Path.GetRandomFileName() & ".txt"}
+        Dim structurePath As String = NewStructure()
+        FastAttachFiles(names(0), names(1))
+        For Each title As String In names
+            Program.SelectListRows(title)
+            Program.DoCommand("ID_ItemFileOpen")
+        Next
+        Program.DoCommand("ID_Close")
+        Program.DoCommand("ID_Open", structurePath)
+        ' The program reads the recent documents again in the background.
+        Dim until As Date = Date.Now.AddSeconds(10)
+        Dim recent As String() = Program.RecentDocs()
+        While recent.Length < 2 AndAlso Date.Now < until
+            Threading.Thread.Sleep(200)
+            recent = Program.RecentDocs()
+        End While
+        Assert.Equal(names.Reverse(), recent.Take(2).Select(Function(t) Path.GetFileName(t)))
     End Sub
 
     <Fact>

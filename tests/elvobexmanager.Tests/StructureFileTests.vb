@@ -72,26 +72,12 @@ Public Class StructureFileTests
 
     <Fact>
     Public Sub OpenBackupFolderShowsTheFolder()
-        ' The desktop's opener (xdg-open) shows the folder; here one that notes what it was given.
-        Dim shown As String = Path.Combine(Folder, "shown.txt")
-        File.WriteAllText(Path.Combine(Folder, "xdg-open"), "#!/bin/sh" & vbLf & "echo ""$1"" > """ & shown & """" & vbLf)
-        Diagnostics.Process.Start("chmod", "+x """ & Path.Combine(Folder, "xdg-open") & """").WaitForExit()
-        Dim searchPath As String = Environment.GetEnvironmentVariable("PATH")
-        Environment.SetEnvironmentVariable("PATH", Folder & Path.PathSeparator & searchPath)
-        Try
-            Dim backups As String = Path.Combine(Folder, "Backups")
-            Directory.CreateDirectory(backups)
-            Program.SetBackupFolder(backups, False)
-            NewStructure("Shown")
-            Program.DoCommand("ID_OpenBackupFolder")
-            Dim until As Date = Date.Now.AddSeconds(10)
-            While Not File.Exists(shown) AndAlso Date.Now < until
-                Threading.Thread.Sleep(200)
-            End While
-            Assert.Equal(backups, File.ReadAllText(shown).Trim())
-        Finally
-            Environment.SetEnvironmentVariable("PATH", searchPath)
-        End Try
+        ' The desktop's opener (xdg-open) shows the folder.
+        Dim backups As String = Path.Combine(Folder, "Backups")
+        Directory.CreateDirectory(backups)
+        Program.SetBackupFolder(backups, False)
+        NewStructure("Shown")
+        Assert.Equal(backups, ShownByOpener(Sub() Program.DoCommand("ID_OpenBackupFolder")))
     End Sub
 
     <Fact>

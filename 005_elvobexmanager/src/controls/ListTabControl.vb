@@ -366,6 +366,7 @@ Friend Class ListTabControl
     ''' </summary>
     Public Sub DoShowTabTemp(ByVal key As String)
         If Not TabLists.ContainsKey(key) Then Return
+        mm.EnsureListVisible1()
         If Not IsTabShown(key) Then
             SetTabVisible(key, True)
             TempTabKey = key
@@ -439,6 +440,7 @@ Friend Class ListTabControl
             DoShowTabTemp(key)
             Return CType(TabLists(key), DocListControl)
         End If
+        mm.EnsureListVisible1()
         DocListCount += 1
         Dim docList As New DocListControl
         docList.SharedItemsOnly = key = "SharedNodes"

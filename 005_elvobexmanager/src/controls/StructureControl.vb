@@ -1377,6 +1377,7 @@ Friend Class StructureControl
     ''' </summary>
     Public Sub DoSearch(ByVal quick As Boolean, ByVal inBranch As Boolean)
         Try
+            mm.EnsureListVisible1()
             Dim list As SearchListControl = TryCast(mm.Form.ActiveListControl, SearchListControl)
             If list Is Nothing OrElse list.SearchControl.SearchPerformed Then list = AddSearchTab()
             With list.SearchControl

@@ -381,7 +381,7 @@ Partial Class frmExport
         'ToolTip1
         '
         Me.ToolTip1.AutomaticDelay = 0
-        Me.ToolTip1.AutoPopDelay = 0
+        Me.ToolTip1.AutoPopDelay = 32767
         Me.ToolTip1.InitialDelay = 0
         Me.ToolTip1.ReshowDelay = 3000
         '
