@@ -307,14 +307,7 @@ Public Class DocumentTests
         Next
         Program.DoCommand("ID_Close")
         Program.DoCommand("ID_Open", structurePath)
-        ' The program reads the recent documents again in the background.
-        Dim until As Date = Date.Now.AddSeconds(10)
-        Dim recent As String() = Program.RecentDocs()
-        While recent.Length < 2 AndAlso Date.Now < until
-            Threading.Thread.Sleep(200)
-            recent = Program.RecentDocs()
-        End While
-        Assert.Equal(names.Reverse(), recent.Take(2).Select(Function(t) Path.GetFileName(t)))
+        Assert.Equal(names.Reverse(), Program.RecentDocs().Take(2).Select(Function(t) Path.GetFileName(t)))
     End Sub
 
     <Fact>
