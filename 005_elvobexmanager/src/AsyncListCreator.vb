@@ -75,11 +75,15 @@ Friend Class AsyncListCreator
         dlm.AttachUiManager.IndicateAsyncWaiting()
         StartWorker(Sub()
                         Dim list As DocInfoList = ReadRecentDocs()
-                        Dim uiList As New DocInfoList
-                        For Each di As DocInfoManager In list
-                            uiList.Add(di.CreateClone(False))
-                        Next
                         mm.Form.BeginInvoke(New Util.ParameterlessDelegate(Sub()
+                                                                               ' The attach box holds a document of the document folder relative, as
+                                                                               ' AddToMemoryList hands it one (the folder is known once the structure is open).
+                                                                               Dim uiList As New DocInfoList
+                                                                               For Each di As DocInfoManager In list
+                                                                                   Dim uiDi As DocInfoManager = CType(di.CreateClone(False), DocInfoManager)
+                                                                                   uiDi.NormalizeBasePath()
+                                                                                   uiList.Add(uiDi)
+                                                                               Next
                                                                                dlm.CommonHistoryList = list
                                                                                dlm.AttachUiManager.DocHistory = uiList
                                                                                dlm.NotifyAsyncDataComplete(generation, True)

@@ -248,8 +248,9 @@ Partial Friend Class DocListControl : Inherits elvobex.manager.controls.DbListCo
             mm.ActiveStructureControl.LocateNode(CStr(nodeId), True, Nothing)
         End If
         ' Go to node takes each row that can be located, as in the search list (reading the row set
-        ' its reason reHasOriginal by the record's original document).
-        mm.Menus.EnableTools(New EnableReasonEnum() {EnableReasonEnum.reIsManagerNode, EnableReasonEnum.reHasOriginal}, locEnabled)
+        ' its reason reHasOriginal by the record's original document); a list read again behind another
+        ' tab leaves the reasons to that tab's list.
+        If mm.Form.ActiveListControl Is Me Then mm.Menus.EnableTools(New EnableReasonEnum() {EnableReasonEnum.reIsManagerNode, EnableReasonEnum.reHasOriginal}, locEnabled)
 
         ' Deleting the file and editing files exclude each other, depending on DocType. myDocInfo
         ' must be set before any row is activated.
@@ -403,10 +404,16 @@ Partial Friend Class DocListControl : Inherits elvobex.manager.controls.DbListCo
     End Sub
 
     ''' <summary>
-    ''' A row is a node the document hangs under: the list's own document is shown.
+    ''' A row is a node the document hangs under: the list's own document is opened or shown.
     ''' </summary>
-    Public Overrides Sub DoLocateInBrowser()
-        If myDocInfo IsNot Nothing Then mm.DocOperations.LocateDocInBrowser(CType(myDocInfo.GetResolvedDi(), DocInfoManager))
+    Protected Overrides Sub OpenAttachedDoc(ByVal row As UltraGridRow, ByVal bResolveSoftlink As Boolean, ByVal browser As Boolean, ByVal useDefaultAction As Boolean)
+        If myDocInfo Is Nothing Then Return
+        Dim di As DocInfoManager = CType(myDocInfo.GetResolvedDi(), DocInfoManager)
+        If browser Then
+            mm.DocOperations.LocateDocInBrowser(di)
+        Else
+            mm.DocOperations.OpenDoc(di, useDefaultAction)
+        End If
     End Sub
 
     ''' <summary>

@@ -354,9 +354,9 @@ int SHFileOperation(struct shfileop *op)
 }
 
 /* Adds a document to the shell's recent documents folder: a shell link (.lnk, the shell link
- * binary format) named after the file, pointing at its local path. The path is a string as the
- * others (SHARD_PATHA 2, SHARD_PATHW 3: Mono hands VB's strings over as UTF-8 with either); a
- * missing file adds nothing. */
+ * binary format) named after the file, pointing at the path as it was handed (the program reads
+ * it back and compares it with its own). The path is a string as the others (SHARD_PATHA 2,
+ * SHARD_PATHW 3: Mono hands VB's strings over as UTF-8 with either); a missing file adds nothing. */
 void SHAddToRecentDocs(int flags, const char *data)
 {
     static const unsigned char clsid[16] = { 1, 0x14, 2, 0, 0, 0, 0, 0, 0xC0, 0, 0, 0, 0, 0, 0, 0x46 };
@@ -372,7 +372,7 @@ void SHAddToRecentDocs(int flags, const char *data)
     if (!target || stat(target, &status) != 0 || !(name = strrchr(target, '/')) || !name[1]) { free(target); return; }
     SHGetFolderPathA(0, 8, 0, 0, folder);
     snprintf(link, sizeof link, "%s/%s.lnk", folder, name + 1);
-    length = strlen(target) + 1;
+    length = strlen(data) + 1;
     /* Header: its size, the class id, HasLinkInfo, the file attributes and ShowCommand normal. */
     memcpy(header + 4, clsid, 16);
     header[0x14] = 2;
@@ -392,7 +392,7 @@ void SHAddToRecentDocs(int flags, const char *data)
     if ((f = fopen(link, "wb"))) {
         fwrite(header, 1, sizeof header, f);
         fwrite(field, 1, info, f);
-        fwrite(target, 1, length, f);
+        fwrite(data, 1, length, f);
         fwrite("\0\0\0\0\0", 1, 5, f);
         fclose(f);
     }

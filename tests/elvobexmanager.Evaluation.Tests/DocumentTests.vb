@@ -405,4 +405,70 @@ Public Class DocumentTests
         Program.ShowListTab("FileInbox", True)
         Assert.Contains("copy.txt", Program.ListRowsWith("copy.txt"))
     End Sub
+
+    <Fact>
+    Public Sub WhereAttachedStaysEnabledInTheStructureListWhenTheDocListTabIsHidden()
+        DocListOfAFileOnTwoNodes("index.txt")
+        Program.ClickTool("ID_VwDocList")
+        Program.ShowListTab("Structure")
+        Program.ClickTool("ID_VwDocList")
+        Program.SelectNode("Structure", "index.txt")
+        Assert.True(Program.IsEnabled("ID_ManageDocument"))
+    End Sub
+
+    <Fact>
+    Public Sub ADocumentOpenedInTheSessionStandsOnceInTheHistory()
+        ' The shell names a recent document's link after the file: a name of this run alone.
+        Dim name As String = "letter " & Path.GetRandomFileName() & ".txt"
+        NewStructure()
+        Program.DoCommand("ID_ItemFileAttach", NewFile(name))
+        Program.DoCommand("ID_ItemFileOpen")
+        Program.ShowListTab("History")
+        ' The program reads the link that the open wrote once the folder tells of it.
+        Dim until As Date = Date.Now.AddSeconds(3)
+        While Program.ListRowsWith(name).Count(Function(t) t = name) < 2 AndAlso Date.Now < until
+            Threading.Thread.Sleep(200)
+        End While
+        Assert.Equal(1, Program.ListRows().Count(Function(t) t = name))
+    End Sub
+
+    <Fact>
+    Public Sub ARecentDocumentReadAtTheOpeningIsFastAttachedAsTheSameDocument()
+        Dim name As String = "ledger " & Path.GetRandomFileName() & ".txt"
+        Dim structurePath As String = NewStructure()
+        Program.DoCommand("ID_ItemFileAttach", NewFile(name))
+        Program.DoCommand("ID_ItemFileOpen")
+        Program.DoCommand("ID_Close")
+        Program.DoCommand("ID_Open", structurePath)
+        Program.SelectTreeNode(name)
+        Program.ChooseRecentDoc(name)
+        Program.DoCommand("ID_FastAttachList")
+        Program.SelectListRows(name)
+        Program.DoCommand("ID_ManageDocument")
+        Assert.Equal(2, Program.GroupedListRows().Length)
+    End Sub
+
+    <Fact>
+    Public Sub OpenInTheDocListOpensItsDocument()
+        Dim folder As String = DocListOfAFileOnTwoNodes("review.txt")
+        Assert.Equal(Path.Combine(folder, "review.txt"), ShownByOpener(Sub() Program.DoCommand("ID_ItemFileOpen")))
+    End Sub
+
+    <Fact>
+    Public Sub AttachInTheHistoryShownForAWhileLinksEachSelectedRow()
+        Dim structurePath As String = NewStructure()
+        FastAttachFiles("north.txt", "south.txt")
+        For Each title As String In {"north.txt", "south.txt"}
+            Program.SelectListRows(title)
+            Program.DoCommand("ID_ItemFileOpen")
+        Next
+        ' Opened again, the history holds what the recent documents' folder holds.
+        Program.DoCommand("ID_Close")
+        Program.DoCommand("ID_Open", structurePath)
+        Program.SelectTreeNode("New node")
+        Program.ShowListTab("History")
+        Program.SelectListRows("north.txt", "south.txt")
+        Program.DoCommand("ListAttach")
+        Assert.Equal(4, Program.ListRows().Count(Function(t) t = "north.txt" OrElse t = "south.txt"))
+    End Sub
 End Class

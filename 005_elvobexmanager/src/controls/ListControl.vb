@@ -935,7 +935,7 @@ Friend MustInherit Class ListControl
     ''' <summary>
     ''' Shows the document of the active row in its browser (folder, mail folder).
     ''' </summary>
-    Public Overridable Sub DoLocateInBrowser()
+    Public Sub DoLocateInBrowser()
         DoOpenAttachedDoc(True)
     End Sub
 

@@ -53,6 +53,10 @@ Friend Class ListTabControl
     ''' </summary>
     Protected TempTabKey As String
     ''' <summary>
+    ''' Set while a chosen tab's list is made the active one.
+    ''' </summary>
+    Protected ChoosingTab As Boolean
+    ''' <summary>
     ''' Set once the memory lists have got their toolbars and first (empty) lists.
     ''' </summary>
     Protected MemoryListsStarted As Boolean
@@ -256,10 +260,30 @@ Friend Class ListTabControl
     End Sub
 
     ''' <summary>
-    ''' Another tab was chosen: a tab shown only for a while is hidden again, and while a
-    ''' structure is open the new tab's list becomes the active one.
+    ''' Another tab was chosen: while a structure is open the new tab's list becomes the active
+    ''' one, and a tab shown only for a while is hidden again once the choice (and the command that
+    ''' made it) is over: the list left may still be read, and Mono's TabControl fails when a page
+    ''' is removed while it chooses a tab.
     ''' </summary>
     Private Sub ListTab_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles ListTab.SelectedIndexChanged
+        Dim outerChoice As Boolean = ChoosingTab
+        ChoosingTab = True
+        Try
+            If ListsActive Then SwitchActiveList(GetActiveList())
+        Catch ex As Exception
+            StructureOperations.HandleDBException(ex, mm)
+        Finally
+            ChoosingTab = outerChoice
+        End Try
+        If TempTabKey IsNot Nothing Then BeginInvoke(New MethodInvoker(AddressOf HideTempTab))
+    End Sub
+
+    ''' <summary>
+    ''' Hides the tab shown only for a while, unless it is the chosen one; not while a tab is being
+    ''' chosen (a list's activation lets messages through), whose end asks again.
+    ''' </summary>
+    Private Sub HideTempTab()
+        If ChoosingTab Then Return
         Try
             Dim selected As UltraTab = ListTab.SelectedTab
             If TempTabKey IsNot Nothing AndAlso (selected Is Nothing OrElse selected.Key <> TempTabKey) Then
@@ -267,7 +291,6 @@ Friend Class ListTabControl
                 TempTabKey = Nothing
                 If Not Options.VisibleTabs.ContainsKey(key) OrElse Not Options.VisibleTabs(key) Then SetTabVisible(key, False)
             End If
-            If ListsActive Then SwitchActiveList(GetActiveList())
         Catch ex As Exception
             StructureOperations.HandleDBException(ex, mm)
         End Try
@@ -290,9 +313,13 @@ Friend Class ListTabControl
         Dim tab As UltraTab = GetKeyedTab(key)
         If visible = ListTab.TabPages.Contains(tab.TabPage) Then Return
         If Not visible Then
-            ' Mono's TabControl keeps the index of a removed chosen tab (its focus messages fail).
-            If ListTab.SelectedTab Is tab Then ActivateStructureTab(False)
+            ' Mono's TabControl keeps the index of a removed chosen tab, and of a chosen tab after it,
+            ' while the page goes (its focus and paint messages fail): the structure tab is chosen
+            ' meanwhile.
+            Dim chosen As UltraTab = ListTab.SelectedTab
+            If chosen IsNot Nothing AndAlso ListTab.TabPages.IndexOf(chosen.TabPage) >= ListTab.TabPages.IndexOf(tab.TabPage) Then ActivateStructureTab(False)
             ListTab.TabPages.Remove(tab.TabPage)
+            If chosen IsNot tab AndAlso ListTab.SelectedTab IsNot chosen Then ListTab.SelectedTab = chosen
             Return
         End If
         Dim index As Integer = 0
