@@ -407,13 +407,7 @@ Partial Friend Class DocListControl : Inherits elvobex.manager.controls.DbListCo
     ''' A row is a node the document hangs under: the list's own document is opened or shown.
     ''' </summary>
     Protected Overrides Sub OpenAttachedDoc(ByVal row As UltraGridRow, ByVal bResolveSoftlink As Boolean, ByVal browser As Boolean, ByVal useDefaultAction As Boolean)
-        If myDocInfo Is Nothing Then Return
-        Dim di As DocInfoManager = CType(myDocInfo.GetResolvedDi(), DocInfoManager)
-        If browser Then
-            mm.DocOperations.LocateDocInBrowser(di)
-        Else
-            mm.DocOperations.OpenDoc(di, useDefaultAction)
-        End If
+        OpenDocument(myDocInfo, bResolveSoftlink, browser, useDefaultAction)
     End Sub
 
     ''' <summary>

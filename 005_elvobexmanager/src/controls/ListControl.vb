@@ -913,7 +913,13 @@ Friend MustInherit Class ListControl
     ''' says so.
     ''' </summary>
     Protected Overridable Sub OpenAttachedDoc(ByVal row As UltraGridRow, ByVal bResolveSoftlink As Boolean, ByVal browser As Boolean, ByVal useDefaultAction As Boolean)
-        Dim di As DocInfoManager = GetDI(row)
+        OpenDocument(GetDI(row), bResolveSoftlink, browser, useDefaultAction)
+    End Sub
+
+    ''' <summary>
+    ''' Opens a document (Nothing: none) as OpenAttachedDoc opens a row's.
+    ''' </summary>
+    Protected Sub OpenDocument(ByVal di As DocInfoManager, ByVal bResolveSoftlink As Boolean, ByVal browser As Boolean, ByVal useDefaultAction As Boolean)
         If di Is Nothing Then Return
         If bResolveSoftlink Then di = CType(di.GetResolvedDi(), DocInfoManager)
         If browser Then
