@@ -4,7 +4,7 @@ Imports elvobex.manager.controls
 
 ''' <summary>
 ''' Watches, while a structure is open, the folders behind the memory lists: the recent
-''' documents (a new shortcut there goes into the history) and the file and mail inboxes (a
+''' documents (a new or rewritten shortcut there goes into the history) and the file and mail inboxes (a
 ''' change there refreshes the inbox's list). Stop and Resume pause it while the program changes
 ''' these folders itself; pauses nest.
 ''' </summary>
@@ -57,6 +57,8 @@ Friend Class Heartbeat
             AddHandler w.Created, handler
             AddHandler w.Deleted, handler
             AddHandler w.Renamed, AddressOf Watcher_Renamed
+            ' A shortcut written again (a recent document opened again) is taken as a new one.
+            If filter = "*.lnk" Then AddHandler w.Changed, handler
             w.EnableRaisingEvents = True
             Watchers.Add(w)
         Catch ex As Exception

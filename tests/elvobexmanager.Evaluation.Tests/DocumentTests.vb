@@ -433,6 +433,26 @@ Public Class DocumentTests
     End Sub
 
     <Fact>
+    Public Sub ARecentDocumentOpenedAgainIsRemovedFromTheRecentDocuments()
+        Dim name As String = "notice " & Path.GetRandomFileName() & ".txt"
+        Dim structurePath As String = NewStructure()
+        Program.DoCommand("ID_ItemFileAttach", NewFile(name))
+        Program.DoCommand("ID_ItemFileOpen")
+        Program.DoCommand("ID_Close")
+        Program.DoCommand("ID_Open", structurePath)
+        Program.SelectTreeNode(name)
+        Program.DoCommand("ID_ItemFileOpen")
+        ' The program reads the link written again once the folder tells of it.
+        Threading.Thread.Sleep(1000)
+        Program.ShowListTab("History")
+        Program.SelectListRows(name)
+        Program.DoCommandAnswering("ListRemoveHistoryEntry", "Yes")
+        Program.DoCommand("ID_Close")
+        Program.DoCommand("ID_Open", structurePath)
+        Assert.DoesNotContain(Program.RecentDocs(), Function(t) t.Contains(name))
+    End Sub
+
+    <Fact>
     Public Sub ARecentDocumentReadAtTheOpeningIsFastAttachedAsTheSameDocument()
         Dim name As String = "ledger " & Path.GetRandomFileName() & ".txt"
         Dim structurePath As String = NewStructure()

@@ -62,6 +62,27 @@ Public Class ListTests
     End Sub
 
     <Fact>
+    Public Sub TheHistoryShownFromTheSearchTabBesideTheStructureTabIsTheActiveList()
+        NewStructure()
+        Program.Search("node")
+        Program.ShowListTab("History")
+        Assert.True(Program.IsToolbarShown("IntMruBar"))
+    End Sub
+
+    <Fact>
+    Public Sub ClosingTheMiddleAndThenTheChosenSearchTabLeavesTheFirstWithItsHits()
+        NewStructure()
+        For Each text As String In {"New", "node", "Structure"}
+            Program.Search(text)
+        Next
+        Program.CloseListTab("""node""")
+        Program.CloseListTab("""Structure""")
+        Assert.Equal("Structure", Program.ActiveListTab())
+        Program.ShowListTab("""New"" (1)")
+        Assert.Equal({"New node"}, Program.ListRows())
+    End Sub
+
+    <Fact>
     Public Sub GoToNodeFromASearchHitShownAgainShowsItsNodeWithItsList()
         NewStructure()
         Dim target As String = Path.Combine(NewFolder(), "target.txt")

@@ -39,6 +39,21 @@ Partial Public Class ProgramDriver
                        End Function)
     End Sub
 
+    ''' <summary>Presses the close button of the list tab whose caption holds text, as a click on it does.</summary>
+    Public Sub CloseListTab(ByVal text As String)
+        OnWindowThread(Function()
+                           Dim tabs As TabControl = Manager.Form.ListTabControl.ListTab
+                           Dim bounds As Rectangle = tabs.GetTabRect(tabs.TabPages.IndexOf(tabs.TabPages.Cast(Of TabPage).First(Function(p) p.Text.Contains(text))))
+                           Raise(tabs, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, bounds.Right - 5, bounds.Y + bounds.Height \ 2, 0))
+                           Return True
+                       End Function)
+    End Sub
+
+    ''' <summary>Whether the toolbar of that key is shown (a list shows its own while it is the active one).</summary>
+    Public Function IsToolbarShown(ByVal key As String) As Boolean
+        Return OnWindowThread(Function() Manager.Form.ToolBars.Toolbars(key).Visible)
+    End Function
+
     ''' <summary>Whether the tool of that key is enabled, as its menu entries and buttons show it.</summary>
     Public Function IsEnabled(ByVal key As String) As Boolean
         Return OnWindowThread(Function() Manager.Menus.IsEnabled(key))

@@ -65,6 +65,7 @@ Friend Class ListTabControl
     Public Sub New()
         MyBase.New()
         ListTab.Dock = DockStyle.Fill
+        ListTab.CloseButtonLocation = TabCloseButtonLocation.Tab
         Controls.Add(ListTab)
         AddKeyedTab(StructureTabKey, "202", New SiblingListControl)
         AddKeyedTab("Explorer", "TabNameExplorer", New MemoryListControl(MemoryListControl.ListEnum.Explorer))
@@ -90,11 +91,13 @@ Friend Class ListTabControl
     End Sub
 
     ''' <summary>
-    ''' Makes a tab with its page holding the list, and adds it to the tabs.
+    ''' Makes a tab with its page holding the list, and adds it to the tabs; it has a close button
+    ''' when the list asks for one.
     ''' </summary>
-    Protected Function MakeTab(ByVal key As String, ByVal list As ListControl) As UltraTab
+    Friend Function MakeTab(ByVal key As String, ByVal list As ListControl) As UltraTab
         Dim tab As New UltraTab
         tab.Key = key
+        tab.CloseButtonVisibility = If(list.HasCloseButton, TabCloseButtonVisibility.Always, TabCloseButtonVisibility.Never)
         tab.TabPage = New UltraTabPageControl
         list.Dock = DockStyle.Fill
         tab.TabPage.Controls.Add(list)
@@ -146,13 +149,7 @@ Friend Class ListTabControl
                 mm.Menus.EnableTools(EnableReasonEnum.reNode, True)
                 ActivateStructureTab(False)
                 For Each tab As UltraTab In OtherTabs()
-                    ListTab.TabPages.Remove(tab.TabPage)
-                    Dim list As ListControl = ListOf(tab)
-                    If list IsNot Nothing Then
-                        list.HandleEvent(ev)
-                        list.HandleEvent(New NfEvent(NfEvent.EventTypeEnum.FinishApp, mm))
-                    End If
-                    tab.TabPage.Dispose()
+                    CloseTab(tab, ev)
                 Next
         End Select
 
@@ -279,6 +276,31 @@ Friend Class ListTabControl
     End Sub
 
     ''' <summary>
+    ''' A tab's close button (a search tab's) was clicked: the tab goes as at FinishDB.
+    ''' </summary>
+    Private Sub ListTab_TabClosed(ByVal sender As Object, ByVal e As TabClosedEventArgs) Handles ListTab.TabClosed
+        Try
+            CloseTab(e.Tab, New NfEvent(NfEvent.EventTypeEnum.FinishDB, mm))
+        Catch ex As Exception
+            StructureOperations.HandleDBException(ex, mm)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Takes a tab made beside the keyed ones away; its list gets finishDB and FinishApp, and its
+    ''' page is disposed.
+    ''' </summary>
+    Protected Sub CloseTab(ByVal tab As UltraTab, ByVal finishDB As NfEvent)
+        ChangeTabs(tab, ListTab.TabPages.IndexOf(tab.TabPage), False)
+        Dim list As ListControl = ListOf(tab)
+        If list IsNot Nothing Then
+            list.HandleEvent(finishDB)
+            list.HandleEvent(New NfEvent(NfEvent.EventTypeEnum.FinishApp, mm))
+        End If
+        tab.TabPage.Dispose()
+    End Sub
+
+    ''' <summary>
     ''' Hides the tab shown only for a while, unless it is the chosen one; not while a tab is being
     ''' chosen (a list's activation lets messages through), whose end asks again.
     ''' </summary>
@@ -312,22 +334,30 @@ Friend Class ListTabControl
     Protected Sub SetTabVisible(ByVal key As String, ByVal visible As Boolean)
         Dim tab As UltraTab = GetKeyedTab(key)
         If visible = ListTab.TabPages.Contains(tab.TabPage) Then Return
-        If Not visible Then
-            ' Mono's TabControl keeps the index of a removed chosen tab, and of a chosen tab after it,
-            ' while the page goes (its focus and paint messages fail): the structure tab is chosen
-            ' meanwhile.
-            Dim chosen As UltraTab = ListTab.SelectedTab
-            If chosen IsNot Nothing AndAlso ListTab.TabPages.IndexOf(chosen.TabPage) >= ListTab.TabPages.IndexOf(tab.TabPage) Then ActivateStructureTab(False)
-            ListTab.TabPages.Remove(tab.TabPage)
-            If chosen IsNot tab AndAlso ListTab.SelectedTab IsNot chosen Then ListTab.SelectedTab = chosen
-            Return
-        End If
         Dim index As Integer = 0
         For Each other As UltraTab In KeyedTabs
             If other Is tab Then Exit For
             If ListTab.TabPages.Contains(other.TabPage) Then index += 1
         Next
-        ListTab.TabPages.Insert(index, tab.TabPage)
+        ChangeTabs(tab, index, visible)
+    End Sub
+
+    ''' <summary>
+    ''' Inserts a tab's page at index, or removes it; the chosen tab stays chosen. Mono's TabControl
+    ''' keeps its chosen index while a page comes or goes at or before the chosen tab: an inserted
+    ''' page would be chosen without a change (its page not shown, its list not active), so the
+    ''' former tab is chosen again; while a page goes its focus and paint messages fail, so the
+    ''' structure tab is chosen meanwhile.
+    ''' </summary>
+    Protected Sub ChangeTabs(ByVal tab As UltraTab, ByVal index As Integer, ByVal insert As Boolean)
+        Dim chosen As UltraTab = ListTab.SelectedTab
+        If insert Then
+            ListTab.TabPages.Insert(index, tab.TabPage)
+        Else
+            If chosen IsNot Nothing AndAlso ListTab.TabPages.IndexOf(chosen.TabPage) >= index Then ActivateStructureTab(False)
+            ListTab.TabPages.Remove(tab.TabPage)
+        End If
+        If chosen IsNot tab AndAlso ListTab.SelectedTab IsNot chosen Then ListTab.SelectedTab = chosen
     End Sub
 
     ''' <summary>

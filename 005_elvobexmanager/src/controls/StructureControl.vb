@@ -1399,21 +1399,13 @@ Friend Class StructureControl
         Dim search As New SearchControl
         Dim list As New SearchListControl
         search.Dock = DockStyle.Top
-        list.Dock = DockStyle.Fill
         list.SetSearchControl(search)
         search.SetListControl(list)
 
-        Dim tab As New UltraTab
-        tab.Key = "Search" & SearchTabCount
-        tab.TabPage = New UltraTabPageControl
         ' The list fills what the search panel above it leaves.
-        tab.TabPage.Controls.Add(list)
+        Dim tab As UltraTab = mm.Form.ListTabControl.MakeTab("Search" & SearchTabCount, list)
         tab.TabPage.Controls.Add(search)
         tab.Text = languages.Languages.GetString(711).Replace("&", "").Replace("...", "")
-        With mm.Form.ListTabControl.ListTab
-            .Controls.Add(tab.TabPage)
-            .Tabs.AddRange(New UltraTab() {tab})
-        End With
         list.HandleEvent(New NfEvent(NfEvent.EventTypeEnum.StartApp, mm))
         list.HandleEvent(New NfEvent(NfEvent.EventTypeEnum.StartDB, mm))
         mm.Form.ListTabControl.ListTab.SelectedTab = tab
