@@ -70,6 +70,14 @@ Public Class ListTests
     End Sub
 
     <Fact>
+    Public Sub TheHistoryShownForAWhileGoesWhenTheRecentDocumentsAreShownForAWhile()
+        NewStructure()
+        Program.ShowListTab("History")
+        Program.ShowListTab("ExtHistory")
+        Assert.DoesNotContain(Program.ListTabs(), Function(t) t.StartsWith("History"))
+    End Sub
+
+    <Fact>
     Public Sub ClosingTheMiddleAndThenTheChosenSearchTabLeavesTheFirstWithItsHits()
         NewStructure()
         For Each text As String In {"New", "node", "Structure"}

@@ -49,6 +49,11 @@ Partial Public Class ProgramDriver
                        End Function)
     End Sub
 
+    ''' <summary>The captions of the list tabs shown, in their order.</summary>
+    Public Function ListTabs() As String()
+        Return OnWindowThread(Function() Manager.Form.ListTabControl.ListTab.TabPages.Cast(Of TabPage).Select(Function(p) p.Text).ToArray())
+    End Function
+
     ''' <summary>Whether the toolbar of that key is shown (a list shows its own while it is the active one).</summary>
     Public Function IsToolbarShown(ByVal key As String) As Boolean
         Return OnWindowThread(Function() Manager.Form.ToolBars.Toolbars(key).Visible)

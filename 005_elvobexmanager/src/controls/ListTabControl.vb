@@ -419,16 +419,17 @@ Friend Class ListTabControl
     End Sub
 
     ''' <summary>
-    ''' Shows the tab of the key for a while (also when it is hidden), and chooses it.
+    ''' Shows the tab of the key for a while (also when it is hidden), and chooses it; a tab shown
+    ''' for a while before goes, as when another tab is chosen.
     ''' </summary>
     Public Sub DoShowTabTemp(ByVal key As String)
         If Not TabLists.ContainsKey(key) Then Return
         mm.EnsureListVisible1()
-        If Not IsTabShown(key) Then
-            SetTabVisible(key, True)
-            TempTabKey = key
-        End If
+        Dim temporary As Boolean = Not IsTabShown(key)
+        If temporary Then SetTabVisible(key, True)
         ListTab.SelectedTab = GetKeyedTab(key)
+        HideTempTab()
+        If temporary Then TempTabKey = key
     End Sub
 
     ''' <summary>
