@@ -29,6 +29,20 @@ Public Class DocumentTests
         Return filePath.Replace("\", "/")
     End Function
 
+    ''' <summary>
+    ''' A new structure with a new file attached to its node and opened (a recent document), closed
+    ''' and opened again, the file's node selected; the structure's path.
+    ''' </summary>
+    Private Function RecentDocumentAfterReopening(ByVal name As String) As String
+        Dim structurePath As String = NewStructure()
+        Program.DoCommand("ID_ItemFileAttach", NewFile(name))
+        Program.DoCommand("ID_ItemFileOpen")
+        Program.DoCommand("ID_Close")
+        Program.DoCommand("ID_Open", structurePath)
+        Program.SelectTreeNode(name)
+        Return structurePath
+    End Function
+
     ''' <summary>Two new files of one folder attached under the selected node by the file box.</summary>
     Private Sub FastAttachFiles(ByVal first As String, ByVal second As String)
         Dim firstPath As String = NewFile(first)
@@ -435,12 +449,7 @@ Public Class DocumentTests
     <Fact>
     Public Sub ARecentDocumentOpenedAgainIsRemovedFromTheRecentDocuments()
         Dim name As String = "notice " & Path.GetRandomFileName() & ".txt"
-        Dim structurePath As String = NewStructure()
-        Program.DoCommand("ID_ItemFileAttach", NewFile(name))
-        Program.DoCommand("ID_ItemFileOpen")
-        Program.DoCommand("ID_Close")
-        Program.DoCommand("ID_Open", structurePath)
-        Program.SelectTreeNode(name)
+        Dim structurePath As String = RecentDocumentAfterReopening(name)
         Program.DoCommand("ID_ItemFileOpen")
         ' The program reads the link written again once the folder tells of it.
         Threading.Thread.Sleep(1000)
@@ -455,12 +464,7 @@ Public Class DocumentTests
     <Fact>
     Public Sub ARecentDocumentReadAtTheOpeningIsFastAttachedAsTheSameDocument()
         Dim name As String = "ledger " & Path.GetRandomFileName() & ".txt"
-        Dim structurePath As String = NewStructure()
-        Program.DoCommand("ID_ItemFileAttach", NewFile(name))
-        Program.DoCommand("ID_ItemFileOpen")
-        Program.DoCommand("ID_Close")
-        Program.DoCommand("ID_Open", structurePath)
-        Program.SelectTreeNode(name)
+        RecentDocumentAfterReopening(name)
         Program.ChooseRecentDoc(name)
         Program.DoCommand("ID_FastAttachList")
         Program.SelectListRows(name)
