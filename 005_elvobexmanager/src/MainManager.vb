@@ -347,7 +347,9 @@ Partial Friend Class MainManager
 
 			If HasGui Then AppMain.Hub.AddMRUItem(poi, db.GetTitle(), False)
 
-			If Not movedOldLocation Then
+			' A structure opened as new gets its first location from FinishNew, which opens it while it
+			' still has its source's ID.
+			If Not movedOldLocation And Not poi.IsNew Then
 				ProjectOpts.LastKnownLocation = New MRUManager.MruEntry(poi, db.GetTitle).ToString
 				ProjectOpts.WriteOptions()
 			End If

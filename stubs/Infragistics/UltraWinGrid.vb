@@ -1494,6 +1494,22 @@ Namespace Infragistics.Win.UltraWinGrid
             If row IsNot Nothing Then BeginInvoke(New MethodInvoker(Sub() ActivateCell(row, Nothing)))
         End Sub
 
+        ''' <summary>
+        ''' Mono's grid binds anew when its binding context changes (its tab page taken away) and makes
+        ''' its first row current; the active row stays, and no row is activated.
+        ''' </summary>
+        Protected Overrides Sub OnBindingContextChanged(ByVal e As EventArgs)
+            Dim wasRefreshing As Boolean = refreshing
+            Dim address As Point = CurrentCellAddress
+            refreshing = True
+            Try
+                MyBase.OnBindingContextChanged(e)
+                If address.Y >= 0 AndAlso address.Y < MyBase.Rows.Count AndAlso address <> CurrentCellAddress Then CurrentCell = MyBase.Rows(address.Y).Cells(address.X)
+            Finally
+                refreshing = wasRefreshing
+            End Try
+        End Sub
+
         Friend Function SelectedRowList() As List(Of UltraGridRow)
             Dim list As New List(Of UltraGridRow)
             For i As Integer = 0 To Math.Min(shown.Count, MyBase.Rows.Count) - 1

@@ -204,6 +204,19 @@ Public Class DocumentTests
     End Sub
 
     <Fact>
+    Public Sub TheAttachBoxUsedFromASearchTabLeavesTheStructureTabWithAnActiveRow()
+        NewStructure()
+        Program.DoCommand("ID_FastAttachFileBox", NewFile("leaves.txt"))
+        Program.SelectNode("Structure")
+        Program.Search("leaves")
+        Program.SelectListRows("leaves.txt")
+        Program.DoCommand("ID_Multilink")
+        Program.LinkInAttachBox("Structure")
+        Program.ShowListTab("Structure")
+        Assert.NotEqual(0, Program.ActiveListNodeID())
+    End Sub
+
+    <Fact>
     Public Sub TheHoverButtonOfAnOpenStructureOpensTheAttachBox()
         NewStructure()
         Assert.True(Program.ClickHoverButton())

@@ -91,6 +91,19 @@ Public Class ListTests
     End Sub
 
     <Fact>
+    Public Sub ClosingASearchTabLeavesTheTreeOnItsNode()
+        NewStructure()
+        Dim hit As String = Path.Combine(NewFolder(), "hit.txt")
+        File.WriteAllText(hit, "")
+        Program.DoCommand("ID_FastAttachFileBox", hit)
+        Program.Search("hit")
+        Program.ShowListTab("Structure")
+        Program.SelectNode("Structure")
+        Program.CloseListTab("""hit""")
+        Assert.Equal("Structure", Program.ActiveNodeText())
+    End Sub
+
+    <Fact>
     Public Sub GoToNodeFromASearchHitShownAgainShowsItsNodeWithItsList()
         NewStructure()
         Dim target As String = Path.Combine(NewFolder(), "target.txt")

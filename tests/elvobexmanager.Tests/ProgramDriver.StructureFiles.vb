@@ -5,6 +5,11 @@ Partial Public Class ProgramDriver
         Return OnWindowThread(Function() Manager.db.DBFile)
     End Function
 
+    ''' <summary>The structure ID of the structure open in the active window.</summary>
+    Public Function StructureID() As String
+        Return OnWindowThread(Function() Manager.db.GetProjectID())
+    End Function
+
     ''' <summary>The caption of the active window.</summary>
     Public Function WindowCaption() As String
         Return OnWindowThread(Function() Manager.Form.Text)

@@ -55,6 +55,20 @@ Public Class StructureFileTests
     End Sub
 
     <Fact>
+    Public Sub TheStructureIdOfTheOriginalOfASaveAsStillOpensTheOriginal()
+        Dim original As String = NewStructure("Original")
+        Dim id As String = Program.StructureID()
+        Program.DoCommand("ID_SaveAs", Path.Combine(Folder, "Copy.nf4"))
+        Program.DoCommand("ID_Close")
+        Program.DdeExecute("cmd=open;struct=" & id)
+        Dim until As Date = Date.Now.AddSeconds(30)
+        While Not Program.IsStructureOpen() AndAlso Date.Now < until
+            Threading.Thread.Sleep(300)
+        End While
+        Assert.Equal(original, Program.StructureFile())
+    End Sub
+
+    <Fact>
     Public Sub BackupMadeOnCloseIsRestored()
         ' With the default option (no backup folder of its own) backups go to the temporary folder.
         Dim filePath As String = NewStructure("Backed up")

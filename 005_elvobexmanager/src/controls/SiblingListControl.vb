@@ -407,8 +407,10 @@ Partial Friend Class SiblingListControl
             ' fetch throws, it is not retried until the next node change.
             RefreshPending = False
             ' The fetch reads the rows anew; a requery still pending (a forced refresh of the node)
-            ' would read them once more and drop the selection queued for them (Go to node).
+            ' would read them once more and drop the selection queued for them (Go to node). Its
+            ' "use current" selection belonged to the rows of the former node and goes too.
             RequeryPending = False
+            If SelectionQueued AndAlso QueuedSelectionInfo.UseCurrent Then QueuedSelectionInfo = Nothing
             Try
                 ' this is where the automatic regular source refresh takes place
                 WriteCursor.FetchChildren(myNodeID, True, Nothing, False, Not GlobalDeclarations.Options.ShowNodesInListView, (myNodeID <> mm.db.TreeModel.RootID), False, GlobalDeclarations.Options.ShowNodesInListView)
