@@ -1495,16 +1495,14 @@ Namespace Infragistics.Win.UltraWinGrid
         End Sub
 
         ''' <summary>
-        ''' Mono's grid binds anew when its binding context changes (its tab page taken away) and makes
-        ''' its first row current; the active row stays, and no row is activated.
+        ''' Mono's grid binds anew when its binding context changes and makes its first row current;
+        ''' a grid taken off its form (its tab page taken away) activates no row then.
         ''' </summary>
         Protected Overrides Sub OnBindingContextChanged(ByVal e As EventArgs)
             Dim wasRefreshing As Boolean = refreshing
-            Dim address As Point = CurrentCellAddress
-            refreshing = True
+            refreshing = refreshing OrElse FindForm() Is Nothing
             Try
                 MyBase.OnBindingContextChanged(e)
-                If address.Y >= 0 AndAlso address.Y < MyBase.Rows.Count AndAlso address <> CurrentCellAddress Then CurrentCell = MyBase.Rows(address.Y).Cells(address.X)
             Finally
                 refreshing = wasRefreshing
             End Try
