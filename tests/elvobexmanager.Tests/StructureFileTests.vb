@@ -61,8 +61,9 @@ Public Class StructureFileTests
         Program.DoCommand("ID_SaveAs", Path.Combine(Folder, "Copy.nf4"))
         Program.DoCommand("ID_Close")
         Program.DdeExecute("cmd=open;struct=" & id)
+        ' The open runs on the window's thread after the command returns; the caption names it once it is done.
         Dim until As Date = Date.Now.AddSeconds(30)
-        While Not Program.IsStructureOpen() AndAlso Date.Now < until
+        While Not Program.WindowCaption().StartsWith("Original") AndAlso Date.Now < until
             Threading.Thread.Sleep(300)
         End While
         Assert.Equal(original, Program.StructureFile())
