@@ -20,6 +20,13 @@ Public Class ListTests
         Return filePath
     End Function
 
+    ''' <summary>A new empty file of that name attached under the selected node by the file box.</summary>
+    Private Sub FastAttachNewFile(ByVal name As String)
+        Dim filePath As String = Path.Combine(NewFolder(), name)
+        File.WriteAllText(filePath, "")
+        Program.DoCommand("ID_FastAttachFileBox", filePath)
+    End Sub
+
     <Fact>
     Public Sub NewListItemIsStoredInTheNodesList()
         Dim filePath As String = NewStructure()
@@ -93,9 +100,7 @@ Public Class ListTests
     <Fact>
     Public Sub ClosingASearchTabLeavesTheTreeOnItsNode()
         NewStructure()
-        Dim hit As String = Path.Combine(NewFolder(), "hit.txt")
-        File.WriteAllText(hit, "")
-        Program.DoCommand("ID_FastAttachFileBox", hit)
+        FastAttachNewFile("hit.txt")
         Program.Search("hit")
         Program.ShowListTab("Structure")
         Program.SelectNode("Structure")
@@ -106,9 +111,7 @@ Public Class ListTests
     <Fact>
     Public Sub GoToNodeFromASearchHitShownAgainShowsItsNodeWithItsList()
         NewStructure()
-        Dim target As String = Path.Combine(NewFolder(), "target.txt")
-        File.WriteAllText(target, "")
-        Program.DoCommand("ID_FastAttachFileBox", target)
+        FastAttachNewFile("target.txt")
         Program.SelectNode("Structure")
         Program.Search("target")
         Program.ClickListRow(0)
