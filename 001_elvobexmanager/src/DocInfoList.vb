@@ -11,12 +11,13 @@ Public Class DocInfoList
 		If dil Is Nothing Then Return True
 		If dil.Count < 2 Then Return True
 		Dim dim0 As DocInfoManagerBase = dil.Item(0)
-		' The reference folder comes from the first entry whatever its provider; only
+		' The reference folder comes from the first file-system entry; only
 		' file-system entries are compared with it, ignoring case.
-		Dim dir0 As String = IO.Path.GetDirectoryName(dim0.DocPath).ToLower
+		Dim dir0 As String = Nothing
 		Dim di As DocInfoManagerBase
 		For Each di In dil
 			If di.ProviderID <> GlobalDeclarations.ProviderEnum.FileSystemProvider Then Continue For
+			If dir0 Is Nothing Then dir0 = IO.Path.GetDirectoryName(di.DocPath).ToLower : Continue For
 			If IO.Path.GetDirectoryName(di.DocPath).ToLower <> dir0 Then Return False
 		Next
 		Return True
