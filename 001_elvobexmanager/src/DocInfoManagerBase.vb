@@ -397,7 +397,7 @@ Public MustInherit Class DocInfoManagerBase
         If Len(docName) > 4 Then
           Dim tempfile As String = System.IO.Path.Combine(My.Computer.FileSystem.SpecialDirectories.Temp, "temp" & ext)
           Try
-            File.CreateText(tempfile)
+            File.CreateText(tempfile).Close()
           Catch normEx As Exception
 
           End Try
