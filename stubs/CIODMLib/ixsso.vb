@@ -2,7 +2,7 @@
 ' There is no index: a query reads the files under its scopes and keeps those that hold its
 ' quoted words (all of them, or any where the words are joined by "|"), ignoring case. The
 ' result is a recordset of the files, with the columns Filename and Path, read with EOF,
-' MoveNext and Item(column).Value.
+' MoveNext and Item(column).Value, and closed with Close.
 Namespace ixsso
 
     <Runtime.InteropServices.ProgId("ixsso.Query")>
@@ -51,6 +51,7 @@ Namespace ixsso
 
         Friend Sub New(ByVal files As List(Of String))
             Me.files = files
+            _State = 1
         End Sub
 
         Public ReadOnly Property EOF As Boolean
@@ -61,6 +62,13 @@ Namespace ixsso
 
         Public Sub MoveNext()
             position += 1
+        End Sub
+
+        ''' <summary>As an ADO recordset's: open (1) until Close, then closed (0).</summary>
+        Public ReadOnly Property State As Integer
+
+        Public Sub Close()
+            _State = 0
         End Sub
 
         Default Public ReadOnly Property Item(ByVal Index As Object) As QueryField

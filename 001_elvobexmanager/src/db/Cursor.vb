@@ -143,10 +143,10 @@ Partial Public Class Cursor
 	'   Gehe zur Zeile <num>.
 	Public Function MoveToRow(ByVal num As Integer, ByVal suppressUpdate As Boolean) As Object
 		If suppressUpdate Then
-			' With suppressUpdate, pending edits are still written by RS.Update before this
+			' With suppressUpdate, pending edits are discarded by RS.CancelUpdate before this
 			' exception is thrown.
 			If Not RS.EOF AndAlso Not RS.BOF AndAlso RS.EditMode <> ADODB.EditModeEnum.adEditNone Then
-				RS.Update()
+				RS.CancelUpdate()
 				Throw New System.Exception("Update suppressed in MoveToRow even though changes were made.")
 			End If
 			Record.CancelLock()
@@ -221,9 +221,8 @@ Partial Public Class Cursor
     '###############################################################################
     ' Den ersten Record selektieren (resets seek state)
     Public Sub MoveFirst()
-        ' This only moves when positioned before the first row of a non-empty recordset. Anywhere
-        ' else it does nothing.
-        If Not Me.RS.EOF AndAlso Me.RS.BOF Then
+        ' This moves whenever the recordset is not empty. On an empty recordset it does nothing.
+        If Not (Me.RS.EOF AndAlso Me.RS.BOF) Then
             Record.Update()
             RS.MoveFirst()
             Record.FireCursorMoved()
@@ -263,7 +262,7 @@ Partial Public Class Cursor
             InternalSeek(RS, Me.MyIndexedField, New_GUID.ToString("B"))
         Else
             RS.MoveFirst()
-            RS.Find("GUID =" & New_GUID.ToString("B"))
+            RS.Find("GUID = '" & New_GUID.ToString("B") & "'")
         End If
         Record.FireCursorMoved()
     End Sub
@@ -1254,6 +1253,7 @@ L0:
         added = False
 
         added = DbMain.IndexingService.DoQuery(strSearch, DocsLocation, searchRS)
+        Try
 
         ' A failed query shows a message and returns the default False, with SetOfPaths left
         ' Nothing.
@@ -1292,6 +1292,9 @@ L0:
 
 
         Return True
+        Finally
+            If searchRS IsNot Nothing AndAlso (searchRS.State And ADODB.ObjectStateEnum.adStateOpen) <> 0 Then searchRS.Close()
+        End Try
     End Function
 
     Private Sub AddWhere(ByRef strWHERE As String, ByRef MatchString As String, ByRef bl1 As String, ByRef bl2 As String)
