@@ -168,6 +168,7 @@ Namespace db
             ' The lock counters are reset on every Begin, nested ones included, so they only count
             ' since the most recent Begin.
             ResetLockCount()
+            db.BeginTrans()
             myWasStarted = True
             TransactionLevel += 1
             If CreateUndoObjectFlag Then
@@ -183,7 +184,6 @@ Namespace db
             If TransactionLevel > 1 Then
                 AppServices.MsgBox2(db.AppWindow, "Es wurde eine verschachtelte Transaktion entdeckt. Diese Meldung dient in der Betaversion zu Debugginzwecken und sollte den Entwicklern gemeldet werden.", MsgBoxStyle.Exclamation, Nothing)
             End If
-            db.BeginTrans()
             MyTransactionRunning = True
         End Sub
 
@@ -196,12 +196,12 @@ Namespace db
             If Not MyTransactionRunning Then Throw New ProgrammingError("Attempt to commit a non-existent transaction")
             If isLevel0Transaction Then Throw New ProgrammingError("Attempt to commit a Level0Transaction")
 
+            db.CommitTrans()
+
             TransactionLevel -= 1
             ' The level drops on every commit, but Running is cleared only at level 0, so an outer
             ' transaction stays running after an inner commit.
             If TransactionLevel = 0 Then MyTransactionRunning = False
-
-            db.CommitTrans()
 
             Dim activeList As IList = ActiveUndoRedoList
 
@@ -213,7 +213,7 @@ Namespace db
                 Else
                     db.UndoList.RemoveAt(db.UndoList.Count - 1)
                 End If
-            ElseIf TransactionLevel > 0 Then
+            ElseIf TransactionLevel > 0 And CreateUndoObjectFlag Then
                 'Wir entfernen den zuletzt eingefügten begin-undo-eintrag. Wir hoffen das
                 'das immer der richtige ist... sonst können wir solche einträge nicht so leicht finden
                 Dim i As Integer
@@ -250,7 +250,7 @@ Namespace db
             ' Removes actions from the end of the list up to and including the newest
             ' UndoBeginTrans, dropping only this level's recording. Example: [Begin, a, Begin, b]
             ' becomes [Begin, a]. An empty list is left unchanged.
-            If Not IsUndoRedoAction Then
+            If Not IsUndoRedoAction And CreateUndoObjectFlag Then
                 'handelt es sich um eine Subtransaktion?
                 While l.Count > 0
                     Dim act As UndoAction = DirectCast(l(l.Count - 1), UndoAction)
