@@ -106,11 +106,13 @@ Public Class JetConnection
         connectProperties = "Jet OLEDB:New Database Password=;"
       End If
 
-      If myConnectionOpen Then _
+      If myConnectionOpen Then
         MsgBox2(myDB.AppWindow, _
                 Languages.GetString(433, myFilePath), _
                 MsgBoxStyle.OkOnly, _
                 Nothing)
+        CloseConnection()
+      End If
 
       Try
         myConnection = New ADODB.Connection()
@@ -504,7 +506,7 @@ Public Class JetConnection
       End If
 
       mainErr = ((Math.Abs(longErr)) And 65535L) * ifSign 'absolute of longErr to circumvent .Net overflow detection for negative nums
-      subErr = (((Math.Abs(longErr / 2 ^ 16 - 1)) And 65535) * ifSign)
+      subErr = (((Math.Abs(longErr) \ 65536) And 65535) * ifSign)
 
       jeterr.MainError = mainErr
       jeterr.SubError = subErr
