@@ -209,15 +209,24 @@ Public Class Properties
             intFile = CShort2(FreeFile())
             FileOpen(intFile, strImagePath, OpenMode.Binary)
             Dim Bytes() As Byte
-            ReDim Bytes(CInt(FileLen(strImagePath)))
+            ReDim Bytes(CInt(FileLen(strImagePath)) - 1)
             FileGet(intFile, Bytes)
             FileClose(intFile)
             rs.Fields("Binary").AppendChunk((Bytes))
         End If
         rs.Update()
         End With
-    ErrHandler:
         rs.Filter = FilterGroupEnum.adFilterNone
+        rs.Close()
+        Exit Sub
+    ErrHandler:
+        Dim ex As Exception = Err.GetException()
+        If rs.State <> ObjectStateEnum.adStateClosed Then
+            If rs.EditMode <> EditModeEnum.adEditNone Then rs.CancelUpdate()
+            rs.Filter = FilterGroupEnum.adFilterNone
+            rs.Close()
+        End If
+        Throw ex
     End Sub
 
     Public Property FeatureWeb() As Boolean
@@ -362,7 +371,10 @@ Public Class Properties
         With rs
         .let_Source(myDB.StructureSQL("SELECT Parameter, Wert2 FROM Information" & myDB.SqlTableHints(CursorType.ReadOnly) & "WHERE Parameter LIKE '" & prop.Replace("'", "''") & "%';"))
         .Open()
-        If .BOF And .EOF Then Exit Sub
+        If .BOF And .EOF Then
+            .Close()
+            Exit Sub
+        End If
         data = .GetRows()
         .Close()
         End With
