@@ -377,8 +377,11 @@ Namespace db
             ' Field readers guarded by InitAccess demand a read lock, so the flag is set just for
             ' the snapshot and then restored.
             Me.LockedForRead = True
-            LoadValueDictionary(Me.MyOldValues)
-            Me.LockedForRead = oldState
+            Try
+                LoadValueDictionary(Me.MyOldValues)
+            Finally
+                Me.LockedForRead = oldState
+            End Try
         End Sub
 
         Friend Overridable Sub RestoreFromDictionary(ByVal dict As IDictionary)
@@ -744,7 +747,7 @@ Namespace db
             Get
                 Dim Res As ArrayList = New ArrayList
                 Dim obj As Object
-                For Each obj In Me
+                For Each obj In CType(Me, System.Collections.IEnumerable)
                     Res.Add(obj)
                 Next
                 Return Res.ToArray
