@@ -272,11 +272,15 @@ Public Class SqlAdminManager
 
             Catch ex As Exception
                 ' Rollback is attempted only while the transaction is still running. The new
-                ' project is then deleted and the original exception rethrown.
+                ' project is then deleted, both structures closed and the original exception rethrown.
                 If Not trans Is Nothing AndAlso trans.Running Then
                     trans.Rollback()
                 End If
                 myDB.SqlServerConnection.DeleteProject()
+                myDB.CloseStructure()
+                myDB = Nothing
+                sourceDB.CloseStructure()
+                sourceDB = Nothing
                 Throw
             End Try
 
@@ -515,7 +519,9 @@ Exit_Function:
         Catch
         End Try
 
-        EnsureExistsLogin(login)
+        If Not EnsureExistsLogin(login) Then
+            Return False
+        End If
         newUser = CreateUser(database, user, userReadOnly, login)
         Return (Not (newUser Is Nothing))
     End Function
