@@ -49,7 +49,7 @@ Namespace db
             Public Function existStructureWithName(ByVal StructureName As String) As Boolean
                 Try
                     myRS.MoveFirst()
-                    myRS.Find("StructureName='" & StructureName & "'")
+                    myRS.Find("StructureName='" & Replace(StructureName, "'", "''") & "'")
                     If myRS.EOF Or myRS.BOF Then Return False
                 Catch ex As Exception
                     Exit Function
