@@ -63,11 +63,15 @@ Namespace db
             ' Trailing semicolons and spaces are stripped here, and exactly one semicolon is put
             ' back at the end.
             s = s.TrimEnd(";"c, " "c)
-            ' Without WHERE the filter is simply appended: "SELECT * FROM Nodes" with
+            ' Without WHERE the filter is appended, or put before GROUP BY, HAVING or ORDER BY: "SELECT * FROM Nodes" with
             ' ActiveStructureId 5 becomes "SELECT * FROM Nodes WHERE StructureID = 5;". This is a
             ' plain substring test, so "where" inside a name or literal also counts.
             If Not s.ToLower.Contains("where") Then
-                result = s & " WHERE StructureID = " & ActiveStructureId
+                clauseEnd = s.ToLower.IndexOf("group by")
+                If clauseEnd = -1 Then clauseEnd = s.ToLower.IndexOf("having")
+                If clauseEnd = -1 Then clauseEnd = s.ToLower.IndexOf("order by")
+                If clauseEnd = -1 Then clauseEnd = s.Length
+                result = s.Substring(0, clauseEnd).TrimEnd & " WHERE StructureID = " & ActiveStructureId & " " & s.Substring(clauseEnd)
             Else
                 ' The first "where", in any case, marks the clause, and +5 skips the keyword.
                 ' Example: "SELECT * FROM T WHERE a=1 ORDER BY b" with id 5 gives "SELECT * FROM T
