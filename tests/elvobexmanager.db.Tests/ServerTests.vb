@@ -71,7 +71,7 @@ Public Class ServerTests
             Dim gone As Short = New SqlAdminManager(owner).CreateProject("local", "SQLOLEDB", "Elvobex", template, "Old", "", Path.Combine(Folder, "Old"), New EmptyProgressUI)
             ' As the browser deletes: the structure opened exclusively, then deleted.
             Dim db As DbMain = Open(Function(d) d.SqlServerConnection.OpenStructureServer("local", "Elvobex", "SQLOLEDB", CStr(gone), False, True))
-            db.SqlServerConnection.DeleteProject()
+            Assert.True(db.SqlServerConnection.DeleteProject())
             Dim structures As SqlServerConnection.StructureRecords = db.SqlServerConnection.FetchStructures(False)
             Assert.True(structures.MoveFirst())
             Assert.Equal(kept, structures.getStructureID())

@@ -224,11 +224,13 @@ Namespace db
                 ' myConnectionResult as the check set it.
                 If Not GetUserPermissions() Then
                     myConnection.Close()
+                    myConnectionOpen = False
                     Return False
                 End If
 
                 If Not FetchProductVersionInfo() Then
                     myConnection.Close()
+                    myConnectionOpen = False
                     Return False
                 End If
 
@@ -506,10 +508,11 @@ Namespace db
                 If rs.RecordCount > 0 Then IsProjectFolderUnique = False
             Catch ex As Exception
                 AppServices.DebugDisplayException(myDB.AppWindow, ex, NormDebug, False, Nothing, True)
+            Finally
+                If rs IsNot Nothing AndAlso rs.State <> ObjectStateEnum.adStateClosed Then rs.Close()
+                rs = Nothing
+                GC.Collect()
             End Try
-            rs.Close()
-            rs = Nothing
-            GC.Collect()
         End Function
 
         Public Function setProjectFolder(ByVal NewProjectFolder As String) As Boolean
@@ -658,6 +661,10 @@ Namespace db
                 curTo.Close()
                 curFromItem.Close()
                 curToItem.Close()
+                curFrom = Nothing
+                curTo = Nothing
+                curFromItem = Nothing
+                curToItem = Nothing
 
                 ' The info table is copied after all cursors are closed, still inside the
                 ' transaction.
@@ -669,6 +676,10 @@ Namespace db
             Catch ex As Exception
                 AppServices.DebugDisplayException(myDB.AppWindow, ex, NormDebug, False, Nothing, True)
                 tx.Rollback()
+                If curFrom IsNot Nothing AndAlso curFrom.IsOpen Then curFrom.Close()
+                If curTo IsNot Nothing AndAlso curTo.IsOpen Then curTo.Close()
+                If curFromItem IsNot Nothing AndAlso curFromItem.IsOpen Then curFromItem.Close()
+                If curToItem IsNot Nothing AndAlso curToItem.IsOpen Then curToItem.Close()
                 Return False
             End Try
 
@@ -710,6 +721,7 @@ Namespace db
                 ' The active id is cleared only after a successful commit; on rollback it keeps
                 ' its old value.
                 myActiveStructureId = -1
+                DeleteProject = True
 
             Catch ex As Exception
                 tx.Rollback()
