@@ -94,7 +94,7 @@ Namespace db
                 myConnectionResult = ConnectResultEnum.Other
                 Return False
             Finally
-                rs.Close()
+                If rs.State <> ObjectStateEnum.adStateClosed Then rs.Close()
                 rs = Nothing
                 ' Rollback in Finally undoes both test inserts on every path.
                 tx.Rollback()
@@ -216,7 +216,19 @@ Namespace db
             rs.ActiveConnection = snapshotCon
             ' This first read fixes the snapshot, because SQL Server takes the versioned view of a
             ' SNAPSHOT transaction at its first data access, not at BEGIN.
-            rs.Open("SELECT * FROM Nodes WHERE ID = " & testid)
+            Try
+                rs.Open("SELECT * FROM Nodes WHERE ID = " & testid)
+            Catch exs As Exception
+                Try
+                    myRollbackTrans(snapshotCon, myOleDbProvider, ncli)
+                Catch
+
+                End Try
+                snapshotCon.Close()
+                clo.Close()
+                myDB.Execute("DELETE FROM Nodes WHERE ID = " & testid) 'dispose the junk record
+                Return False
+            End Try
             rs.MoveFirst()
             parentid = rs.Fields.Item("ParentID").Value
             If parentid <> 100 Then Throw New elvobex.lib.ex.ProgrammingError("Something does not add up.")
