@@ -836,7 +836,7 @@ Public Class StructureRecord
             Return ReadNumber(ItemRS, "ItemStructureID")
         End Get
         Set(ByVal Value As Integer)
-            If IsCombo Then Throw New Ex.ProgrammingError("Cannot write to Item in ComboRecord!")
+            If IsCombo AndAlso Not IsComboInWriteMode Then Throw New Ex.ProgrammingError("Cannot write to Item in ComboRecord!")
             WriteValue(ItemRS, "ItemStructureID", Value)
         End Set
     End Property
@@ -987,7 +987,7 @@ Public Class StructureRecord
 
     Public Property Target() As String
         Get
-            Return ReadString(RS, "Target")
+            Return ReadString(ItemRS, "Target")
         End Get
         Set(ByVal Value As String)
             WriteString(ItemRS, "Target", Value, 250)
@@ -1137,7 +1137,7 @@ Public Class StructureRecord
             Try
                 Dim logRs As Recordset
                 logRs = DB.CreateGenericRS(False, True, False, True)
-                logRs.Open("SELECT * FROM Log WHERE GUID = " & GUID.ToString("B"))
+                logRs.Open("SELECT * FROM Log WHERE GUID = '" & GUID.ToString("B") & "'")
                 If logRs.EOF AndAlso logRs.BOF Then
                     ' empty recordset
                 Else
