@@ -39,6 +39,7 @@ Namespace db
         Dim CTree As Cursor = db.CreateCursor(GlobalDeclarations.DataFeaturesEnum.None, GlobalDeclarations.CursorType.ReadOnly)
         CTree.FetchChildren(startNodeID, False, 0.0#, False, False, False, True, False)
         If CTree.IsEmpty Then
+          CTree.Close()
           Return True
         End If
         Dim id As Integer
@@ -54,7 +55,10 @@ Namespace db
 
           If id <> idRoot Then
             list.Add(id)
-            GetNodeIDsInBranch(id, list)
+            If Not GetNodeIDsInBranch(id, list) Then
+              CTree.Close()
+              Return False
+            End If
           End If
 
           CTree.MoveNext()
@@ -136,9 +140,12 @@ Namespace db
           hli.StructureName = structureName
           hli.StructureID = structureID
           nRec.ReadOnlyUnlock()
+          nRec.Cursor.Close()
           nRec = Nothing
           GC.Collect()
           result.Add(hli)
+        Else
+          nRec.Cursor.Close()
         End If
 
       Next
@@ -241,7 +248,9 @@ Namespace db
           Else
             itemCursor.Seek(newGUID)
             If itemCursor.HasRecord Then
+              itemCursor.StructureRec.TryLock(ReadWriteEnum.Update, False)
               itemCursor.StructureRec.ParentCount += 1
+              itemCursor.StructureRec.Update(False, False)
             Else
               itemCursor.AddNewItem(1, newGUID)
             End If
@@ -597,6 +606,8 @@ ByVal ParentID As Integer, Optional ByVal bReverse As Boolean = False) As Boolea
           nodeCursor.MoveNext()
         End While
         nodeCursor.Close()
+        nodeRec.ReadOnlyUnlock()
+        nodeRec.Cursor.Close()
         nodeRec = FetchNode(ptid, DataFeaturesEnum.None, CursorType.Dynamic)
         If nodeRec.HasRecord Then
           nodeRec.TryLock(ReadWriteEnum.Write, False)
@@ -631,6 +642,7 @@ ByVal ParentID As Integer, Optional ByVal bReverse As Boolean = False) As Boolea
           Exit For
         End If
       Next sRec
+      cRoots.Close()
       If Not siblingFound Then
         Throw New DeleteAllNodesException
       End If
@@ -831,6 +843,7 @@ ByVal ParentID As Integer, Optional ByVal bReverse As Boolean = False) As Boolea
 
       ' Without edit access the switch is silently skipped, with node 1 already locked.
       If Not nodeRec1.CheckEditAccess(trans, True) Then
+        nodeRec1.Cursor.Close()
         Exit Sub
       End If
 
@@ -852,6 +865,9 @@ ByVal ParentID As Integer, Optional ByVal bReverse As Boolean = False) As Boolea
       End If
 
       If Not nodeRec2.CheckEditAccess(trans, True) Then
+        nodeRec1.Cursor.Close()
+        itemRec1.Cursor.Close()
+        nodeRec2.Cursor.Close()
         Exit Sub
       End If
 
@@ -905,6 +921,10 @@ ByVal ParentID As Integer, Optional ByVal bReverse As Boolean = False) As Boolea
       nodeRec2.LastUndoAction.NewValues("title") = oldTitle2
 
       trans.ActionList.Add(nodeRec2.LastUndoAction)
+      nodeRec1.Cursor.Close()
+      itemRec1.Cursor.Close()
+      nodeRec2.Cursor.Close()
+      itemRec2.Cursor.Close()
 
     End Sub
 
@@ -933,10 +953,12 @@ ByVal ParentID As Integer, Optional ByVal bReverse As Boolean = False) As Boolea
           nodeRec = FetchNode(nodeID, GlobalDeclarations.DataFeaturesEnum.None, CursorType.Dynamic)
 
           If Not nodeRec.HasRecord Then
+            nodeRec.Cursor.Close()
             Continue For
           End If
 
           If Not nodeRec.CheckEditAccess(trans, True) Then
+            nodeRec.Cursor.Close()
             Continue For
           End If
 
@@ -1274,6 +1296,10 @@ ByVal ParentID As Integer, Optional ByVal bReverse As Boolean = False) As Boolea
           If myProgress.QueryCancel() Then
             trans.Rollback()
             myProgress.EndUI()
+            cNodeOrigin.Close()
+            cNodeCopy.Close()
+            cItemOriginal.Close()
+            cItemCopy.Close()
             Return False
           End If
           cNodeOrigin.MoveToNodeID(id)
@@ -1288,6 +1314,10 @@ ByVal ParentID As Integer, Optional ByVal bReverse As Boolean = False) As Boolea
                 FileStorageManager, myProgress, 0, ImportFromDB) Then
               trans.Rollback()
               myProgress.EndUI()
+              cNodeOrigin.Close()
+              cNodeCopy.Close()
+              cItemOriginal.Close()
+              cItemCopy.Close()
               Return False
             End If
 
@@ -1297,8 +1327,8 @@ ByVal ParentID As Integer, Optional ByVal bReverse As Boolean = False) As Boolea
             If SiblingID Is Nothing Then
               db.TreeModel.AttachNode(trans, cNodeCopy.StructureRec.NodeID, ParentID, _
                 False, SiblingID, Nothing, True)
-            ElseIf xi > 0 Then
-              restoreNodeID = NewNodesList.Item(xi - 1)
+            ElseIf NewNodesList.Count > 1 Then
+              restoreNodeID = NewNodesList.Item(NewNodesList.Count - 2)
               db.TreeModel.AttachNode(trans, cNodeCopy.StructureRec.NodeID, ParentID, _
                 False, restoreNodeID, Nothing, True)
             Else
@@ -1873,6 +1903,7 @@ ByVal ParentID As Integer, Optional ByVal bReverse As Boolean = False) As Boolea
       Try
         linkRecord = DB.TreeModel.FetchNodeWithItem(ptr.NodeID, rec.DataFeatures, rec.Cursor.Type)
       Catch
+        Throw
       End Try
       If Not di Is Nothing Then
         di.ReadSoftlinkFromDb(linkRecord, ptr)
