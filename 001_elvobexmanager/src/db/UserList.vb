@@ -234,6 +234,7 @@ Public Class UserList
                       1197, recUser, recComputer), _
                        MsgBoxStyle.Information Or MsgBoxStyle.OkOnly, _
                         Languages.GetString(1198))
+                    rs.Close()
                     Return AccessLevelEnum.adLockNone
                 End If
 
@@ -247,9 +248,8 @@ Public Class UserList
 
                 rs.MoveNext()
             Loop Until rs.EOF
-
-            rs.Close()
         End If
+        rs.Close()
 
         ' With another user's write lockout present, a write request is downgraded to read, and a
         ' warning is shown below.
@@ -426,6 +426,7 @@ Public Class UserList
                 rs.MoveNext()
             End If
         Loop
+        rs.Close()
         Return List
     End Function
 
