@@ -32,10 +32,10 @@ Namespace DB
             Dim XmlData As System.Xml.XmlElement
             Dim Wert As System.Xml.XmlText
             Dim Ergebnis As System.Xml.XmlElement  'XML-Element, der das Ergebnis der Copy Methode zurückliefert
-            Dim NodeCursor As Cursor
+            Dim NodeCursor As Cursor = Nothing
             Dim bHyperlinksEnabled As Boolean = DB.Properties.IsHyperlinkEnabled
 
-            Dim itemCursor As Cursor
+            Dim itemCursor As Cursor = Nothing
             Dim icon As ImageUnion
             Dim Count As Decimal = 0
 
@@ -199,11 +199,14 @@ Namespace DB
             Catch ex As Exception
                 Copy = Nothing 'Wenn Abgebrochen wurde
                 Throw New [lib].ex.Catastrophe("Fataler Fehler:" & vbNewLine & ex.Message, ex)
+            Finally
+                If itemCursor IsNot Nothing AndAlso itemCursor.IsOpen Then itemCursor.Close()
+                If NodeCursor IsNot Nothing AndAlso NodeCursor.IsOpen Then NodeCursor.Close()
             End Try
         End Function
 
         Function InternalCopy(ByVal DB As DbMain, ByVal Start As Integer, ByRef Wurzel As XmlDocument, ByVal Knoten As XmlElement, ByVal bHyperlinksEnabled As Boolean) As XmlElement
-            Dim NodeCursor As Cursor
+            Dim NodeCursor As Cursor = Nothing
             Dim Record As StructureRecord
             Dim XmlNode As XmlElement
             Dim XmlData As XmlElement
@@ -340,12 +343,13 @@ Namespace DB
                     End If
                 Next
 
-                NodeCursor.Close()
                 myRekDeep -= 1
 
                 Return Knoten
             Catch dae As DBAccessException
                 Throw
+            Finally
+                If NodeCursor IsNot Nothing Then NodeCursor.Close()
             End Try
 
         End Function
@@ -470,8 +474,8 @@ Namespace DB
             Dim sourceBasePath As String
             Dim ActionList As List(Of UndoRedo.UndoAction)
             Dim DB As DbMain
-            Dim NodeCursor As Cursor
-            Dim itemCursor As Cursor
+            Dim NodeCursor As Cursor = Nothing
+            Dim itemCursor As Cursor = Nothing
             Dim StructureCursor As Cursor
             Dim bTextOnly As Boolean
             Dim bListOnly As Boolean
@@ -548,8 +552,8 @@ Namespace DB
                         If SiblingID Is Nothing Then
                             DB.TreeModel.AttachNode(trans, RootNodeID, ParentID, False, SiblingID)
                         Else
-                            If NodeCounter > 0 Then
-                                DB.TreeModel.AttachNode(trans, RootNodeID, ParentID, False, NewNodesList(NodeCounter - 1))
+                            If NewNodesList.Count > 1 Then
+                                DB.TreeModel.AttachNode(trans, RootNodeID, ParentID, False, NewNodesList(NewNodesList.Count - 2))
                             Else
                                 DB.TreeModel.AttachNode(trans, RootNodeID, ParentID, False, SiblingID)
                             End If
@@ -572,6 +576,9 @@ Namespace DB
                         Return True
                     End If
 
+                Else
+                    trans.Rollback()
+                    Return False
                 End If
 
             Catch ex As Exception
@@ -580,6 +587,9 @@ Namespace DB
                 ' trans is ByRef, so the caller's reference is cleared after the rollback.
                 trans = Nothing
                 Throw
+            Finally
+                If itemCursor IsNot Nothing AndAlso itemCursor.IsOpen Then itemCursor.Close()
+                If NodeCursor IsNot Nothing AndAlso NodeCursor.IsOpen Then NodeCursor.Close()
             End Try
         End Function
 
@@ -761,10 +771,10 @@ Namespace DB
             End If
 
             Dim xmlCount As Integer
-            ' Child Node elements start at 11, after the ten node fields and the Item element at
-            ' itembegin. The nesting decides the new parent, not the stored parentid: each child
+            ' Child Node elements follow the ten node fields and, when the node has an entry, the
+            ' Item element at itembegin. The nesting decides the new parent, not the stored parentid: each child
             ' gets the childID of the node just created.
-            For xmlCount = 11 To xmlNode.ChildNodes.Count - 1
+            For xmlCount = If(xmlNode.ChildNodes(XMLNodeEnum.ItemGUID).ChildNodes.Count > 0, itembegin + 1, itembegin) To xmlNode.ChildNodes.Count - 1
                 InternalPaste(trans, nodeCursor, itemCursor, CType(xmlNode.ChildNodes(xmlCount), XmlElement), childID, mode, level + 1)
             Next
 
