@@ -35,7 +35,7 @@ Public Class COMDataTransfer
     '  HGLOBAL GlobalFree(	  HGLOBAL hMem  );
     Private Declare Function GlobalFree Lib "KERNEL32" (ByVal hMem As IntPtr) As Integer
     '  LPVOID GlobalLock(	HGLOBAL hMem	 );
-    Public Declare Function GlobalLock Lib "KERNEL32" (ByVal hMem As IntPtr) As Integer
+    Public Declare Function GlobalLock Lib "KERNEL32" (ByVal hMem As IntPtr) As IntPtr
     '  SIZE_T GlobalSize(	 HGLOBAL hMem	 );
     Private Declare Function GlobalSize Lib "KERNEL32" (ByVal hMem As IntPtr) As Integer
     '  BOOL GlobalUnlock(  	HGLOBAL hMem 	 );
@@ -73,7 +73,7 @@ Public Class COMDataTransfer
 
             'check if previously extracted for this owner?
             stgAtt = rootStg.OpenStorage(name, 0, STGM_Read, 0, 0)
-            SaveStgAttToFile(rootStg, stgAtt, "c:\temp")
+            SaveStgAttToFile(rootStg, stgAtt, targetPath)
         Loop
     End Sub
 
@@ -128,10 +128,10 @@ Public Class COMDataTransfer
         ' only when no storage was found.
         If Not stgNested Is Nothing Then
             ' An empty display name becomes a number from 0 to 99999.
-            If strDisplayName = "" Then strDisplayName = CInt(Int(Rnd() * 100000))
+            If strDisplayName = "" Then Randomize() : strDisplayName = CInt(Int(Rnd() * 100000))
             ' A trailing "(...)" suffix is dropped, so "Report (2)" becomes "Report", which then
             ' gets ".msg" added.
-            If strDisplayName.EndsWith(")") Then strDisplayName = strDisplayName.Substring(0, strDisplayName.LastIndexOf("("))
+            If strDisplayName.EndsWith(")") AndAlso strDisplayName.LastIndexOf("(") >= 0 Then strDisplayName = strDisplayName.Substring(0, strDisplayName.LastIndexOf("("))
             strDisplayName = Trim(strDisplayName)
             If Not strDisplayName.ToLower.EndsWith(".msg") Then
                 strDisplayName = strDisplayName & ".msg"
@@ -144,9 +144,7 @@ Public Class COMDataTransfer
             If Not ddd Is Nothing Then
                 ddd.RenameElement("__substg1.0_8003001F", "__substg1.0_8000001F")
 
-                Dim strgSource As olelib.IStorage = Nothing
-                hr = COMDefs.StgOpenStorage(IO.Path.Combine(targetPath, strDisplayName), IntPtr.Zero, STGM_Read, IntPtr.Zero, 0, strgSource)
-                If hr <> olelib.HRESULTS.S_OK Then Marshal.ThrowExceptionForHR(hr)
+                Dim strgSource As olelib.IStorage = rootStg
 
                 'copy the named property storage into the written message
                 Dim stgInvisibleMsgProps As olelib.IStorage = strgSource.OpenStorage("__nameid_version1.0", 0, STGM_Read, 0, 0)
@@ -175,7 +173,7 @@ Public Class COMDataTransfer
             Else
                 strFileName = strLongName
             End If
-            If strFileName = "" Then strFileName = CInt(Int(Rnd() * 100000)) & ".txt"
+            If strFileName = "" Then Randomize() : strFileName = CInt(Int(Rnd() * 100000)) & ".txt"
             strFileName = Util.MakeStringFileSystemCompatible(strFileName, True)
             SaveStreamToFile(strmNested, IO.Path.Combine(targetPath, strFileName))
 
@@ -346,21 +344,25 @@ Public Class COMDataTransfer
             If curFetcFormat.tymed = TYMED.TYMED_ISTORAGE Then
                 Dim attStorage As olelib.IStorage = Marshal.GetObjectForIUnknown(tryMedium.unionmember)
 
-                ExtractAttachments(attStorage, "c:\")
-
-                SaveStgToFile(attStorage, Path.Combine("c:\", Util.MakeStringFileSystemCompatible(fileNames(i), True)), False)
-
-                ' The medium is released only after both the extraction and the copy have finished
-                ' with the storage.
-                COMDefs.ReleaseStgMedium(tryMedium)
+                Try
+                    ExtractAttachments(attStorage, "c:\")
+                    SaveStgToFile(attStorage, Path.Combine("c:\", Util.MakeStringFileSystemCompatible(fileNames(i), True)), False)
+                Finally
+                    ' The medium is released only after both the extraction and the copy have finished
+                    ' with the storage.
+                    COMDefs.ReleaseStgMedium(tryMedium)
+                End Try
                 attStorage = Nothing
                 GC.Collect()
             Else
                 ' Use ReleaseStgMedium so as not to leak resources on failure
                 Dim tryStream As IStream = Marshal.GetObjectForIUnknown(tryMedium.unionmember)
-                Dim targetFilePath As String = Path.Combine("c:\", Util.MakeStringFileSystemCompatible(fileNames(i), True))
-                SaveStreamToFile(tryStream, targetFilePath)
-                COMDefs.ReleaseStgMedium(tryMedium)
+                Try
+                    Dim targetFilePath As String = Path.Combine("c:\", Util.MakeStringFileSystemCompatible(fileNames(i), True))
+                    SaveStreamToFile(tryStream, targetFilePath)
+                Finally
+                    COMDefs.ReleaseStgMedium(tryMedium)
+                End Try
                 tryStream = Nothing
                 GC.Collect()
             End If
@@ -459,7 +461,9 @@ Public Class COMDataTransfer
         ' OPEN THE CLIPBOARD...
         retA = OpenClipboard(Nothing)
         If retA = 0 Then
-            Marshal.ThrowExceptionForHR(Marshal.GetLastWin32Error)
+            Dim errOpen As Integer = Marshal.GetLastWin32Error
+            Marshal.FreeHGlobal(hMem)
+            Throw New System.ComponentModel.Win32Exception(errOpen)
         End If
 
         ' SAVE THE DATA ASSOCIATED WITH THE PASSED FORMAT...
@@ -467,7 +471,10 @@ Public Class COMDataTransfer
         retA = SetClipboardData(mCFPreferredDropEffect, hMem)
 
         If retA = 0 Then
-            Marshal.ThrowExceptionForHR(Marshal.GetLastWin32Error)
+            Dim errSet As Integer = Marshal.GetLastWin32Error
+            CloseClipboard()
+            Marshal.FreeHGlobal(hMem)
+            Throw New System.ComponentModel.Win32Exception(errSet)
         End If
 
         ' CLOSE THE CLIPBOARD...
@@ -550,7 +557,7 @@ Public Class COMDataTransfer
                 Return Nothing
             End If
 
-            HardwareBuffer2 = CType(HardwareBuffer2.ToInt32 + 4, System.IntPtr)
+            HardwareBuffer2 = CType(HardwareBuffer2.ToInt64 + 4, System.IntPtr)
 
             g_ClipFormatInfo = New WinAPI.FileDescriptor(maxDi - 1) {}
             g_ClipFormatNames = New String(maxDi - 1) {}
@@ -563,17 +570,17 @@ Public Class COMDataTransfer
 
                 g_ClipFormatInfo(i) = New WinAPI.FileDescriptor
                 System.Runtime.InteropServices.Marshal.PtrToStructure(HardwareBuffer2, g_ClipFormatInfo(i))
-                HardwareBuffer2 = CType(HardwareBuffer2.ToInt32 + System.Runtime.InteropServices.Marshal.SizeOf(GetType(WinAPI.FileDescriptor)), System.IntPtr)
+                HardwareBuffer2 = CType(HardwareBuffer2.ToInt64 + System.Runtime.InteropServices.Marshal.SizeOf(GetType(WinAPI.FileDescriptor)), System.IntPtr)
 
                 ' GET THE FILE NAME THAT FOLLOWS THE DESCRIPTOR...
                 If ugly Then
                     ' Read up to 260 characters and cut at the first NUL. The pointer always
                     ' advances by the full field width, so the next descriptor stays aligned.
                     strTemp = System.Runtime.InteropServices.Marshal.PtrToStringUni(HardwareBuffer2, 260)
-                    HardwareBuffer2 = CType(HardwareBuffer2.ToInt32 + 520, System.IntPtr)
+                    HardwareBuffer2 = CType(HardwareBuffer2.ToInt64 + 520, System.IntPtr)
                 Else
                     strTemp = System.Runtime.InteropServices.Marshal.PtrToStringAnsi(HardwareBuffer2, 260)
-                    HardwareBuffer2 = CType(HardwareBuffer2.ToInt32 + 260, System.IntPtr)
+                    HardwareBuffer2 = CType(HardwareBuffer2.ToInt64 + 260, System.IntPtr)
                 End If
                 Dim nulPos As Integer = strTemp.IndexOf(ChrW(0))
                 If nulPos >= 0 Then strTemp = strTemp.Substring(0, nulPos)
@@ -643,7 +650,9 @@ Public Class COMDataTransfer
                 If b2 Then
                     val = m1.Read(vals, 0, 2)
                     If val <= 0 Then Exit Do
-                    name1 &= System.Convert.ToChar((vals(0) << 0) Or vals(1)).ToString
+                    Dim ch As Integer = vals(0) Or (CInt(vals(1)) << 8)
+                    If ch = 0 Then Exit Do
+                    name1 &= System.Convert.ToChar(ch).ToString
                 Else
                     val = m1.ReadByte
                     ' ReadByte returns -1 at the end of the stream and 0 at the name terminator;
