@@ -10,7 +10,7 @@ Public Class COMDefs
     '   [For ole interop, for MS.COM files etc]
 
     Public Declare Unicode Function GetClassFile Lib "ole32.dll" ( _
-       <MarshalAs(UnmanagedType.BStr)> ByRef filePath As String, _
+       <MarshalAs(UnmanagedType.LPWStr)> ByVal filePath As String, _
        <Out()> ByRef cldId As Guid) As Integer
 
     ''' <summary>
@@ -98,8 +98,8 @@ Public Class COMDefs
         INPROC_HANDLER = 2
         LOCAL_SERVER = 4
         REMOTE_SERVER = 16
-        NO_CODE_DOWNLOAD = 400
-        NO_FAILURE_LOG = 4000
+        NO_CODE_DOWNLOAD = &H400
+        NO_FAILURE_LOG = &H4000
 
         ''' <summary>
         ''' SERVER = 1 Or 4 Or 16 = 21, and ALL adds INPROC_HANDLER: 21 Or 2 = 23.
@@ -235,25 +235,29 @@ Public Class COMDefs
 
 
     ''' <summary>
-    ''' Without PreserveSig, a failing HRESULT surfaces as a COMException, which EmulateDrop
-    ''' catches. pt1 and pt2 carry the x and y of the drop point, and emulated drops pass 0, 0.
+    ''' With PreserveSig, each method returns its HRESULT instead of throwing a COMException.
+    ''' pt1 and pt2 carry the x and y of the drop point, and emulated drops pass 0, 0.
     ''' </summary>
     <ComImport(), ComVisible(True), _
     Guid("00000122-0000-0000-C000-000000000046"), _
     InterfaceType(ComInterfaceType.InterfaceIsIUnknown)> _
     Public Interface IDropTarget
+        <PreserveSig()> _
         Function DragEnter( _
             ByVal pDataObj As ComTypes.IDataObject, _
             ByVal grfKeyState As Integer, _
             ByVal pt1 As Integer, _
             ByVal pt2 As Integer, _
             ByRef pdwEffect As DragDropEffects) As Integer
+        <PreserveSig()> _
         Function DragOver( _
             ByVal grfKeyState As Integer, _
             ByVal pt1 As Integer, _
             ByVal pt2 As Integer, _
             ByRef pdwEffect As DragDropEffects) As Integer
+        <PreserveSig()> _
         Function DragLeave() As Integer
+        <PreserveSig()> _
         Function Drop( _
             ByVal pDataObj As ComTypes.IDataObject, _
             ByVal grfKeyState As Integer, _
@@ -321,7 +325,7 @@ Public Class COMDefs
         <PreserveSig()> _
         Function CreateViewObject( _
             ByVal hwndOwner As IntPtr, _
-            ByVal riid As Guid, _
+            ByRef riid As Guid, _
             ByRef ppv As IntPtr _
             ) As Integer
 

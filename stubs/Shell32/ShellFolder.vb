@@ -51,7 +51,7 @@ Namespace Shell32
             Return E_NOTIMPL
         End Function
 
-        Public Function CreateViewObject(ByVal hwndOwner As IntPtr, ByVal riid As Guid, ByRef ppv As IntPtr) As Integer Implements COMDefs.IShellFolder.CreateViewObject
+        Public Function CreateViewObject(ByVal hwndOwner As IntPtr, ByRef riid As Guid, ByRef ppv As IntPtr) As Integer Implements COMDefs.IShellFolder.CreateViewObject
             Return E_NOTIMPL
         End Function
 
