@@ -299,6 +299,7 @@ Public Class COMInterop
                 ' is freed straight after BindToObject.
                 i = iDesktopFolder.ParseDisplayName(IntPtr.Zero, IntPtr.Zero, ch, 0, subItemPIDL, 0)
                 Marshal.FreeCoTaskMem(ch)
+                Marshal.ThrowExceptionForHR(i)
                 iDesktopFolder.BindToObject(subItemPIDL, IntPtr.Zero, COMDefs.IID_IShellFolder, shellfolder)
                 iParentFolder = CType(shellfolder, COMDefs.IShellFolder)
                 ' Free task memory for item ID list for subitem, since we do not
@@ -313,6 +314,7 @@ Public Class COMInterop
                  IntPtr.Zero, IntPtr.Zero, fileNameAsUnicodePointer, 0, subItemPIDL, 0)
 
             Marshal.FreeCoTaskMem(fileNameAsUnicodePointer)
+            Marshal.ThrowExceptionForHR(i)
 
             ' Get the item ID list for the file, which is relative
             ' to the parent folder (since the shell folder binding
@@ -329,6 +331,7 @@ Public Class COMInterop
             ' cidl is 1 to match the single-entry array.
             iParentFolder.GetUIObjectOf(IntPtr.Zero, 1, predl, _
             New Guid(COMDefs.DropTargetIID), 0, pDropTarget)
+            Marshal.FreeCoTaskMem(subItemPIDL)
 
             Return pDropTarget
         Catch ex As Exception
@@ -441,6 +444,9 @@ Public Class COMInterop
         ' Get a data object for the items
         pParentFolder.GetUIObjectOf(IntPtr.Zero, CUInt(fileList.Count), predl, _
             COMDefs.IID_IDataObject, 0, dataObj)
+        For Each p As IntPtr In fileList
+            Marshal.FreeCoTaskMem(p)
+        Next
         ' Nothing if GetUIObjectOf produced no object.
         Return dataObj
     End Function
@@ -463,10 +469,11 @@ Public Class COMInterop
         Dim currentVersionClsidPath As String = progId + "\Clsid"
 
         Try
-            Dim clsidRegistry As Microsoft.Win32.RegistryKey = _
+            Using clsidRegistry As Microsoft.Win32.RegistryKey = _
                     Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(currentVersionClsidPath, False)
 
-            Return CStr(clsidRegistry.GetValue(Nothing))
+                Return CStr(clsidRegistry.GetValue(Nothing))
+            End Using
 
         Catch ex As Exception
 
