@@ -14,23 +14,27 @@ Public Class CountingSwitch
     ''' sequences mirror each other.
     ''' </summary>
     Public Sub Activate()
+        Dim newCount As Integer
         SyncLock Me
             counter += 1
+            newCount = counter
         End SyncLock
-        If counter = 1 Then
+        If newCount = 1 Then
             FireEvent(EventTypeEnum.Activated)
         End If
         FireEvent(EventTypeEnum.Increased)
     End Sub
     Public Sub Deactivate()
+        Dim newCount As Integer
         SyncLock Me
             counter -= 1
+            newCount = counter
             If counter = -1 Then
                 Throw New ex.ProgrammingError("CountingSwitch passed below zero!")
             End If
         End SyncLock
         FireEvent(EventTypeEnum.Decreased)
-        If counter = 0 Then
+        If newCount = 0 Then
             FireEvent(EventTypeEnum.Deactivated)
         End If
     End Sub
@@ -69,7 +73,7 @@ Public Class CountingSwitch
             FireEvent(listener, EventTypeEnum.Decreased, counter)
             FireEvent(listener, EventTypeEnum.Deactivated)
         End If
-        If listeners.Contains(listener) Then
+        If listeners IsNot Nothing AndAlso listeners.Contains(listener) Then
             listeners.Remove(listener)
         End If
     End Sub
@@ -87,7 +91,7 @@ Public Class CountingSwitch
     Protected Sub FireEvent(ByVal eventType As EventTypeEnum)
         ' The list exists only after the first Subscribe.
         If listeners Is Nothing Then Exit Sub
-        For Each listener As ICountingSwitchListener In listeners
+        For Each listener As ICountingSwitchListener In listeners.ToArray()
             FireEvent(listener, eventType)
         Next
     End Sub
