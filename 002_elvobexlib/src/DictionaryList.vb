@@ -64,10 +64,11 @@ Public Class DictionaryList
 	End Function
 
 	Public Function Add(ByVal value As Object) As Integer Implements IList.Add
-		MyList.Add(value)
+		Dim index As Integer = MyList.Add(value)
 		' The key is value.ToString, so a Nothing value or a text already used as a key throws
 		' here.
 		MyDictionary.Add(value.ToString, value)
+		Return index
 	End Function
 
 	Public Sub Clear() Implements IList.Clear, IDictionary.Clear
@@ -109,6 +110,7 @@ Public Class DictionaryList
 			Return MyList.Item(index)
 		End Get
 		Set(ByVal Value As Object)
+			RemoveKeyOf(MyList.Item(index))
 			MyList.Item(index) = Value
 			' Indexes the new value under its ToString text, replacing any entry with that text.
 			MyDictionary.Item(Value.ToString) = Value
@@ -126,22 +128,38 @@ Public Class DictionaryList
 				MyList.Remove(oValue)
 			End If
 			MyDictionary.Item(key) = Value
+			MyList.Add(Value)
 		End Set
 	End Property
 
 	' Removes the key entry and the and the entry with the same object from array
 	Public Sub Remove(ByVal value As Object) Implements IList.Remove
-		' Uses the same ToString key that Add and Insert use, then removes by equality from the
-		' list.
-		MyDictionary.Remove(value.ToString)
+		' Removes the dictionary entry holding this object, whatever its key, then removes by
+		' equality from the list.
+		RemoveKeyOf(value)
 		MyList.Remove(value)
+	End Sub
+
+	Private Sub RemoveKeyOf(ByVal value As Object)
+		Dim foundKey As Object = Nothing
+		Dim found As Boolean = False
+		For Each entry As DictionaryEntry In MyDictionary
+			If Object.Equals(entry.Value, value) Then
+				foundKey = entry.Key
+				found = True
+				Exit For
+			End If
+		Next
+		If found Then
+			MyDictionary.Remove(foundKey)
+		End If
 	End Sub
 
 	Public Sub RemoveAt(ByVal index As Integer) Implements IList.RemoveAt
 		' Fetch the value first so its ToString key is still known after the list drops it.
 		Dim value As Object = MyList.Item(index)
 		MyList.RemoveAt(index)
-		MyDictionary.Remove(value.ToString)
+		RemoveKeyOf(value)
 	End Sub
 
 
@@ -169,6 +187,9 @@ Public Class DictionaryList
 	End Property
 
 	Public Sub RemoveByKey(ByVal key As Object)
+		If MyDictionary.Contains(key) Then
+			MyList.Remove(MyDictionary.Item(key))
+		End If
 		MyDictionary.Remove(key)
 	End Sub
 
