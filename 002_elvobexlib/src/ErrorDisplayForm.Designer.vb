@@ -120,7 +120,7 @@ Partial Class ErrorDisplayForm
     '
     'cmdHelp
     '
-    Me.cmdHelp.DialogResult = System.Windows.Forms.DialogResult.OK
+    Me.cmdHelp.DialogResult = System.Windows.Forms.DialogResult.None
     Me.cmdHelp.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
     Me.cmdHelp.Location = New System.Drawing.Point(169, 3)
     Me.cmdHelp.Name = "cmdHelp"
