@@ -26,14 +26,15 @@ Partial Public Class ErrorDisplayForm
   ''' The fields must be set before InitDialog, which reads all of them.
   ''' </summary>
   Public Shared Sub DoDialog(ByVal owner As IWin32Window, ByVal ex As Exception, ByVal DebugInfo As DebugInfoClass, ByVal initialShowDetail As Boolean, ByVal bCritical As Boolean, ByVal bTerminateButton As Boolean)
-    Dim dialog As New ErrorDisplayForm
-    dialog.DebugInfo = DebugInfo
-    dialog.Ex = ex
-    dialog.myInitialShowDetail = initialShowDetail
-    dialog.myCritical = bCritical
-    dialog.myTerminateButton = bTerminateButton
-    dialog.InitDialog()
-    AppServices.ShowModalDialog(owner, dialog)
+    Using dialog As New ErrorDisplayForm
+      dialog.DebugInfo = DebugInfo
+      dialog.Ex = ex
+      dialog.myInitialShowDetail = initialShowDetail
+      dialog.myCritical = bCritical
+      dialog.myTerminateButton = bTerminateButton
+      dialog.InitDialog()
+      AppServices.ShowModalDialog(owner, dialog)
+    End Using
   End Sub
 
   ''' <summary>
@@ -227,10 +228,12 @@ Partial Public Class ErrorDisplayForm
     Try
       Dim session As MSMAPI.MAPISession
       Dim message As MSMAPI.MAPIMessages
+      Dim signedOn As Boolean = False
       Try
         session = New MSMAPI.MAPISession
         session.DownLoadMail = True
         session.SignOn()
+        signedOn = True
 
         message = New MSMAPI.MAPIMessages
 
@@ -244,11 +247,19 @@ Partial Public Class ErrorDisplayForm
         message.Send(True)
 
         message = Nothing
+        signedOn = False
         session.SignOff()
 
       Catch ex As Exception
         ' Mail failures are only reported here and are not raised out of the error dialog.
         MsgBox(TypeName(ex) + ": " + ex.Message, MsgBoxStyle.OkOnly, "Error Preparing E-Mail")
+      Finally
+        If signedOn Then
+          Try
+            session.SignOff()
+          Catch
+          End Try
+        End If
       End Try
 
     Finally
