@@ -110,14 +110,16 @@ Public Module GarbageCollectionTracker
         System.GC.Collect()
         System.GC.WaitForPendingFinalizers()
         Dim msg As String = ""
-        For Each obj As ObjectEqualityWeakReference In _db
-            If obj.IsAlive Then
-                msg &= obj.GetRefType.FullName & vbNewLine
-            End If
-        Next
-        ' Every entry is dropped after one check, so each object is reported at most once and
-        ' must be registered again to be watched again.
-        _db.Clear()
+        SyncLock _db
+            For Each obj As ObjectEqualityWeakReference In _db
+                If obj.IsAlive Then
+                    msg &= obj.GetRefType.FullName & vbNewLine
+                End If
+            Next
+            ' Every entry is dropped after one check, so each object is reported at most once and
+            ' must be registered again to be watched again.
+            _db.Clear()
+        End SyncLock
         msg = Trim(msg)
         Try
             If msg <> "" Then
@@ -183,10 +185,19 @@ Public Module GarbageCollectionTracker
             item.DelegateInstance = DirectCast(handlerField.GetValue(head), System.Delegate)
             head = nextField.GetValue(head)
             If item.DelegateInstance IsNot Nothing Then
-                ' For a combined delegate, Target is the target of its last method, so only
-                ' that target is matched.
-                If targetObj Is Nothing OrElse targetObj Is item.DelegateInstance.Target Then
+                ' For a combined delegate, each method in its invocation list is matched
+                ' against targetObj on its own.
+                If targetObj Is Nothing Then
                     eventList.Add(item)
+                Else
+                    For Each d As System.Delegate In item.DelegateInstance.GetInvocationList
+                        If targetObj Is d.Target Then
+                            Dim part As New GarbageCollectionTracker.EventListItem
+                            part.Key = item.Key
+                            part.DelegateInstance = d
+                            eventList.Add(part)
+                        End If
+                    Next
                 End If
             End If
         Loop While head IsNot Nothing
