@@ -17,6 +17,7 @@ Public Class InstallerInfo
         Dim productKey As RegistryKey = Nothing
 
         productGuidDarwin = GetProductKeyInternal(UpgradeCode, productKey)
+        If productKey Is Nothing = False Then productKey.Close()
 
         If String.IsNullOrEmpty(productGuidDarwin) = True Then
             Return Nothing
@@ -40,7 +41,9 @@ Public Class InstallerInfo
 
 
 
-        Return outKey.OpenSubKey("Products\" & productKey)
+        Dim result As Microsoft.Win32.RegistryKey = outKey.OpenSubKey("Products\" & productKey)
+        outKey.Close()
+        Return result
     End Function
 
     ''' <summary>
@@ -63,16 +66,18 @@ Public Class InstallerInfo
         End If
 
         If Upgrades Is Nothing = True Then
+            If Installer Is Nothing = False Then Installer.Close()
             Installer = Registry.LocalMachine.OpenSubKey("Software\Classes\Installer")
             If Installer Is Nothing Then Exit Function
             Upgrades = Installer.OpenSubKey("UpgradeCodes\" & UpgradeCode)
 
-            If Upgrades Is Nothing = True Then Exit Function
+            If Upgrades Is Nothing = True Then Installer.Close() : Exit Function
         End If
 
         SubKeys = Upgrades.GetValueNames
+        Upgrades.Close()
 
-        If SubKeys Is Nothing = True Then Exit Function
+        If SubKeys Is Nothing = True OrElse SubKeys.Length = 0 Then Installer.Close() : Exit Function
 
         InstallCode = SubKeys(0)
 
