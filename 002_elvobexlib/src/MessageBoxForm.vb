@@ -117,7 +117,7 @@ Public Class MessageBoxForm
                                     Optional ByVal noRecall As Boolean = False) As DialogResult
         ' When an answer was remembered, it is returned and no dialog is shown.
         If recall Then Return recalledAnswer
-        Dim wnd As New MessageBoxForm
+        Using wnd As New MessageBoxForm
         With wnd
             .lbMessage.Text = text
             .Text = caption
@@ -156,8 +156,10 @@ Public Class MessageBoxForm
             ' The ByRef outputs are written only after the dialog has closed.
             recall = .cbRecall.Checked
             recalledAnswer = .DialogResult
+            If .IconBox.Image IsNot Nothing Then .IconBox.Image.Dispose()
             Return .DialogResult
         End With
+        End Using
     End Function
 
     Protected Sub ButtonPressed(ByVal result As System.Windows.Forms.DialogResult)
