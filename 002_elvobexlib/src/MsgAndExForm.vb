@@ -12,11 +12,12 @@ Public Class MsgAndExForm
             msg = TypeName(ex) & ": " & ex.Message
         End If
         If Util.IsBlank(title) Then title = AppServices.AppTitle
-        Dim dlg As New MsgAndExForm
-        dlg.myEx = ex
-        dlg.lbMsg.Text = msg
-        dlg.Text = title
-        Dim result = AppServices.ShowModalDialog(owner, dlg)
+        Using dlg As New MsgAndExForm
+            dlg.myEx = ex
+            dlg.lbMsg.Text = msg
+            dlg.Text = title
+            Dim result = AppServices.ShowModalDialog(owner, dlg)
+        End Using
     End Sub
 
 #End Region
@@ -51,7 +52,9 @@ Public Class MsgAndExForm
         If myEx Is Nothing Then
             btnDetails.Visible = False
         End If
-        PictureBox1.Image = New Drawing.Icon(System.Drawing.SystemIcons.Warning, 16, 16).ToBitmap
+        Using warnIcon As New Drawing.Icon(System.Drawing.SystemIcons.Warning, 16, 16)
+            PictureBox1.Image = warnIcon.ToBitmap
+        End Using
         PictureBox1.SizeMode = PictureBoxSizeMode.StretchImage
         PictureBox1.Size = New System.Drawing.Size(24, 24)
         PictureBox1.Visible = True
