@@ -27,8 +27,11 @@ Public MustInherit Class Options
     Public Sub ApplyDefaults(ByVal defaults As Options)
         Dim backup = myOverrides
         SetOverrides(defaults)
-        DoIO(nfIODirEnum.nfRead)
-        SetOverrides(backup)
+        Try
+            DoIO(nfIODirEnum.nfRead)
+        Finally
+            SetOverrides(backup)
+        End Try
     End Sub
 
     Protected Overridable Sub SetOverrides(ByVal newOverrides As Options)
@@ -158,6 +161,7 @@ Public Class IniOptions
                 buf = CInt(value)
             End If
             nLength = WinAPI.WritePrivateProfileString(section, key, buf, f)
+            Return nLength <> 0
         Else
             Try
                 If Not myOverrides Is Nothing Then
