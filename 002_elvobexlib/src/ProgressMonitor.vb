@@ -31,7 +31,7 @@ Public Class ProgressMonitor
         Public Sub FireChange()
             If Me.listeners Is Nothing Then Exit Sub
             Dim s As IProgressMonitorListener
-            For Each s In Me.listeners
+            For Each s In Me.listeners.ToArray()
                 s.ProgressChanged(pm)
             Next
         End Sub
@@ -133,7 +133,7 @@ Public Class ProgressMonitor
         Me.MySuspendCounter -= 1
         ' Throws once Resume calls outnumber Suspend calls, leaving the counter at -1.
         If MySuspendCounter < 0 Then Throw New ex.ProgrammingError("ProgressMonitor.Resume called with no previous call to Suspend")
-        If Me.MyIsInUse And Not Me.MyIsShowing Then
+        If Me.MySuspendCounter = 0 And Me.MyIsInUse And Not Me.MyIsShowing Then
             Me.MyIsShowing = True
             RaiseEvent BeginProgressUI()
             Me.EventSource.Activate()
