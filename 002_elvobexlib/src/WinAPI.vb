@@ -50,8 +50,8 @@ Public Module WinAPI
     End Enum
 
     <StructLayoutAttribute(LayoutKind.Sequential)> Public Class POINTAPI
-        Dim x As Integer
-        Dim Y As Integer
+        Public x As Integer
+        Public Y As Integer
     End Class
 
     <StructLayoutAttribute(LayoutKind.Sequential)> Public Class SIZEAPI
@@ -536,7 +536,7 @@ Public Module WinAPI
 
     Public Const EM_CANUNDO = &HC6
     Public Const EM_EMPTYUNDOBUFFER = &HCD
-    Public Const EM_UNDO = &H417
+    Public Const EM_UNDO = &HC7
 
     Public Const EM_GETLIMITTEXT = &H425
     ''' <summary>
@@ -710,7 +710,7 @@ Public Module WinAPI
     Public Const FORMAT_MESSAGE_IGNORE_INSERTS As Short = &H200
     Public Const FORMAT_MESSAGE_FROM_STRING As Short = &H400
     Public Const FORMAT_MESSAGE_FROM_SYSTEM As Short = &H1000
-    Public Const FORMAT_MESSAGE_FROM_HMODULE As Short = &H900
+    Public Const FORMAT_MESSAGE_FROM_HMODULE As Short = &H800
     Public Const FORMAT_MESSAGE_ARGUMENT_ARRAY As Short = &H2000
 
     Public Const FORMAT_MESSAGE_MAX_WIDTH_MASK As Short = &HFF
@@ -781,10 +781,10 @@ Public Module WinAPI
     Declare Function ImageList_AddIcon Lib "COMCTL32" (ByVal himl As Integer, ByVal hIcon As Integer) As Integer
     Declare Function ImageList_ReplaceIcon Lib "COMCTL32" (ByVal himl As Integer, ByVal i As Integer, ByVal hIcon As Integer) As Integer
     Declare Function ImageList_GetImageCount Lib "COMCTL32" (ByVal himl As Integer) As Integer
-    Declare Function ImageList_SetImageCount Lib "COMCTL32" (ByVal himl As Integer) As Boolean
-    Declare Sub InitCommonControls Lib "COMCTL32" (ByVal himl As Integer, ByVal NewCount As Integer)
+    Declare Function ImageList_SetImageCount Lib "COMCTL32" (ByVal himl As Integer, ByVal NewCount As Integer) As Boolean
+    Declare Sub InitCommonControls Lib "COMCTL32" ()
 
-    Declare Function ImageList_Create Lib "COMCTL32" (ByVal MinCx As Short, ByVal MinCy As Short, ByVal flags As Short, ByVal cInitial As Short, ByVal cGrow As Short) As Short
+    Declare Function ImageList_Create Lib "COMCTL32" (ByVal MinCx As Short, ByVal MinCy As Short, ByVal flags As Short, ByVal cInitial As Short, ByVal cGrow As Short) As Integer
 
     ''' <summary>
     ''' resID travels as the low word of the name pointer, which the API reads as a numeric resource
@@ -809,7 +809,7 @@ Public Module WinAPI
     ''' Returns 0 when the quit message is retrieved and -1 on error, so a loop must not continue on
     ''' any nonzero value alone.
     ''' </summary>
-    Declare Auto Function SysGetMessage Lib "user32" (ByRef lpMsg As Msg, ByVal hwnd As IntPtr, ByVal wMsgFilterMin As Integer, ByVal wMsgFilterMax As Integer) As Integer
+    Declare Auto Function SysGetMessage Lib "user32" Alias "GetMessage" (ByRef lpMsg As Msg, ByVal hwnd As IntPtr, ByVal wMsgFilterMin As Integer, ByVal wMsgFilterMax As Integer) As Integer
 
     Declare Function GetInputState Lib "user32" () As Integer
 
@@ -831,7 +831,7 @@ Public Module WinAPI
 
     ' get key state
     Declare Function GetAsyncKeyState Lib "user32" (ByVal nVirtKey As Integer) As Short
-    Declare Function GetCursorPos Lib "user32" (ByRef lpPoint As POINTAPI) As Integer
+    Declare Function GetCursorPos Lib "user32" (<[In](), Out()> ByVal lpPoint As POINTAPI) As Integer
 
     Declare Sub DragAcceptFiles Lib "shell32.dll" (ByVal hwnd As IntPtr, ByVal fAccept As Integer)
 
@@ -850,7 +850,7 @@ Public Module WinAPI
     ''' </summary>
     Declare Function OpenProcess Lib "kernel32" (ByVal dwDesiredAccess As ProcAccess, ByVal bInheritHandle As Boolean, ByVal dwProcId As IntPtr) As IntPtr
     Declare Function OpenThread Lib "kernel32" (ByVal dwDesiredAccess As ThreadAccess, ByVal bInheritHandle As Boolean, ByVal dwThreadId As IntPtr) As IntPtr
-    Declare Function GetFileInformationByHandle Lib "kernel32" (ByVal hFile As IntPtr, ByVal lpFileInformation As BY_HANDLE_FILE_INFORMATION) As Boolean
+    Declare Function GetFileInformationByHandle Lib "kernel32" (ByVal hFile As IntPtr, ByRef lpFileInformation As BY_HANDLE_FILE_INFORMATION) As Boolean
     ''' <summary>
     ''' With DUPLICATE_SAME_ACCESS in dwOptions, dwDesiredAccess is ignored.
     ''' </summary>
@@ -892,7 +892,7 @@ Public Module WinAPI
     Declare Auto Function SendMessageLong Lib "user32" (ByVal hwnd As IntPtr, ByVal wMsg As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As Integer
     Declare Function WaitForSingleObject Lib "kernel32.dll" (ByVal hHandle As Integer, ByVal dwMilliseconds As Integer) As Integer
 
-    Declare Auto Function ShellExecuteEx Lib "shell32.dll" (ByRef lpExecInfo As SHELLEXECUTEINFO) As Integer
+    Declare Function ShellExecuteEx Lib "shell32.dll" (ByRef lpExecInfo As SHELLEXECUTEINFO) As Integer
 
     ''' <summary>
     ''' Two overloads: the argument type, IntPtr or Integer, picks which one is called.
@@ -917,7 +917,7 @@ Public Module WinAPI
     Declare Auto Function GetWindowText Lib "user32" (ByVal hwnd As IntPtr, ByVal lpString As String, ByVal cch As Integer) As Integer
     Declare Auto Function GetWindowTextLength Lib "user32" (ByVal hwnd As IntPtr) As Integer
 
-    Declare Auto Function SetWinfdowLong Lib "user32" (ByVal hwnd As IntPtr, ByVal nIndex As Integer, ByVal dwNewLong As Integer) As Integer
+    Declare Auto Function SetWinfdowLong Lib "user32" Alias "SetWindowLong" (ByVal hwnd As IntPtr, ByVal nIndex As Integer, ByVal dwNewLong As Integer) As Integer
     Declare Auto Function CallWindowProc Lib "user32" (ByVal lpPrevWndFunc As Integer, ByVal hwnd As IntPtr, ByVal Msg As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As Integer
 
     Declare Auto Function FindWindowEx Lib "user32" (ByVal hWnd1 As Integer, ByVal hWnd2 As Integer, ByVal lpsz1 As String, ByVal lpsz2 As String) As Integer
@@ -1022,7 +1022,7 @@ Public Module WinAPI
         Dim Success As Boolean
 
         ' A zero handle means the file could not be loaded. In that case no entry point is called
-        ' and the function goes straight to the return.
+        ' and the function returns the load error.
         hLib = LoadLibrary(Path)
         If Not hLib.Equals(IntPtr.Zero) Then
 
@@ -1037,15 +1037,21 @@ Public Module WinAPI
             ' is a status code with zero meaning success. Export names are matched
             ' case-sensitively.
             RegSvrFuncPtr = GetProcAddressRegSvr32(hLib, funcname)
-            Result = RegSvrFuncPtr()
+            If RegSvrFuncPtr Is Nothing Then
+                Result = Marshal.GetHRForLastWin32Error()
+            Else
+                Result = RegSvrFuncPtr()
+            End If
 
             ' The library is released right after the single call. RegSvrFuncPtr points into it,
             ' so it must not be called after this line.
             FreeLibrary(CInt(hLib))
 
+        Else
+            Result = Marshal.GetHRForLastWin32Error()
         End If
 
-        Return Success
+        Return Result
 
     End Function
 
@@ -1058,7 +1064,7 @@ Public Module WinAPI
     End Sub
 
     ''' <summary>
-    ''' Reaches the control by its dialog ID through the root window, instead of posting to the
+    ''' Reaches the control by its window handle through the root window, instead of posting to the
     ''' control itself.
     ''' </summary>
     Sub SetFocusAsync(ByVal target As System.Windows.Forms.Control)
@@ -1067,7 +1073,7 @@ Public Module WinAPI
         ' GetDlgCtrlID yields 0 for a window that has no ID.
         ctrId = GetDlgCtrlID(target.Handle)
         parent = GetAncestor(target.Handle, GetAncestorEnum.GA_ROOT)
-        PostMessageLong(parent, &H28, ctrId, Short.MaxValue)
+        PostMessageLong(parent, &H28, target.Handle.ToInt32(), Short.MaxValue)
     End Sub
 
     ''' <summary>
