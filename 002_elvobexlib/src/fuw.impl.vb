@@ -372,7 +372,7 @@ Public Module SystemInfo
 
             If (mSnapshot ) Then
 
-                Module32.dwSize = System.Runtime.InteropServices.Marshal.SizeOf(Module32) - 1
+                Module32.dwSize = System.Runtime.InteropServices.Marshal.SizeOf(Module32)
 
                 'Get the first module - its always the one
                 'that started the process
@@ -407,10 +407,12 @@ Public Module SystemInfo
 
         ' CurVer holds a versioned ProgID such as "ADODB.Connection.2.8".
         objRegKey = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey("ADODB.Connection\CurVer")
+        If objRegKey Is Nothing Then Return ""
         ret = CStr(objRegKey.GetValue(""))
+        objRegKey.Close()
 
         ' A missing value becomes "" through CStr, and the trimming is skipped.
-        If Len(ret) > 0 Then
+        If Len(ret) > 17 Then
             ' The prefix "ADODB.Connection." is 17 characters, so "ADODB.Connection.2.8" becomes
             ' "2.8".
             ret = Microsoft.VisualBasic.Right(ret, Len(ret) - 17)
@@ -444,7 +446,7 @@ Public Module SystemInfo
         If Len(JetVersion) = 0 Then
             IsJetVersionCurrent = True
         Else
-            Select Case My.Computer.Info.OSPlatform
+            Select Case CInt(Environment.OSVersion.Platform)
                 Case VER_PLATFORM_WIN32_WINDOWS
                     'Phiên bản sp8 dành cho Win2000
                     IsJetVersionCurrent = JetVersion >= "4.0.8015.0"
@@ -502,6 +504,7 @@ Public Module SystemInfo
         ' A missing EnumLUA value gives 0 here, so only an exact 1 counts as active; any other
         ' value falls through and returns False.
         iValue = CInt(objRegKeyVal.GetValue("EnableLUA"))
+        objRegKeyVal.Close()
         If iValue = 1 Then Return True
     End Function
 
