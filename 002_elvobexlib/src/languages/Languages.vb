@@ -147,6 +147,7 @@ Namespace languages
             Dim readParam As Boolean
             Dim idStr As String
             Dim outStr As String
+            Dim hasNamed As Boolean
 
             Dim arr_params As New ArrayList
 
@@ -166,12 +167,19 @@ Namespace languages
                 End If
             Next i
 
+            For Each p As String In arr_params
+                If p.TrimStart("%"c) <> "" Then hasNamed = True
+            Next
+
             'translate
             For Each param As String In arr_params
+                ' A lone '%' waits until no named reference is left in the text.
+                If hasNamed AndAlso param.TrimStart("%"c) = "" Then Continue For
+                outStr = Nothing
                 Try
                     ' With toPluralForm, "%%item" looks up "items". Without it, both '%' signs are
                     ' just stripped.
-                    If toPluralForm And param.Substring(0, 2) = "%%" Then
+                    If toPluralForm AndAlso param.StartsWith("%%") Then
                         idStr = param.TrimStart("%"c) & "s"
                     Else
                         idStr = param.TrimStart("%"c)
