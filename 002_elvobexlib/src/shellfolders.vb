@@ -103,6 +103,8 @@ Public Module ShellFolders
          ByVal dwFlags As Integer, _
          <MarshalAs(UnmanagedType.VBByRefStr)> ByRef pszPath As String) As Integer
 
+    Private Declare Function DestroyIcon Lib "user32" (ByVal hIcon As IntPtr) As Boolean
+
 
 #End Region
 
@@ -191,10 +193,14 @@ Public Module ShellFolders
                 System.Runtime.InteropServices.Marshal.SizeOf(fInfo), _
                 WinAPI.FileInfoFlags.SHGFI_ICON Or WinAPI.FileInfoFlags.SHGFI_SHELLICONSIZE Or WinAPI.FileInfoFlags.SHGFI_SMALLICON)
 
+            Dim ip As New IntPtr(fInfo.hIcon)
             Try
-                Dim ip As New IntPtr(fInfo.hIcon)
-                res = Icon.FromHandle(ip)
+                Using tmpIcon As Icon = Icon.FromHandle(ip)
+                    res = CType(tmpIcon.Clone(), Icon)
+                End Using
             Catch ex As Exception
+            Finally
+                If ip <> IntPtr.Zero Then DestroyIcon(ip)
             End Try
             Return res
         End If
