@@ -204,10 +204,15 @@ Fehler:
 		Dim pInfo As New ProcessStartInfo(exeFile)
 		pInfo.Arguments = args
 
+		proc.Dispose()
 		proc = Process.Start(pInfo)
-		proc.WaitForExit()
+		Try
+			proc.WaitForExit()
 
-		Return proc.ExitCode
+			Return proc.ExitCode
+		Finally
+			proc.Dispose()
+		End Try
 
 	End Function
 
@@ -233,7 +238,13 @@ Fehler:
 		sConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0;Jet OLEDB:Database Password=YOUR_DB_PASSWORD;" & Properties & "Data Source=" & sTempCompDBName
 
 
-		ExecJetComp(tempDBName, sTempCompDBName, GlobalDBPasswort)
+		Dim iExitCode As Integer = ExecJetComp(tempDBName, sTempCompDBName, GlobalDBPasswort)
+		If iExitCode <> 0 Then
+			If fso.FileExists(sTempCompDBName) Then fso.DeleteFile(sTempCompDBName, True)
+			Cursor.Current = Cursors.Default
+			If bRaiseErrors Then Throw New IOException("jetcomp.exe exit code " & iExitCode)
+			Exit Sub
+		End If
 		GC.Collect()
 		GC.WaitForPendingFinalizers()
 
