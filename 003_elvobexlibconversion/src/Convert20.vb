@@ -123,6 +123,7 @@ Friend Module Convert20
             rs.CacheSize = 1000
 
             rs.Open("SELECT * FROM Verknuepfungsdaten", db.Connection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
+            Try
             ' On an empty table both BOF and EOF are True and the loop is skipped.
             If rs.BOF = False And rs.EOF = False Then rs.MoveFirst()
 
@@ -153,7 +154,10 @@ Friend Module Convert20
                 rs.Update()
                 rs.MoveNext()
             Loop
+            Finally
+            If rs.EditMode <> ADODB.EditModeEnum.adEditNone Then rs.CancelUpdate()
             rs.Close()
+            End Try
             rs = Nothing
         End If
 
