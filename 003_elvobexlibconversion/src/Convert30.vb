@@ -153,6 +153,8 @@ Module Convert30
             ' Recurses through the whole tree below the root. Each level's Update at the end of
             ' CreateHasChildren writes HasChildren, the root row included.
             CreateHasChildren(scrRootStruct)
+
+            .Close()
         End With
 
         Progress = "Create Table for Index"
@@ -380,6 +382,7 @@ CleanupDatabase:
         ' With no document rows there is nothing to convert, and this counts as success.
         If tabVerw.EOF Or tabVerw.BOF Then
             ConvertRelative = True
+            tabVerw.Close()
             Exit Function
         End If
 
