@@ -223,8 +223,8 @@ Public Class DbMain
             ' freshly opened one over Information.
             If myInfoRS.State And ADODB.ObjectStateEnum.adStateOpen Then
                 myInfoRS.Close()
-                myInfoRS = Nothing
             End If
+            myInfoRS = Nothing
         End If
 
         If myInfoRS Is Nothing Then
@@ -244,10 +244,10 @@ Public Class DbMain
     Friend Function GetLocalInfoRS() As ADODB.Recordset
         ' Wenn noch ein RS da ist, freigeben, um opening twice Fehler zu vermeiden
         If Not (myLocalInfoRS Is Nothing) Then
-            If Not (myLocalInfoRS.State = ADODB.ObjectStateEnum.adStateOpen) Then
+            If myLocalInfoRS.State = ADODB.ObjectStateEnum.adStateOpen Then
                 myLocalInfoRS.Close()
-                myLocalInfoRS = Nothing
             End If
+            myLocalInfoRS = Nothing
         End If
 
 
@@ -422,7 +422,7 @@ ret:
             If Not (strImagePath = "") Then
                 iFreefile = FileSystem.FreeFile()
                 FileOpen(iFreefile, strImagePath, OpenMode.Binary, OpenAccess.Default, OpenShare.Default, -1)
-                ReDim bytFileBytes(CInt(FileLen(strImagePath)))
+                ReDim bytFileBytes(CInt(FileLen(strImagePath)) - 1)
                 FileGet(iFreefile, bytFileBytes)
                 FileClose(iFreefile)
                 .Fields("Binary").AppendChunk(bytFileBytes)
@@ -432,6 +432,10 @@ ret:
 
 End_tag:
         edited_rs.Filter = ADODB.FilterGroupEnum.adFilterNone
+        If edited_rs.State = ADODB.ObjectStateEnum.adStateOpen Then
+            If edited_rs.EditMode <> ADODB.EditModeEnum.adEditNone Then edited_rs.CancelUpdate()
+            edited_rs.Close()
+        End If
     End Sub
 
     '
