@@ -267,9 +267,11 @@ Public Class AppOptions
         ' Builds a second instance and reads the INI into it, then copies these four values
         ' into this one, so a following write keeps what the plugins stored instead of
         ' overwriting it with the values held here. Reading runs SetLanguage on that instance
-        ' too, so the thread UI culture is reset from the file's language settings.
+        ' too, so the thread UI culture is saved before and restored afterwards.
+        Dim savedUICulture As CultureInfo = Thread.CurrentThread.CurrentUICulture
         Dim a As New AppOptions(False, myOverrides)
         a.DoIO(Options.nfIODirEnum.Read)
+        Thread.CurrentThread.CurrentUICulture = savedUICulture
         RecallAcrobatSaveWarning = a.RecallAcrobatSaveWarning
         RecallExcelSaveWarning = a.RecallExcelSaveWarning
         RecallWordSaveWarning = a.RecallWordSaveWarning
