@@ -105,7 +105,7 @@ Public Class HtmlPasteHelper
                 If htmlstream IsNot Nothing Then
                     'let the begining of the stream for the reader
                     htmlstream.Position = 0
-                    Dim htmlbytes(CType(htmlstream.Length, Integer)) As Byte
+                    Dim htmlbytes(CType(htmlstream.Length, Integer) - 1) As Byte
                     htmlstream.Read(htmlbytes, 0, CType(htmlstream.Length, Integer))
                     'return the html format
                     Return enc.GetString(htmlbytes)
@@ -163,13 +163,13 @@ Public Class HtmlPasteHelper
 
         p = "onmouse\w+\s*=\s*""[^""]*"""
         contentHtml = Regex.Replace(contentHtml, p, "", RegexOptions.Singleline Or RegexOptions.IgnoreCase)
-        ' This removes everything from class= up to the tag's closing >, including any attributes
-        ' after it, not just the class value.
-        p = "class\s*=[^>]*"
+        ' This removes only the class attribute and its value inside a tag, keeping any attributes
+        ' after it.
+        p = "(?<=<[^<>]*\s)class\s*=\s*(?:""[^""]*""|'[^']*'|[^\s>]*)"
         contentHtml = Regex.Replace(contentHtml, p, "", RegexOptions.Singleline Or RegexOptions.IgnoreCase)
         p = "<a[^>]*>.*?</a>"
-        ' This runs after the class removal, so an href that comes after a class attribute in the
-        ' same tag is already gone here. Anchors whose href starts with norm:struct are kept
+        ' This runs after the class removal, which leaves the href of the same tag in place
+        ' here. Anchors whose href starts with norm:struct are kept
         ' whole. All other anchors lose their tags but keep their inner text.
         contentHtml = Regex.Replace(contentHtml, p, AddressOf checkRegExMatch, RegexOptions.Singleline Or RegexOptions.IgnoreCase)
         p = "style\s*=\s*""[^""]*"""
@@ -306,12 +306,12 @@ Public Class HyperlinkInfo
         If Strings.LCase(Strings.Left(s, 5)) = "norm:" Then
             s = Strings.Right(s, Strings.Len(s) - 5)
         End If
-        Dim split() As String = Strings.Split(s, ";")
+        Dim split() As String = Regex.Split(s, "(?<!\\);")
         Dim splitCommand() As String
         For i As Integer = LBound(split) To UBound(split)
             ' The key is the first piece and the value is the last piece. Unknown keys are
             ' ignored, so "cmd=open" parses to an empty link.
-            splitCommand = Strings.Split(split(i), "=")
+            splitCommand = Regex.Split(split(i), "(?<!\\)=")
             Dim var As String = Trim(splitCommand(LBound(splitCommand)))
             Dim valueText As String = Trim(splitCommand(UBound(splitCommand)))
             Select Case Strings.LCase(var)
@@ -353,8 +353,8 @@ Public Class HyperlinkList
     End Function
 
     ''' <summary>
-    ''' Each item's ToRtf already carries its own header and footer, so those groups are nested
-    ''' inside the outer header and separated by \par.
+    ''' Each item's RTF fragment is placed inside the one outer header and footer, and the
+    ''' fragments are separated by \par.
     ''' </summary>
     Public Function ToRtf()
         Dim A() As String
@@ -364,7 +364,7 @@ Public Class HyperlinkList
         If isTo = -1 Then Return ""
         ReDim A(isTo)
         For i As Integer = 0 To isTo
-            A(i) = Me.Item(i).ToRtf
+            A(i) = Me.Item(i).ToRtfFragment
         Next
         ret &= Strings.Join(A, "\par")
         ret &= "}"

@@ -190,5 +190,11 @@ Public Class ClipboardTests
         Program.SelectNode("Structure", "Target")
         Program.DoCommand("ID_PasteNfHyperlinkSub")
         Assert.Equal({"Hyperlink - New node"}, Program.ChildNodes("Structure", "Target"))
+        ' The link's separators in a title.
+        NewNodeAfter("Costs; 2024=final", "Structure", "Target")
+        Program.DoCommand("ID_Copy")
+        Program.SelectNode("Structure", "Target")
+        Program.DoCommand("ID_PasteNfHyperlinkSub")
+        Assert.Equal({"Hyperlink - New node", "Hyperlink - Costs; 2024=final"}, Program.ChildNodes("Structure", "Target"))
     End Sub
 End Class
