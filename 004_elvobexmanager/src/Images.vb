@@ -397,7 +397,7 @@ Public Module Images
     End Function
 
     Friend Function MyLoadIcon(ByVal RES_ID As Integer, Optional ByRef FileName As String = "") As IconStruct
-		Dim ret As IconStruct
+		Dim ret As New IconStruct
         Dim hImage As IntPtr
         Dim f As String
         Dim hInst As IntPtr
@@ -414,9 +414,10 @@ Public Module Images
             hInst = New IntPtr(0)
             hImage = WinAPI.LoadImageStr(hInst, f, WinAPI.ImgTypeEnum.IMAGE_ICON, 0, 0, WinAPI.LoadResourceEnum.LR_LOADFROMFILE)
         End If
-		ret.Icon = Bitmap.FromHicon(hImage)
-        If hImage.Equals(0) Then ' Fallback:
+        If hImage.Equals(IntPtr.Zero) Then ' Fallback:
             ret.Icon = Compatibility.VB6.Support.LoadResPicture(RES_ID, Compatibility.VB6.LoadResConstants.ResIcon)
+        Else
+            ret.Icon = Bitmap.FromHicon(hImage)
         End If
         MyLoadIcon = ret
 	End Function
