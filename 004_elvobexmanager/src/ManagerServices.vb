@@ -20,7 +20,7 @@ Public Module ManagerServices
       StartupErrorDescr = e.Message
       ' -1 only marks that an error was recorded.
       StartupErrorNum = -1
-      StartupErrorSource = e.Source
+      StartupErrorSource = source
 
    End Sub
 
@@ -90,8 +90,9 @@ Public Module ManagerServices
       ' next call.
       If appInstallPath = "" Then
          Try
-            Dim kReg As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\App Paths\NormMgr4.exe", False)
-            appInstallPath = CStr(kReg.GetValue(Nothing))
+            Using kReg As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\App Paths\NormMgr4.exe", False)
+               appInstallPath = CStr(kReg.GetValue(Nothing))
+            End Using
             ' The App Paths default value is the full exe path, so two GetDirectoryName calls
             ' climb to the parent of the exe folder, e.g. "C:\App\Bin\NormMgr4.exe" gives
             ' "C:\App".
@@ -210,7 +211,7 @@ Public Class NormParams
          ElseIf p = "/F" Then
             ForceRun = True
          ElseIf Left(p, 6) = "/NORM:" Then
-            StartupDdeCommand = Right(item, Len(p) - 1)
+            StartupDdeCommand = Right(item, Len(p) - 6)
          ElseIf Left(p, 7) = "/OLEDB:" Then
             OleDbProvider = (UCase(Right(item, Len(p) - 7)))
          ElseIf Left(p, 3) = "/E:" Then
