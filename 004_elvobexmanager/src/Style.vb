@@ -76,6 +76,14 @@ Public Class Style
 		Return sd
 	End Function
 
+	Private Shared Function CutAtUnit(ByVal v As String) As String
+		Dim i As Int32 = v.ToLower().IndexOfAny("abcdefghijklmnopqrstuvwxyz%".ToCharArray())
+		If i >= 0 Then
+			Return v.Remove(i)
+		End If
+		Return v
+	End Function
+
 	Public Shared Function PointToHtmlFontSize(ByVal p As Single) As FontSizeEnum
 		Select Case p
 			' The first matching Case wins, so shared bounds such as 11 and 13 go to the lower
@@ -170,9 +178,9 @@ Public Class Style
 
 		'Firstline indent
 		If sd.ContainsKey("text-indent") Then
-			' Everything from the first "p" on is cut, so "12pt" gives 12. A value with no "p"
-			' makes Remove throw, and a non-integer number makes CType throw.
-			Dim v As Int32 = CType(sd("text-indent").Remove(sd("text-indent").IndexOf("p"c)), Int32)
+			' Everything from the unit on is cut, so "12pt" gives 12 and "2em" gives 2. A value with
+			' no unit is used whole, and a non-integer number makes CType throw.
+			Dim v As Int32 = CType(CutAtUnit(sd("text-indent")), Int32)
 			Me.FirstLineIndent = v
 		End If
 		'Alignment
@@ -194,19 +202,19 @@ Public Class Style
 		End If
 		'Margin right/left/top/bottom
 		If sd.ContainsKey("margin-bottom") Then
-			Dim v As Int32 = CType(sd("margin-bottom").Remove(sd("margin-bottom").IndexOf("p"c)), Int32)
+			Dim v As Int32 = CType(CutAtUnit(sd("margin-bottom")), Int32)
 			Me.MarginBottom = v
 		End If
 		If sd.ContainsKey("margin-top") Then
-			Dim v As Int32 = CType(sd("margin-top").Remove(sd("margin-top").IndexOf("p"c)), Int32)
+			Dim v As Int32 = CType(CutAtUnit(sd("margin-top")), Int32)
 			Me.MarginTop = v
 		End If
 		If sd.ContainsKey("margin-left") Then
-			Dim v As Int32 = CType(sd("margin-left").Remove(sd("margin-left").IndexOf("p"c)), Int32)
+			Dim v As Int32 = CType(CutAtUnit(sd("margin-left")), Int32)
 			Me.MarginLeft = v
 		End If
 		If sd.ContainsKey("margin-right") Then
-			Dim v As Int32 = CType(sd("margin-right").Remove(sd("margin-right").IndexOf("p"c)), Int32)
+			Dim v As Int32 = CType(CutAtUnit(sd("margin-right")), Int32)
 			Me.MarginRight = v
 		End If
 
@@ -472,7 +480,7 @@ Public Class Style
 			StyleSheetStr = StyleSheetStr & s
 
 			s = s2.Substring(s2.LastIndexOf(":"c) + 1)
-			s = s.Remove(s.IndexOf("p"c))
+			s = CutAtUnit(s)
 		Catch e As Exception
 			StyleSheetStr = ""
 		End Try
