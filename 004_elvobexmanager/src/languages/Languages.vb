@@ -184,10 +184,16 @@ Public Module Languages
             Next
             ' The leading "%" signs are dropped before the lookup. In plural form a "%%" reference
             ' gets an "s" appended, so "%%file" looks up "files". Every occurrence of the
-            ' reference is replaced.
+            ' reference is replaced. A lone "%" waits until no named reference is left in the text.
+            Dim hasNamed As Boolean
             For Each refstring In referenceLines
+                If refstring.TrimStart("%"c) <> "" Then hasNamed = True
+            Next
+            For Each refstring In referenceLines
+                If hasNamed AndAlso refstring.TrimStart("%"c) = "" Then Continue For
+                s = Nothing
                 Try
-                    If toPluralForm And refstring.Substring(0, 2) = "%%" Then
+                    If toPluralForm AndAlso refstring.StartsWith("%%", StringComparison.Ordinal) Then
                         s = InternalGetString(refstring.TrimStart("%"c) & "s")
                     Else
                         s = InternalGetString(refstring.TrimStart("%"c))
