@@ -83,7 +83,10 @@ Trace.WriteLine("startup.14")
 Trace.WriteLine("startup.15")
         ' Without full trust, startup stops before the exception handlers, version setup and
         ' main window.
-        If Not CheckForSecurityPermissions() Then Exit Sub
+        If Not CheckForSecurityPermissions() Then
+            If Not SplashScreen Is Nothing Then SplashScreen.Close()
+            End
+        End If
 Trace.WriteLine("startup.16")
 
 Trace.WriteLine("startup.17")
