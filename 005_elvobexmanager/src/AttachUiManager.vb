@@ -70,8 +70,7 @@ Friend Class AttachUiManager
 	''' Callers pass the returned generation back to NotifyAsyncDataComplete.
 	''' </summary>
 	<NonGuiThread()> Public Function RegisterAsyncDataSource() As Integer
-		Interlocked.Increment(DocListGeneration)
-		Return DocListGeneration
+		Return Interlocked.Increment(DocListGeneration)
 	End Function
 
 	Protected DocListGeneration As Integer
@@ -130,7 +129,7 @@ Friend Class AttachUiManager
 	Public Shared Function DItoVLI(ByVal di As DocInfoManager) As Infragistics.Win.ValueListItem
 		DItoVLI = New Infragistics.Win.ValueListItem
 		DItoVLI.DisplayText = di.ToString()
-		If DItoVLI.DisplayText = "" Then
+		If DItoVLI.DisplayText = "" AndAlso Debugger.IsAttached Then
 			Debugger.Break()
 		End If
 		DItoVLI.DataValue = di
@@ -274,6 +273,7 @@ Friend Class AttachUiManager
 		End If
 		' The old target type and target are saved in LastDoc so ExchangeTargetHistory can
 		' store the current history under the previous key.
+		LastDoc = CType(CurrentDoc.CreateClone(False), DocInfoManager)
 		LastDoc.TargetType = CurrentDoc.TargetType
 		LastDoc.Target = CurrentDoc.Target
 		CurrentDoc.TargetType = newType
