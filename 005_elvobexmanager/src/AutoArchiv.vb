@@ -163,7 +163,7 @@ Class AutoArchiv
                                 NotFoundCount += 1
                             End If
                         Catch ex As Exception
-                            DlgRes = AppServices.MsgBox2(pr.Gui, ex.Message, MsgBoxStyle.AbortRetryIgnore Or MsgBoxStyle.Critical Or MsgBoxStyle.Question, Nothing)
+                            DlgRes = AppServices.MsgBox2(pr.Gui, ex.Message, MsgBoxStyle.AbortRetryIgnore Or MsgBoxStyle.Critical, Nothing)
                             If DlgRes = DialogResult.Abort Then Return False
                         End Try
                     Loop Until DlgRes = DialogResult.Ignore
@@ -337,10 +337,10 @@ jolietIsOk:
                         ' The comparison is skipped only when the remembered answer is No.
                         files = True
                         If Util.CompareFiles(newPath, newFi.FullName) Then
-                            ' Identical content means the existing file is reused and nothing is
-                            ' copied.
-                            duplName2 = True
+                            ' Identical content lets the user reuse the existing file, and then
+                            ' nothing is copied.
                             If MessageBoxForm.DoDialog(mm.Form, languages.Languages.GetString2("DlgTransferCompare", False, False), MessageBoxButtons.YesNo, MessageBoxIcon.Question, languages.Languages.GetString2("DlgTransferCompareTitle", False, False), Options.RecallTransferCompare, Options.RecallTransferCompareValue, False) = DialogResult.Yes Then
+                                duplName2 = True
                             End If
                             If Options.RecallTransferCompareValue = DialogResult.No Then
                                 Options.RecallTransferCompare = True
@@ -474,7 +474,7 @@ jolietIsOk:
         Dim dirname As Object = fi.DirectoryName
         Dim ext As String = fi.Extension
         If ext <> "" Then
-            sub_ = fi.Name.Replace(fi.Extension, "")
+            sub_ = fi.Name.Substring(0, fi.Name.Length - fi.Extension.Length)
         Else
             sub_ = fi.Name
         End If
