@@ -39,6 +39,8 @@ Namespace COM
       Public Shared NormAppRegClassHandle As Int32
       Public Shared StructureRegClassHandle As Int32
       Public NfHub As Object
+      Private ReadOnly PendingStructures As New Queue(Of [Structure])
+      Private ReadOnly FireLock As New Object
       Private Shared COMClassHandle As Int32
       Private Shared COMInitialized As Boolean
       Public Shared ReadOnly CommandQ As New Queue(Of ComCommand)
@@ -70,8 +72,14 @@ Namespace COM
          If mm Is Nothing Then
             ' BeginInvoke runs the event on a thread pool thread, so slow COM subscribers do not
             ' block the caller.
+            SyncLock PendingStructures
+               PendingStructures.Enqueue(Nothing)
+            End SyncLock
             del.BeginInvoke(Nothing, Nothing, Nothing)
          Else : If mm.UserAccess.AllowCOM Then
+               SyncLock PendingStructures
+                  PendingStructures.Enqueue(mm.ComObject)
+               End SyncLock
                del.BeginInvoke(mm.ComObject, Nothing, Nothing)
             End If
          End If
@@ -79,6 +87,10 @@ Namespace COM
 
       Private Sub FireCurrentStructureChanged(ByVal struct As [Structure])
          Static InitialEvent As Boolean = True
+         SyncLock FireLock
+         SyncLock PendingStructures
+            struct = PendingStructures.Dequeue()
+         End SyncLock
          ' structPresent is True when no structure is passed; InitialEvent takes this value at the
          ' end, so the next call knows whether a structure was present before.
          Dim structPresent As Boolean = (struct Is Nothing)
@@ -104,6 +116,7 @@ Namespace COM
             RaiseEvent CurrentStructureChanged(struct)
          Catch ex As Exception When Not NormDebug
          End Try
+         End SyncLock
 
       End Sub
 
