@@ -797,7 +797,7 @@ EndInetSync:
             ppvObject = IntPtr.Zero
 
             ' A non-zero outer unknown means aggregation, which is not supported.
-            If pUnkOuter <> IntPtr.Zero Then Exit Function
+            If pUnkOuter <> IntPtr.Zero Then Return &H80040110 ' CLASS_E_NOAGGREGATION
 
             ' Each accepted IID receives an IStructure pointer to a fresh Structure without a
             ' manager.
@@ -809,7 +809,7 @@ EndInetSync:
 
                 Return elvobex.lib.Constants.S_OK
             Else
-                Return 0
+                Return &H80004002 ' E_NOINTERFACE
             End If
 
         End Function
