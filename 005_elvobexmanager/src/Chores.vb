@@ -32,9 +32,10 @@ Friend Class Chores
         Dim noticeName As String = languages.Languages.GetString("ExportInfoFileName") & ".txt"
         Dim noticeContent As String = languages.Languages.GetString("ExportInfoFileContent")
         Try
-            Dim sw As StreamWriter = File.CreateText(Path.Combine(fld, noticeName))
-            sw.WriteLine(noticeContent)
-            sw.Close()
+            Using sw As StreamWriter = File.CreateText(Path.Combine(fld, noticeName))
+                sw.WriteLine(noticeContent)
+                sw.Close()
+            End Using
         Catch
             Return
         End Try
