@@ -94,6 +94,7 @@ Module ConvertIni
             Exit Sub
         End If
         Dim ts As IO.StreamReader = IO.File.OpenText(OldFileName)
+        Try
 
         rdString = ts.ReadLine()
         ' Each tag must fill the whole line. Leading or trailing spaces make the match fail.
@@ -290,6 +291,8 @@ Module ConvertIni
                                                                                 ' it.
                                                                                 rdString = ts.ReadLine()
                                                                                 DocumentFolder = ts.ReadLine
+                                                                                OptionIO(Options.nfIODirEnum.nfIODirWrite, UseDocumentFolder, "UseDocumentFolderDefault")
+                                                                                OptionIO(Options.nfIODirEnum.nfIODirWrite, DocumentFolder, "DocumentFolderDefault")
 
                                                                                 rdString = ts.ReadLine()
 
@@ -331,6 +334,9 @@ Module ConvertIni
                                                                             rdString = ts.ReadLine()
 
                                                                             If rdString <> "</ErzwingeStandardSchrift>" Then
+                                                                                Frage = 483
+                                                                                AppServices.MsgBox2(CType(owner, Form), languages.Languages.GetString(Frage) _
+                                                                                                                                    , MsgBoxStyle.OkOnly, Nothing)
                                                                                 Exit Sub
                                                                             End If
                                                                         End If
@@ -443,6 +449,7 @@ Module ConvertIni
                                                                         End If
                                                                     End If 'iVersion <= "2003.1"
 
+                                                                    ts.Close()
                                                                     ts = Nothing
 
                                                                 End If 'Ok, Ende der Datei erreicht.
@@ -460,6 +467,9 @@ Module ConvertIni
                 End If 'Version war nicht gleich.
             End If 'Version war nicht gleich.
         End If 'Elvobex war nicht gleich.
+        Finally
+            If ts IsNot Nothing Then ts.Close()
+        End Try
 
     End Sub
 
