@@ -108,12 +108,20 @@ Partial Friend Class DdeServerClass
         Dim del As New OnExecuteAsyncDelegate(AddressOf Me.OnExecuteAsync)
         ' The work runs on a thread-pool thread and Processed is returned at once, so the DDE
         ' client is not blocked and never sees the outcome.
-        Call del.BeginInvoke(conversation, cmd, Nothing, Nothing)
+        Call del.BeginInvoke(conversation, cmd, AddressOf OnExecuteAsyncDone, del)
         Return ExecuteResult.Processed
 
     End Function
 
     Private Delegate Sub OnExecuteAsyncDelegate(ByVal conversation As NDde.Server.DdeConversation, ByVal cmd As String)
+
+    Private Sub OnExecuteAsyncDone(ByVal ar As IAsyncResult)
+        Try
+            CType(ar.AsyncState, OnExecuteAsyncDelegate).EndInvoke(ar)
+        Catch ex As Exception
+            AppServices.DebugDisplayException(Nothing, ex, NormDebug, False, Nothing, True)
+        End Try
+    End Sub
 
     ''' <summary>
     ''' Runs the command on the GUI thread of the active window, once a window exists and has
