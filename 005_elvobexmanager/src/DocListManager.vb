@@ -73,8 +73,7 @@ Friend Class DocListManager
     ''' </summary>
     <NonGuiThread()>
     Public Function RegisterAsyncDataSource() As Integer
-        Interlocked.Increment(CommonHistoryListGeneration)
-        Return CommonHistoryListGeneration
+        Return Interlocked.Increment(CommonHistoryListGeneration)
     End Function
 
     Friend Sub HandleEvent(ByVal ev As NfEvent)
