@@ -543,7 +543,7 @@ Friend Class DocOperations
                 nodeRecord.Update(False, False)
                 t.Commit()
             Catch ex As Exception
-                If Not t.Running Then
+                If t.Running Then
                     t.Rollback()
                 End If
                 StructureOperations.HandleDBException(ex, mm)
@@ -656,13 +656,15 @@ Friend Class DocOperations
         prog.BeginUI(True)
         prog.SetMaxProgress(files.Count, True)
 
+        Dim s As ICSharpCode.SharpZipLib.Zip.ZipOutputStream = Nothing
+        Dim fs As FileStream = Nothing
         Try
             ' SharpZipLib encodes entry names with this process-wide code page, so non-ASCII names
             ' decode with the system OEM page. The setting stays in effect for all later zip work
             ' in the process.
             ICSharpCode.SharpZipLib.Zip.ZipConstants.DefaultCodePage = WinAPI.GetOEMCP
             Dim crc As New ICSharpCode.SharpZipLib.Checksum.Crc32()
-            Dim s As New ICSharpCode.SharpZipLib.Zip.ZipOutputStream(File.Create(targetFilePath))
+            s = New ICSharpCode.SharpZipLib.Zip.ZipOutputStream(File.Create(targetFilePath))
             s.SetLevel(6) ' 0-9, 9 being the highest level of compression
 
             Dim filePath As String
@@ -673,7 +675,7 @@ Friend Class DocOperations
                     Continue For
                 End If
                 prog.SetInfo(Languages.GetString("ActZipDetail", c, files.Count))
-                Dim fs As FileStream = File.OpenRead(filePath)
+                fs = File.OpenRead(filePath)
                 ' The whole file is held in memory. CInt limits this to files under 2 GB; larger
                 ' ones raise an overflow that the outer handler reports. A zero-length file gives
                 ' an empty array.
@@ -712,6 +714,11 @@ Friend Class DocOperations
             s.Finish()
             s.Close()
         Catch ex As Exception
+            Try
+                If fs IsNot Nothing Then fs.Close()
+                If s IsNot Nothing Then s.Close()
+            Catch
+            End Try
             prog.EndUI()
             MsgBox2(mm.Form, ex.Message, MsgBoxStyle.Exclamation, ActionName)
 
