@@ -308,6 +308,7 @@ Friend Class FileSystem2Structure
             Return p
         Catch ex As Exception
             StructureOperations.HandleDBException(ex, p)
+            If Not p Is Nothing Then p.Dispose()
             Return Nothing
         End Try
     End Function
