@@ -157,6 +157,9 @@ Friend Class HTMLEditor
             If tb.DockedRow <> row Then
               tb.DockedRow = row
             End If
+            If tb.DockedColumn <> column Then
+              tb.DockedColumn = column
+            End If
           Else
             column += 1
             If tb.DockedRow <> row Then
@@ -431,6 +434,7 @@ Friend Class HTMLEditor
         If mBody IsNot Nothing Then
           mBody.Style = ""
         End If
+        zoomFactor = 100
         InitBrowserForStructure()
         ' SetText throws until this flag is set. FinishDB clears it again along with any pending
         ' value.
@@ -642,7 +646,7 @@ Friend Class HTMLEditor
         ParentElement = ParentElement.Parent
       Loop Until a.ToLower = "a"
       Me.Cursor = Cursors.Default
-      ToolTip1.Hide(mm.Form)
+      ToolTip1.Hide(mm.Form.DetailControl.Editor)
     Catch ex As Exception
     End Try
   End Sub
@@ -1409,7 +1413,7 @@ Friend Class HTMLEditor
       currentHtml = mWB.Document.Body.InnerHtml
       mDoc.ExecCommand("FontName", False, f.Name)
       mDoc.ExecCommand("FontSize", False, s)
-      mDoc.ExecCommand("ForeColor", False, c.Name)
+      mDoc.ExecCommand("ForeColor", False, String.Format("#{0:X2}{1:X2}{2:X2}", c.R, c.G, c.B))
       ' Bold and the other style commands toggle, so each is issued only when the chosen style
       ' differs from the current state.
       If ((f.Style And FontStyle.Bold) = FontStyle.Bold) Xor Me.IsBold Then
@@ -1469,13 +1473,13 @@ Friend Class HTMLEditor
     rng = selec.createRange()
     ' Inline styles are removed from every span in the document, not only in the selection.
     ' RemoveFormat then acts on the selection.
+    currentHtml = mWB.Document.Body.InnerHtml
     For Each e In mDOMDoc.all
       If e.tagName.ToLower.Equals("span") Then
         e.removeAttribute("style", 0)
       End If
     Next
     If mWB.Document IsNot Nothing Then
-      currentHtml = mWB.Document.Body.InnerHtml
       mWB.Document.ExecCommand("RemoveFormat", False, Nothing)
       If currentHtml.Equals(mWB.Document.Body.InnerHtml) = False Then
         OnTextChanged()
@@ -1620,7 +1624,7 @@ Friend Class HTMLEditor
           False) = DialogResult.Cancel Then Exit Sub
         PasteNormalized()
       Case HtmlPasteMethodEnum.PlainText
-        PastePlainText()
+        InsertClipboardPlainText()
     End Select
     mDoc.Focus()
     If Not currentHtml.Equals(mWB.Document.Body.InnerHtml) Then
@@ -1663,6 +1667,7 @@ Friend Class HTMLEditor
       End If
       Rng.pasteHTML(c)
     Catch ex As Exception
+      AppServices.MsgBox2(Nothing, ex.Message, MsgBoxStyle.Exclamation, Replace(cmnuPasteNormalized.Text, "&", ""))
     Finally
       ' The alert is shown whenever the helper reports its fallback path, even if pasting failed.
       If clipboardContentsObtainedUsingWbHack Then
@@ -1672,16 +1677,19 @@ Friend Class HTMLEditor
   End Sub
   Public Sub PastePlainText()
      currentHtml = mWB.Document.Body.InnerHtml
-    Dim rng As mshtml.IHTMLTxtRange
-    Try
-      rng = TryCast(mDOMDoc.selection.createRange(), mshtml.IHTMLTxtRange)
-      rng.pasteHTML(Clipboard.GetText(TextDataFormat.Text))
-    Catch ex As Exception
-    End Try
+    InsertClipboardPlainText()
     mDoc.Focus()
     If currentHtml.Equals(mWB.Document.Body.InnerHtml) = False Then
       OnTextChanged()
     End If
+  End Sub
+  Private Sub InsertClipboardPlainText()
+    Dim rng As mshtml.IHTMLTxtRange
+    Try
+      rng = TryCast(mDOMDoc.selection.createRange(), mshtml.IHTMLTxtRange)
+      rng.text = Clipboard.GetText(TextDataFormat.Text)
+    Catch ex As Exception
+    End Try
   End Sub
   Public Sub Copy()
     mWB.Document.ExecCommand("Copy", False, Nothing)

@@ -36,7 +36,7 @@ Namespace mshtml
     End Interface
 
     Public Interface IHTMLTxtRange
-        ReadOnly Property text As String
+        Property text As String
         Sub collapse(Optional ByVal Start As Boolean = True)
         Function duplicate() As IHTMLTxtRange
         Function findText(ByVal String1 As String, Optional ByVal count As Integer = 1073741823, Optional ByVal Flags As Integer = 0) As Boolean
