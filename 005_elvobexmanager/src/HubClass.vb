@@ -253,20 +253,20 @@ Friend Class HubClass
 			lastPoi = lastMainManager.CurrentPoi
 		End If
 
-		' Closes every window except the new one, oldest first. The loop only ends when closing
-		' shrinks the list; entries without a form are removed directly, and errors are swallowed
-		' so the loop tries again.
+		' Closes every window except the new one, oldest first. The loop stops as soon as an
+		' attempt does not shrink the list; entries without a form are removed directly, and
+		' errors are swallowed.
 		While (MainManagers.Count > 1)
+			Dim countBefore As Integer = MainManagers.Count
 			Try
 				If MainManagers(0) IsNot newMainManager Then
-					If MainManagers(0).Form Is Nothing Then MainManagers.RemoveAt(0)
-					MainManagers(0).Form.Close()
+					If MainManagers(0).Form Is Nothing Then MainManagers.RemoveAt(0) Else MainManagers(0).Form.Close()
 				Else
-					If MainManagers(MainManagers.Count - 1).Form Is Nothing Then MainManagers.RemoveAt(MainManagers.Count - 1)
-					MainManagers(MainManagers.Count - 1).Form.Close()
+					If MainManagers(MainManagers.Count - 1).Form Is Nothing Then MainManagers.RemoveAt(MainManagers.Count - 1) Else MainManagers(MainManagers.Count - 1).Form.Close()
 				End If
 			Catch ex As Exception
 			End Try
+			If MainManagers.Count >= countBefore Then Exit While
 		End While
 
 		' The last project opens in the blank new window, through GetBlankInstance.
