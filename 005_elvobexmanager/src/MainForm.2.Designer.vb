@@ -167,7 +167,7 @@ Public Sub EndProgressUIThread()
 		Dim careAboutPrefix = Options.WorkingFolder
 		If careAboutPrefix = "" Then careAboutPrefix = ConcatPaths(ShellFolders.GetShellFolder(5, False), Options.GlobalDefaultFolder)
 		careAboutPrefix = NormalizePath(careAboutPrefix)
-		careAboutPrefix.TrimEnd("\"c)
+		careAboutPrefix = careAboutPrefix.TrimEnd("\"c)
 		For i = 1 To 5
 			If i >= mru.Count + 1 Then
 				ToolBars.Tools("ID_MRU" & i).SharedProps.Visible = False
