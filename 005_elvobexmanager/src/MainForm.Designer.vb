@@ -1140,7 +1140,7 @@ Partial Class MainForm
         ButtonTool313.SharedProps.Caption = "Open from &Server..."
         ButtonTool313.SharedProps.Category = "File"
         ButtonTool313.SharedProps.DisplayStyle = Infragistics.Win.UltraWinToolbars.ToolDisplayStyle.ImageOnlyOnToolbars
-        ButtonTool313.SharedProps.Shortcut = System.Windows.Forms.Shortcut.F12
+        ButtonTool313.SharedProps.Shortcut = System.Windows.Forms.Shortcut.None
         ButtonTool314.SharedProps.Caption = "Manage &Server"
         ButtonTool314.SharedProps.Category = "Tools"
         ButtonTool315.SharedProps.Caption = "Show Shared Items"
