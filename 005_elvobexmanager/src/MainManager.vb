@@ -365,11 +365,12 @@ Partial Friend Class MainManager
 
 			ProgressUI.SetProgress(21)
 			If HasGui Then AppServices.WindowLock()
-
-			' Everything's ready; notifies the components...
-			StartDB()
-
-			If HasGui Then AppServices.WindowUnlock()
+			Try
+				' Everything's ready; notifies the components...
+				StartDB()
+			Finally
+				If HasGui Then AppServices.WindowUnlock()
+			End Try
 
 			' We're done!
 			Return Me
@@ -592,7 +593,7 @@ Partial Friend Class MainManager
 
 	Public Function IsFocusOnList() As Boolean
 
-		If Not Form.ContainsFocus OrElse Not Form.ListTabControl.ContainsFocus OrElse Form.ActiveListControl.IsEditing Then Return False
+		If Not Form.ContainsFocus OrElse Not Form.ListTabControl.ContainsFocus OrElse Form.ActiveListControl Is Nothing OrElse Form.ActiveListControl.IsEditing Then Return False
 		Return True
 
 	End Function
