@@ -69,10 +69,16 @@ Partial Friend Class MenuManager
 					Return
 				End If
 				ctl = Me.mm.Form.ActiveListControl
-				' Every string command needs an active list control, even ones that never use it,
-				' such as ID_Quit or ID_New. Without one the command is dropped silently.
+				' Commands that act on the active list control are dropped silently when there is
+				' none. Commands such as ID_Quit or ID_New run without one.
 				If ctl Is Nothing Then
-					Return
+					Select Case cmd
+						Case "ID_SendToZip", "ID_ExportDocs", "ID_ViewOriginal", "ID_ItemFileOpen", "ID_ItemFilePrint", "ID_Multilink", "ListExplorer"
+							Return
+					End Select
+					If cmd.StartsWith("ID_SendToItem") Then
+						Return
+					End If
 				End If
 				' Option Compare Text makes these Case matches ignore case. The StartsWith tests
 				' under Case Else still compare case-sensitively.
