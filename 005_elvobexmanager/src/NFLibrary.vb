@@ -108,6 +108,7 @@ Public Class PoliciesClass
                 OptionsSource = Environment.ExpandEnvironmentVariables(OptionsSource) 'replace %environment% variables with their values
             Catch ex As Exception
             End Try
+            Key.Close()
             If Not String.IsNullOrEmpty(OptionsSource) Then
                 Try
                     If IO.File.Exists(OptionsSource) Then
@@ -188,6 +189,7 @@ Public Class PoliciesClass
                 Catch ex As Exception
                 End Try
             End If
+            Key.Close()
         End If
     End Sub
 
