@@ -389,12 +389,14 @@ Friend Class ServerManager
 
             Dim docFolder As String = Nothing
 
-            ' If the server structure does not open, docFolder stays Nothing and is passed to
-            ' NewProject that way.
+            ' If the server structure does not open, no local file is created and Nothing is
+            ' returned.
             If SqlProj.OpenStructure(soi) Then
 
                 docFolder = SqlProj.DocOperations.DocFolder
 
+            Else
+                Return Nothing
             End If
 
             Dim source As DbMain = SqlProj.Db
@@ -488,9 +490,8 @@ Friend Class ServerManager
                 End If
             Finally
                 p.ServerManager.IsDeletingProject = False
+                p.Dispose()
             End Try
-
-            p.Dispose()
 
         Catch ex As Exception
             StructureOperations.HandleDBException(ex, pr)
@@ -520,12 +521,19 @@ Friend Class ServerManager
                                                                 False, False, True, Nothing)
         If Db Is Nothing Then Return Nothing
 
+        Dim rootFolder As String
+        Try
+            rootFolder = Db.SqlServerConnection.getRootFolder()
+        Finally
+            If Db.ConnectionOpen Then Db.CloseStructure()
+        End Try
+
         ' The new structure is placed under the root folder reported by the server connection
         ' just opened.
         If ImportStructure(pr.Gui, Soi, _
                            title, _
                            templatePath, _
-                           Nothing, Db.SqlServerConnection.getRootFolder(), _
+                           Nothing, rootFolder, _
                            True, _
                            projectFolder, Nothing, False, 0, Nothing, noContent) Then
             FinishNew(Soi, False, False)
