@@ -194,8 +194,10 @@ Friend Class SqlImportStructureForm
             txtProjectSource.Text = fd.FileName
             txtStrName.Text = System.IO.Path.GetFileNameWithoutExtension(txtProjectSource.Text)
             ' This has to follow the name assignment, because changing the name can auto-fill the
-            ' folder. Writing the folder afterwards keeps the file's own directory.
-            txtProjectFolder.Text = System.IO.Path.GetDirectoryName(txtProjectSource.Text)
+            ' folder. Unless the folder is fixed, writing it afterwards keeps the file's own directory.
+            If [lib].Util.IsBlank(myFixedProjectFolder) Then
+                txtProjectFolder.Text = System.IO.Path.GetDirectoryName(txtProjectSource.Text)
+            End If
             autoCreateProjectFolderName = False
             SetState()
         End If
