@@ -52,7 +52,7 @@ Friend Class SqlServerAdminLoginForm
             ' authentication.
             .Items.Add(Languages.GetString("SqlServerAdminCboxAuthSQL"))
             .Items.Add(Languages.GetString("SqlServerAdminCboxAuthWin"))
-            .SelectedIndex = 0
+            .SelectedIndex = If(mySqlServerAuth, 0, 1)
         End With
 
         btnOK.Text = Languages.GetString(119)
@@ -60,6 +60,10 @@ Friend Class SqlServerAdminLoginForm
 
         SetState()
         SetDefaultLoginForAuthenticationMethod()
+        If mySqlServerAuth AndAlso Not String.IsNullOrEmpty(myLoginUser) Then
+            txtLoginUser.Text = myLoginUser
+            txtLoginPass.Text = myLoginPass
+        End If
     End Sub
     Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
         ' DoDialog reads these fields, not the controls, once the modal call returns.
