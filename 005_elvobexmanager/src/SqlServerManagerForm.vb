@@ -94,7 +94,7 @@ Friend Class SqlServerManagerForm
         ' but not saved does not count. InitCommand calls SaveData first for this reason.
         Dim rf As String = myDB.SqlServerConnection.getRootFolder()
         If Util.IsBlank(rf) = True Then
-            Dim tmp As MsgBoxResult = AppServices.MsgBox2(Me, Languages.GetString("SqlServerMgrDlgNoProjectFolder"), MsgBoxStyle.Question Or MsgBoxStyle.Critical Or MsgBoxStyle.YesNo, Nothing)
+            Dim tmp As MsgBoxResult = AppServices.MsgBox2(Me, Languages.GetString("SqlServerMgrDlgNoProjectFolder"), MsgBoxStyle.Question Or MsgBoxStyle.YesNo, Nothing)
             ' Yes means the user accepts a missing project folder and the pending action or close
             ' goes ahead. No blocks it.
             If tmp = MsgBoxResult.Yes Then
@@ -293,10 +293,11 @@ Friend Class SqlServerManagerForm
         If Not dbn Is Nothing Then
             ' Old connections are dropped only after the new one has opened, so a failed attempt
             ' leaves the current state untouched. Disconnect also clears mySam, so after a
-            ' successful call the form is no longer in admin mode unless the caller sets mySam
-            ' again.
+            ' successful call admin mode rests on the admin manager returned with the new
+            ' connection, unless the caller sets mySam again.
             Disconnect()
             myDB = dbn
+            mySam = sam
             mySoi = soi2
             SetState()
             Return True
@@ -314,10 +315,11 @@ Friend Class SqlServerManagerForm
 
         ' create new server connection to manage database
         If Not samg Is Nothing Then
-            ' TryConnect disconnects and clears mySam, so samg must be assigned after it returns,
+            ' TryConnect disconnects and replaces mySam, so samg must be assigned after it returns,
             ' not before.
             If Me.TryConnect(soi, False, False) Then
                 ' no exceptions raised an all needed databases are existing
+                If Not mySam Is Nothing AndAlso Not mySam Is samg AndAlso mySam.ConnectionOpen Then mySam.CloseConnection()
                 mySam = samg
                 SetState()
                 Return True
@@ -350,6 +352,7 @@ Friend Class SqlServerManagerForm
         If Not samg Is Nothing Then
             'Try to connect to DB after creating it
             If mm.ServerManager.CreateDb(Me, samg, soi2) AndAlso Me.TryConnect(soi2, False, False) Then
+                If Not mySam Is Nothing AndAlso Not mySam Is samg AndAlso mySam.ConnectionOpen Then mySam.CloseConnection()
                 mySam = samg
                 SetState()
                 Return
@@ -362,6 +365,12 @@ Friend Class SqlServerManagerForm
                 'enable garbage collector (this is an important command and should allways be called if connection is closed or destroyed)
                 GC.Collect()
             End If
+        End If
+
+        ' Try to connect to the previous database again
+        If Not TryConnect(mySoi, False, False) Then
+            ' connection not successfull => cancel form
+            Me.CancelDialog()
         End If
 
     End Sub
