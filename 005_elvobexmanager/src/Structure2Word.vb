@@ -97,7 +97,8 @@ Friend Class Structure2Word
         Dim tempfile As String
         Dim nlptemplate As String
 
-        tempfile = IO.Path.GetTempFileName & ".doc"
+        Dim basetemp As String = IO.Path.GetTempFileName
+        tempfile = basetemp & ".doc"
         WriteFileHTML(tempfile, content)
 
         Try
@@ -134,6 +135,12 @@ Friend Class Structure2Word
             AppServices.MsgBox2(mm.Form, languages.Languages.GetString("WordStartError"), MsgBoxStyle.Exclamation)
         Finally
             doc = Nothing
+            Try
+                If File.Exists(tempfile) Then File.Delete(tempfile)
+                If File.Exists(basetemp) Then File.Delete(basetemp)
+            Catch
+                ' Temp file still in use, nothing to do
+            End Try
         End Try
     End Sub
 
@@ -251,9 +258,9 @@ Friend Class Structure2Word
         If headingLevel >= 1 And headingLevel <= 6 Then
             ' Levels 1 to 6 map to h1 to h6. Any other value becomes a MsoHeadingN paragraph
             ' class, for example 7 gives "MsoHeading7".
-            title = String.Format("<h{0}>" & title & "</h{0}>", headingLevel)
+            title = String.Format("<h{0}>", headingLevel) & title & String.Format("</h{0}>", headingLevel)
         Else
-            title = String.Format("<p class=MsoHeading{0}>" & title & "</p>", headingLevel)
+            title = String.Format("<p class=MsoHeading{0}>", headingLevel) & title & "</p>"
 
         End If
         ' Add Text or Attachments.
@@ -305,13 +312,14 @@ Friend Class Structure2Word
                 Case ExportFormatEnum.MSWord
                     ' Only the first rule block of the structure CSS is used, with background
                     ' declarations removed. Example: "body {color:red; background:white;}" gives
-                    ' "{color:red; }". The CSS must contain "{" and "}", or Substring and Remove
-                    ' throw.
-                    Dim style As String = mm.db.Properties.CSS.Substring(mm.db.Properties.CSS.IndexOf("{"c))
-                    style = style.Remove(style.IndexOf("}"c) + 1)
-                    style = System.Text.RegularExpressions.Regex.Replace(style, "backg[^;]+;", "", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
-                    GetStyles &= ".MsoBodyText " & style & ControlChars.NewLine
-                    GetStyles &= ".MsoNormal " & style & ControlChars.NewLine
+                    ' "{color:red; }". CSS without "{" adds no rule.
+                    If (mm.db.Properties.CSS & "").IndexOf("{"c) >= 0 Then
+                        Dim style As String = mm.db.Properties.CSS.Substring(mm.db.Properties.CSS.IndexOf("{"c))
+                        style = style.Remove(style.IndexOf("}"c) + 1)
+                        style = System.Text.RegularExpressions.Regex.Replace(style, "backg[^;]+;", "", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+                        GetStyles &= ".MsoBodyText " & style & ControlChars.NewLine
+                        GetStyles &= ".MsoNormal " & style & ControlChars.NewLine
+                    End If
             End Select
         End If
     End Function
@@ -387,6 +395,7 @@ Friend Class Structure2Word
 
         Catch ex As Exception
             MessageBox.Show(ex.ToString)
+            Return Nothing
         Finally
             AppServices.HourglassHide()
             progUI.EndUI()

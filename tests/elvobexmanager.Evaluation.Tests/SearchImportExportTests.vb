@@ -129,6 +129,17 @@ Public Class SearchImportExportTests
     End Sub
 
     <Fact>
+    Public Sub HtmlExportHoldsANodeTitleWithBraces()
+        Program.DoCommand("ID_New", Path.Combine(Folder, "b.nf4"))
+        Program.SelectTreeNode("New node")
+        Program.DoCommand("ID_NodeNew")
+        Program.EndLabelEdit("Costs {2024}")
+        Dim htmlPath As String = Path.Combine(Folder, "out.htm")
+        Program.Export(True, htmlPath)
+        Assert.Contains("Costs {2024}", File.ReadAllText(htmlPath))
+    End Sub
+
+    <Fact>
     Public Sub WordExportReadBackGivesTheHeadings()
         NewStructureFromWord()
         Dim docPath As String = Path.Combine(Folder, "out.doc")
