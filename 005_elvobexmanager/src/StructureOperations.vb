@@ -213,7 +213,7 @@ Friend Class StructureOperations
 
 		Dim readOnlyMode As Boolean = ((uiContext = UIContextEnum.List And Not mm.UserAccess.EditList) OrElse (uiContext = UIContextEnum.Structure And Not mm.UserAccess.EditStructure))
 
-		SetCopyData = True
+		SetCopyData = False
 		
 		Try
 			Dim data As New DataObjectNf(mm.Form, False)
@@ -981,6 +981,7 @@ Friend Class StructureOperations
                 End Try
 
                 If Not successCommit Then
+                    If trans.Running Then trans.Rollback()
                     invisibleProject.Db.CloseStructure()
                     Try
                         projManager.DeleteProject(destinationSoi)
@@ -1022,9 +1023,9 @@ Friend Class StructureOperations
                 HandleDBException(ex, mm)
 
             Finally
+                If trans IsNot Nothing AndAlso trans.Running AndAlso invisibleProject.Db.ConnectionOpen Then trans.Rollback()
                 trans = Nothing
                 GC.Collect()
-                If trans IsNot Nothing AndAlso trans.Running Then trans.Rollback()
             End Try
 
         Catch ex As Exception
