@@ -51,6 +51,7 @@ Friend Class Word2Structure
         If kA Is Nothing Then
             Return False
         End If
+        kA.Close()
         Return True
     End Function
 
@@ -438,6 +439,8 @@ Friend Class Word2Structure
               languages.Languages.GetString("FS2StructDlgText"), _
               mm.UserAccess.SqlServer)
             If fileOrServer = GlobalDeclarations.FileOrServerEnum.cancel Then
+                pr.Dispose()
+                pr = Nothing
                 Return Nothing
             ElseIf fileOrServer = GlobalDeclarations.FileOrServerEnum.toFile Then
                 sm = pr.ProjectFileManager
@@ -459,6 +462,7 @@ Friend Class Word2Structure
 
             Return pr
         Catch e As Exception
+            If Not pr Is Nothing Then pr.Dispose()
             pr = Nothing
             Throw
         End Try
