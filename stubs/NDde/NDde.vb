@@ -32,6 +32,8 @@ End Namespace
 Namespace NDde.Client
 
     Public Class DdeClient
+        Implements IDisposable
+
         Private ReadOnly service, topic As String
         Private pipe As NamedPipeClientStream
         Private reader As BinaryReader
@@ -77,6 +79,10 @@ Namespace NDde.Client
         Public Sub Disconnect()
             If pipe IsNot Nothing Then pipe.Dispose()
             pipe = Nothing
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Disconnect()
         End Sub
     End Class
 

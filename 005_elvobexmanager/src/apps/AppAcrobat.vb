@@ -100,6 +100,8 @@ Namespace apps
                 rk = Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\App Paths\Acrobat.exe")
                 exe = CStr(rk.GetValue(Nothing))
             Catch ex As Exception
+            Finally
+                If rk IsNot Nothing Then rk.Close()
             End Try
 
             If Not IO.File.Exists(exe) Then
@@ -330,7 +332,7 @@ Namespace apps
                 acroAvDoc.BringToFront()
 
                 If Trim(di.Target) = "" Then
-                    Exit Function
+                    Return True
                 End If
 
                 Select Case di.TargetType
@@ -673,6 +675,7 @@ Namespace apps
             Loop Until totalTime >= timeout OrElse connected
 
             If Not connected Then
+                dde.Dispose()
                 Return False
             End If
 
@@ -682,6 +685,7 @@ Namespace apps
                 Return False
             Finally
                 dde.Disconnect()
+                dde.Dispose()
             End Try
 
             Return True
@@ -743,6 +747,7 @@ Namespace apps
 
                 Finally
                     d.Disconnect()
+                    d.Dispose()
                 End Try
 
             Catch ex As FilterSupport.PathLenException
