@@ -97,24 +97,20 @@ Friend Class JSDocDispatchWrapper
         Optional ByVal page As Integer = -1, Optional ByVal reverse As Boolean = False) As JSAnnotDispatchWrapper()
 
         Dim args() As Object
-        If (page = -1) Then
+        If (page <> -1) Then
             ReDim args(3)
             args(0) = page
             args(1) = sortBy
             args(2) = reverse
             args(3) = filterBy
-        Else
-            ReDim args(2)
-            args(0) = sortBy
-            args(1) = reverse
-            args(2) = filterBy
         End If
+        ' The arguments are positional, page first, so without a page none are passed (all pages).
         Dim annots() As Object
 
         Dim w As New ArrayList
 
         Try
-            annots = jsdoc.GetType().InvokeMember("getAnnots", Reflection.BindingFlags.InvokeMethod, Nothing, jsdoc, Nothing)
+            annots = jsdoc.GetType().InvokeMember("getAnnots", Reflection.BindingFlags.InvokeMethod, Nothing, jsdoc, args)
         Catch e As Exception
 
         End Try
