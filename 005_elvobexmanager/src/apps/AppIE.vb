@@ -59,7 +59,7 @@ Friend Class AppIE
         ' Converts the path into URI form; a string that is not a valid URI throws here.
         url = New System.Uri(url).ToString()
         ' .mht archives from the main provider are opened without an anchor.
-        If (di.ProviderID = GlobalDeclarations.ProviderEnum.main AndAlso url.EndsWith(".mht")) Then
+        If (di.ProviderID = GlobalDeclarations.ProviderEnum.main AndAlso url.EndsWith(".mht", StringComparison.OrdinalIgnoreCase)) Then
 
         ElseIf (di.TargetType = GlobalDeclarations.TargetTypeEnum.anker AndAlso Not Util.IsBlank(di.Target)) Then 'Anker anhängen
             ' "page.htm" with target "sec2" becomes "page.htm#sec2".
@@ -71,7 +71,7 @@ Friend Class AppIE
 
 #Region "IBrowser"
     Public Function LocateInBrowser(ByVal di As DocInfoManagerBase) As Boolean Implements IBrowser.LocateInBrowser
-        Open(di)
+        Return Open(di)
     End Function
 
     Public Function GetDocName(ByVal di As DocInfoManagerBase) As String Implements IBrowser.GetDocName
