@@ -80,9 +80,11 @@ Namespace apps
                         End If
 
                         ' relinked => öffnen
-                        AppOutlook.OpenItemByID(desc.EntryID, desc.StoreID)
+                        Return AppOutlook.OpenItemByID(desc.EntryID, desc.StoreID)
                     End If
+                    Return False
                 End If
+                Return True
             Else
                 ' item öffnen
                 Return FilterSupport.AutomaticOpen(mm.Form, di.DocPath)
@@ -113,6 +115,7 @@ Namespace apps
             If selectedItems.Count <> 0 Then
                 prov.GetNext()
                 prov.ProvideDocInfo(di)
+                Return True
             End If
         End Function
 
@@ -532,7 +535,7 @@ exit_function:
                             Dim dInfo As System.IO.FileInfo = New System.IO.FileInfo(docInfo.DocPath)
 
                             path = dInfo.DirectoryName
-                            Dim myItem As Outlook2000.MailItem
+                            Dim myItem As Outlook2000.MailItem = Nothing
                             Try
 
                                 'item in outlook laden
@@ -548,9 +551,8 @@ exit_function:
                                     Attach = myItem.Attachments.Item(attachmentIndex)
 
                                     ' Each attachment is saved next to its .msg under its own file
-                                    ' name. Two attachments with the same name map to the same
-                                    ' path.
-                                    newFullPath = Util.ConcatPaths(path, System.IO.Path.GetFileName(Attach.FileName))
+                                    ' name. A name that is already taken gets a numbered suffix.
+                                    newFullPath = GetFreeFilePath(path, System.IO.Path.GetFileName(Attach.FileName))
 
                                     'Attachbmenst extrahieren
                                     Attach.SaveAsFile(newFullPath)
@@ -591,10 +593,21 @@ exit_function:
                     End If
                 End Try
             Next
+            cursor.Close()
             progressUI2.EndUI()
             ' The undo list is cleared once all records have been processed.
             db.ResetUndoList()
         End Sub
+
+        Private Shared Function GetFreeFilePath(ByVal folder As String, ByVal fileName As String) As String
+            Dim candidate As String = Util.ConcatPaths(folder, fileName)
+            Dim counter As Integer = 1
+            While System.IO.File.Exists(candidate)
+                counter += 1
+                candidate = Util.ConcatPaths(folder, System.IO.Path.GetFileNameWithoutExtension(fileName) & " (" & counter & ")" & System.IO.Path.GetExtension(fileName))
+            End While
+            Return candidate
+        End Function
 
         Public Sub AddToAllNodes(ByVal mm As MainManager, ByVal trans As db.Transaction, ByVal itemGuid As GuidString, ByVal di As DocInfoManager)
             Dim oldNodeID As Integer
@@ -626,13 +639,14 @@ exit_function:
                 newItem.Update(False, False)
                 newItem.Cursor.Close()
             Next
+            cursor.Close()
         End Sub
 
         Public Function CopyToFileSystem(ByVal di As elvobex.manager.DocInfoManagerBase, ByVal targetPath As String, ByVal pathIncludesFileName As Boolean, ByVal move As Boolean, ByRef alreadyExists As Boolean) As String Implements IBrowser.CopyToFileSystem
             If Not pathIncludesFileName Then
                 ' A Nothing CopyToName yields a path without a file name part. The .msg suffix is
                 ' still appended below.
-                targetPath = System.IO.Path.Combine(targetPath, System.IO.Path.GetFileName(di.CopyToName))
+                targetPath = System.IO.Path.Combine(targetPath, System.IO.Path.GetFileName(di.CopyToName & ""))
             End If
             If targetPath Is Nothing Then Return Nothing
 
@@ -648,6 +662,9 @@ exit_function:
             End If
             ' throwError is passed as True on this path.
             Dim objItem As Object = GetItemByID(desc.EntryID, desc.StoreID, False, True)
+            If objItem Is Nothing Then
+                Return Nothing
+            End If
 
             objItem.SaveAs(targetPath, Outlook2000.OlSaveAsType.olMSG)
             objItem = Nothing
