@@ -94,7 +94,8 @@ Namespace apps
                     Dim pptrwin As Object = pres.SlideShowWindow
                     Dim pptview As Object
                     If pptrwin Is Nothing Then
-                        pptview = pres.SlideShowSettings.Run.View
+                        pptrwin = pres.SlideShowSettings.Run
+                        pptview = pptrwin.View
                     Else
                         pptview = pptrwin.View
                     End If
