@@ -38,7 +38,7 @@ Namespace apps
             Dim sPath As String = di.DocPath
 
             ' The prefix makes ShellExecute hand the path to the protocol handler.
-            If Not sPath.ToLower.StartsWith("ntr:") Then sPath = "ntr:" & sPath
+            If Not sPath.ToLower.StartsWith("ntr:") AndAlso Not sPath.ToLower.StartsWith("normtrn:") Then sPath = "ntr:" & sPath
 
 
             ' The target follows a ';', the same separator GetFileSystemDI splits on. "abc" with
@@ -85,6 +85,8 @@ Namespace apps
             If docPath.ToLower.StartsWith("ntr:") Then
                 ' Drops the four characters of "ntr:".
                 sPath = docPath.Substring(4, docPath.Length - 4)
+            ElseIf docPath.ToLower.StartsWith("normtrn:") Then
+                sPath = docPath.Substring(8, docPath.Length - 8)
             Else
                 sPath = docPath
             End If
@@ -102,6 +104,7 @@ Namespace apps
 
             ' A missing value becomes an empty path, and the function then returns Nothing.
             doc.DocPath = CStr(appKey.GetValue("LastKnownLocation2"))
+            appKey.Close()
             If Not doc.DocPath = "" Then
                 Return doc
             End If
