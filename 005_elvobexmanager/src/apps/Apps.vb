@@ -152,6 +152,7 @@ Friend Class BrowserFileSystem
                         If Not explorerWnd Is Nothing AndAlso HasFolderView(explorerWnd) AndAlso explorerWnd.HWND = hwnd.ToInt32() Then
                             Exit For
                         End If
+                        explorerWnd = Nothing
                     Next
                     Application.DoEvents()
                 Loop Until Util.GetTickCount() - startTime > 1000 Or Not explorerWnd Is Nothing
@@ -357,8 +358,9 @@ Friend Class BrowserNfManager
     Public Function CopyToFileSystem(ByVal di As DocInfoManagerBase, ByVal targetPath As String, _
                 ByVal pathIncludesFileName As Boolean, ByVal move As Boolean, ByRef alreadyExists As Boolean) As String Implements IBrowser.CopyToFileSystem
 
-        ' Joins with a literal "\" instead of Path.Combine.
-        If Not pathIncludesFileName Then
+        ' Joins with a literal "\" instead of Path.Combine. A shortcut's resolved document names
+        ' its own file.
+        If Not pathIncludesFileName AndAlso di.TargetType <> TargetTypeEnum.Poi Then
             targetPath = targetPath & "\" & IO.Path.GetFileName(di.CopyToName)
         End If
 
