@@ -106,6 +106,7 @@ Namespace apps
 
             di.ProviderID = GlobalDeclarations.ProviderEnum.FileSystem
             di.DocType = GlobalDeclarations.DocTypeEnum.normword
+            Return True
         End Function
 
         Public Function IsBrowser() As Boolean
@@ -172,6 +173,7 @@ NormalCompletion:
             Return WordSingleton
 
 CreationFailure:
+            If WordSingleton Is Nothing And bCreateNew Then bWordNotInstalled = True
             Return Nothing
         End Function
 
@@ -244,16 +246,21 @@ CreationFailure:
             ' The Word.Application ProgID being registered counts as installed.
             Dim ret As Microsoft.Win32.RegistryKey = Registry.ClassesRoot.OpenSubKey("Word.Application")
             If ret Is Nothing Then Return False
+            ret.Close()
             Return True
         End Function
         Public Shared Function GetWordInstallationPath() As String
             If Not IsWordInstalled() Then Return Nothing
-            Dim ret As Microsoft.Win32.RegistryKey = Registry.ClassesRoot.OpenSubKey("Word.Application")
             Dim winCLSID As Object
             ' ProgID leads to CLSID, whose LocalServer32 default value holds the server command
             ' line.
-            winCLSID = CStr(ret.OpenSubKey("CLSID").GetValue(""))
-            Dim fullPath As String = CStr(Registry.ClassesRoot.OpenSubKey("CLSID").OpenSubKey(winCLSID).OpenSubKey("LocalServer32").GetValue(""))
+            Using ret As Microsoft.Win32.RegistryKey = Registry.ClassesRoot.OpenSubKey("Word.Application"), progClsidKey As Microsoft.Win32.RegistryKey = ret.OpenSubKey("CLSID")
+                winCLSID = CStr(progClsidKey.GetValue(""))
+            End Using
+            Dim fullPath As String
+            Using clsidRoot As Microsoft.Win32.RegistryKey = Registry.ClassesRoot.OpenSubKey("CLSID"), classKey As Microsoft.Win32.RegistryKey = clsidRoot.OpenSubKey(winCLSID), serverKey As Microsoft.Win32.RegistryKey = classKey.OpenSubKey("LocalServer32")
+                fullPath = CStr(serverKey.GetValue(""))
+            End Using
             ' Cuts from the first "winword" on. "C:\Office\WINWORD.EXE /Automation" gives
             ' "C:\Office\".
             Return fullPath.Remove(fullPath.ToLower.IndexOf("winword"))
