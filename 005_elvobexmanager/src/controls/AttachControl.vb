@@ -78,10 +78,10 @@ Partial Class AttachControl
     Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
         Try
             If Not Me.DesignMode AndAlso Not HistoryListLoaded Then LoadHistoryList()
-            MyBase.OnPaint(e)
         Catch ex As Exception
-
+            System.Diagnostics.Trace.WriteLine(ex.ToString)
         End Try
+        MyBase.OnPaint(e)
     End Sub
 
     Public Sub RefreshCurrentDoc()
@@ -184,7 +184,7 @@ Partial Class AttachControl
         ' Ignore notifications this control raised itself.
         If origin Is Me Then Exit Sub
         IgnoreEvents = True
-        SetTargetBox(AttachUiManager.CurrentDoc.DisplayName)
+        SetTargetBox(AttachUiManager.CurrentDoc.Target)
         IgnoreEvents = False
     End Sub
 
@@ -251,7 +251,7 @@ Partial Class AttachControl
             TargetBox.Visible = False
             TargetLabel.Visible = False
         Else
-            If TargetTypes.Length = 1 Then TargetTypeCombo.ButtonAppearance.AlphaLevel = 255 Else TargetTypeCombo.ButtonAppearance.AlphaLevel = 0
+            If TargetTypes.Length = 1 Then TargetTypeCombo.ButtonAppearance.AlphaLevel = 0 Else TargetTypeCombo.ButtonAppearance.AlphaLevel = 255
             TargetTypeCombo.Visible = True
             TargetBox.Visible = True
             TargetLabel.Visible = True
