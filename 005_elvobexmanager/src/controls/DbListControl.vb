@@ -1044,7 +1044,8 @@ Friend Class DbListControl
                 refreshIt = True
             Else
                 Try
-                    refreshIt = Record.GUID.Equals(guid)
+                    rec = GetRowInDB(row, False)
+                    refreshIt = rec.GUID.Equals(guid)
                 Catch ex As Exception
                     ' If the GUID cannot be read, the row is reloaded anyway.
                     refreshIt = True
@@ -1120,6 +1121,7 @@ Friend Class DbListControl
 
         Dim isResolvedSoftlink As Boolean
         Dim nodeID As Integer
+        Dim writeBookmark As Integer
 
         Dim row As UltraDataRow
 
@@ -1177,6 +1179,9 @@ Friend Class DbListControl
                         nodeID = elvobex.lib.Util.CInt2(e.Row.Cells("NodeID").Value)
 
                         If nodeID <> 0 Then
+                            ' The write cursor position is remembered and restored afterwards.
+                            writeBookmark = 0
+                            If WriteCursor.HasRecord Then writeBookmark = WriteCursor.GetBookmark()
                             ' The write cursor is moved to the item for the report.
                             WriteCursor.MoveToNodeID(nodeID)
                             WriteCursor.StructureRec.TryLock(ReadWriteEnum.Read, True)
@@ -1210,6 +1215,8 @@ Friend Class DbListControl
                     Finally
                         If WriteCursor.StructureRec.IsLockedForRead Then WriteCursor.StructureRec.ReadOnlyUnlock()
                         If ReadCursor.StructureRec.IsLockedForRead Then ReadCursor.StructureRec.ReadOnlyUnlock()
+                        If writeBookmark <> 0 Then WriteCursor.MoveBookmark(writeBookmark)
+                        writeBookmark = 0
                     End Try
 
                     ' The report is shown once per pass.
@@ -1818,9 +1825,12 @@ Friend Class DbListControl
 
         ' Read lock for the read.
         r.TryLock(ReadWriteEnum.Read, True)
-        myDi.ReadFromDb(r)
-        ' Released again right after.
-        r.ReadOnlyUnlock()
+        Try
+            myDi.ReadFromDb(r)
+        Finally
+            ' Released again right after.
+            r.ReadOnlyUnlock()
+        End Try
 
         Return myDi
     End Function
@@ -2193,7 +2203,7 @@ Friend Class DbListControl
             Else
                 stage = "d"
                 ' Only if any ids are listed.
-                If si.SelectIds.Count > 0 Then
+                If si.SelectIds IsNot Nothing AndAlso si.SelectIds.Count > 0 Then
                     stage = "e"
                     ' The first listed id.
                     InternalSelectRow(Me.Grid.Rows, si.SelectIds(0), True)
