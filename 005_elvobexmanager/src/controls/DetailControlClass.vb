@@ -590,7 +590,6 @@ Partial Friend Class DetailControlClass
             pnCoverAll.Height = Me.Height
 
             If MyIsCovered Then
-                Me.ResumeLayout()
                 Exit Sub
             End If
 
@@ -1086,8 +1085,6 @@ Partial Friend Class DetailControlClass
         End If
 
         LoadCurrentRecord()
-
-        If IsCovered Then Unveil()
     End Sub
 
     <AppEvents()> _
@@ -1244,7 +1241,7 @@ Partial Friend Class DetailControlClass
                 End Try
 
                 Row1Persistent = GlobalDeclarations.Options.ReferenceShowFileName
-                Row4Visible = False
+                Row4Visible = GlobalDeclarations.Options.ReferenceShowKeywords
                 Row1Visible = False
                 SetExpandButtonState(Row1Visible, cmdRow1)
                 SetExpandButtonState(Row4Visible, cmdRow4)
