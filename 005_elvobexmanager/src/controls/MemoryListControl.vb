@@ -463,11 +463,11 @@ Namespace controls
                             ' The comparison ignores case, so a rename that only changes letter
                             ' case does nothing.
                             If (String.Compare(selDi.DocName, newFileName, True) <> 0) Then
-                                ' Instances are switched before the file is renamed. A failed
-                                ' rename only shows the message, and the switch made here stays.
-                                mm.DocOperations.DoChangeAllDocInstances(selDi, newInfo)
+                                ' Instances are switched only after the file is renamed. A failed
+                                ' rename only shows the message, and no switch is made.
                                 Try
                                     My.Computer.FileSystem.RenameFile(selDi.DocPath, newFileName)
+                                    mm.DocOperations.DoChangeAllDocInstances(selDi, newInfo)
                                 Catch ex As Exception
                                     [lib].AppServices.MsgBox2(mm.Form, ex.Message, MsgBoxStyle.Critical, Nothing)
                                 End Try
@@ -852,8 +852,7 @@ Namespace controls
         Public Function RegisterAsyncDataSource() As Integer
             ' The counter is raised with Interlocked because this runs off the GUI thread. Each
             ' caller keeps the returned number and passes it back to NotifyAsyncDataComplete.
-            System.Threading.Interlocked.Increment(ListGeneration)
-            Return ListGeneration
+            Return System.Threading.Interlocked.Increment(ListGeneration)
         End Function
 
         Public Sub DoPaste()
