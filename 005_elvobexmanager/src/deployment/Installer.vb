@@ -151,9 +151,12 @@ Public Class Installer
 
         ' register CLSID_IElvobexManagerApplication
         Dim ownapp As Microsoft.Win32.RegistryKey
-        ownapp = Registry.LocalMachine.OpenSubKey("Software\Classes\AppID", True)
-        ownapp = ownapp.CreateSubKey("{CC652750-D624-38E5-99BC-311E918A08DF}")
+        Dim parentKey As Microsoft.Win32.RegistryKey
+        parentKey = Registry.LocalMachine.OpenSubKey("Software\Classes\AppID", True)
+        ownapp = parentKey.CreateSubKey("{CC652750-D624-38E5-99BC-311E918A08DF}")
+        parentKey.Close()
         ownapp.SetValue(Nothing, "Elvobex Manager 4.0 Application")
+        ownapp.Close()
 
         ownapp = Util.GetRegKey(Registry.LocalMachine, "Software\Classes\CLSID\{CC652750-D624-38E5-99BC-311E918A08DF}", True, True, Nothing)
         Try
@@ -164,9 +167,10 @@ Public Class Installer
         Catch ex As Exception
             ' ignore
         End Try
-        ownapp = ownapp.CreateSubKey("LocalServer32")
-        ownapp.SetValue(Nothing, System.Reflection.Assembly.GetExecutingAssembly().Location)
+        Dim serverKey As Microsoft.Win32.RegistryKey = ownapp.CreateSubKey("LocalServer32")
         ownapp.Close()
+        serverKey.SetValue(Nothing, System.Reflection.Assembly.GetExecutingAssembly().Location)
+        serverKey.Close()
 
         ' register CLSID_ElvobexManagerAppPlugin
         ownapp = Util.GetRegKey(Registry.LocalMachine, "Software\Classes\CLSID\{4D925AF5-9D74-49BF-BEA7-D88D2494D4DA}", True, True, Nothing)
@@ -175,9 +179,10 @@ Public Class Installer
         Catch ex As Exception
             ' ignore
         End Try
-        ownapp = ownapp.CreateSubKey("LocalServer32")
-        ownapp.SetValue(Nothing, System.Reflection.Assembly.GetExecutingAssembly().Location)
+        serverKey = ownapp.CreateSubKey("LocalServer32")
         ownapp.Close()
+        serverKey.SetValue(Nothing, System.Reflection.Assembly.GetExecutingAssembly().Location)
+        serverKey.Close()
         ownapp = Nothing
 
         ' Register .nf4 key
@@ -218,6 +223,7 @@ Public Class Installer
         Catch ex As Exception
             ' ignore
         End Try
+        If RegKey IsNot Nothing Then RegKey.Close()
 
         RegKey = Registry.ClassesRoot.OpenSubKey("CLSID", True)
         Try
