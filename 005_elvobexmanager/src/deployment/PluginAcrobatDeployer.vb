@@ -81,6 +81,8 @@ Namespace deployment
                 appPath = CStr(regKey.GetValue(Nothing))
             Catch ex As Exception
                 ' Not installed
+            Finally
+                If regKey IsNot Nothing Then regKey.Close()
             End Try
             If Not File.Exists(appPath) Then Return Nothing
 
@@ -217,7 +219,7 @@ lResult:
             ' get target acro dir and check
             If targetDir = "" Then Return False
             ' Install
-            InternalDeploy(targetDir, False, False)
+            Return InternalDeploy(targetDir, False, False)
         End Function
 
         Public Overrides Function Remove() As Boolean
@@ -226,7 +228,7 @@ lResult:
             ' get target acro dir and check
             If targetDir = "" Then Return False
             ' Uninstall
-            InternalDeploy(targetDir, True, False)
+            Return InternalDeploy(targetDir, True, False)
         End Function
 #End Region
     End Class
