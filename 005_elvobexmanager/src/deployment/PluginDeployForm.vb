@@ -31,13 +31,18 @@ Partial Friend Class PluginDeployForm
             Return
         End If
 
-        ' TrueForAll stops at the first deployer whose SaveConfig returns False, so the deployers
-        ' after it are not saved in this pass.
-        Dim allSaved As Boolean = PluginDeployerMain.Deployers.TrueForAll( _
-        AddressOf Me.SaveConfig)
+        ' Every deployer is saved in this pass, even after one whose SaveConfig returns False.
+        Dim allSaved As Boolean = True
+        For Each pd As PluginDeployerBase In PluginDeployerMain.Deployers
+            allSaved = Me.SaveConfig(pd) And allSaved
+        Next
 
         ' Runs only after every SetConfigState call, so all chosen states are applied together.
         Me.Deployer.DoApplyConfiguration()
+
+        If Not allSaved Then
+            elvobex.lib.AppServices.MsgBox2(Me, languages.Languages.GetString("LabelPluginAdminInfo"), MsgBoxStyle.Exclamation, Me.Text)
+        End If
 
         If Me.runningInInstaller Then
             Me.Close()
@@ -77,8 +82,9 @@ Partial Friend Class PluginDeployForm
         ' process ends.
         Me.Visible = False
         Try
-            Dim p As Process = Process.Start(startInfo)
-            p.WaitForExit()
+            Using p As Process = Process.Start(startInfo)
+                p.WaitForExit()
+            End Using
         Catch ex As Exception
 
         End Try
