@@ -194,6 +194,7 @@ Public Class PluginDeployerMain
             Try
                 Dim regKey As Microsoft.Win32.RegistryKey = Registry.LocalMachine.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\App Paths\RenleLio.exe", False)
                 appInstallPath = CStr(regKey.GetValue(Nothing))
+                regKey.Close()
                 appInstallPath = Path.GetDirectoryName(Path.GetDirectoryName(appInstallPath))
             Catch ex As Exception
                 ' Empty or invalid (String expected)
@@ -214,7 +215,7 @@ Public Class PluginDeployerMain
     End Sub
 
     Public Shared Sub DoDeploymentUi(Optional ByVal form As Form = Nothing, Optional ByVal isElevation As Boolean = False)
-        Dim main As PluginDeployerMain = New PluginDeployerMain(False, False, False)
+        Dim main As PluginDeployerMain = New PluginDeployerMain(False, False, isElevation)
         main.DoConfigureUI(form, False)
         main = Nothing
         System.GC.Collect()
@@ -234,8 +235,9 @@ Public Class PluginDeployerMain
             ' Without an installed product there is nothing for the installer to repair.
             If nfhubGuid Is Nothing Then Return
             Dim sInstallerArgs As String = "/fp " & nfhubGuid
-            Dim proc As Process = Process.Start("msiexec.exe", sInstallerArgs)
-            proc.WaitForExit()
+            Using proc As Process = Process.Start("msiexec.exe", sInstallerArgs)
+                proc.WaitForExit()
+            End Using
         End If
     End Sub
 #End Region
@@ -298,8 +300,11 @@ Public MustInherit Class PluginDeployerBase
             Catch ex As Exception
                 ' Ignore
                 Return False
+            Finally
+                cfgRegKey.Close()
             End Try
         Else
+            cfgRegKey.Close()
             ' Any value other than "Deactivate" means activate. Under Option Compare Text the
             ' comparison ignores case.
             activate = (regVal <> RegDeactivateStr)
@@ -314,7 +319,10 @@ Public MustInherit Class PluginDeployerBase
     Public Function SetConfigState(ByVal activate As Boolean) As Boolean
         Dim canChange As Boolean = True
         Dim cfgRegKey As RegistryKey = GetConfigKey(canChange, True)
-        If Not canChange Then Return False
+        If Not canChange Then
+            If cfgRegKey IsNot Nothing Then cfgRegKey.Close()
+            Return False
+        End If
 
         ' Write
         Try
@@ -334,9 +342,10 @@ Public MustInherit Class PluginDeployerBase
             Else
                 If cfgRegKey.GetValue(Nothing) = RegDeactivateStr Then Return True
             End If
-            cfgRegKey.Close()
         Catch ex As Exception
             ' Ignore
+        Finally
+            If cfgRegKey IsNot Nothing Then cfgRegKey.Close()
         End Try
     End Function
 
