@@ -98,11 +98,11 @@ Public Class PluginIeDeployer
 	End Function
 
 	Public Overrides Function Install() As Boolean
-		InternalDeploy(False)
+		Return InternalDeploy(False)
 	End Function
 
 	Public Overrides Function Remove() As Boolean
-		InternalDeploy(True)
+		Return InternalDeploy(True)
 	End Function
 
 	Protected Function InternalDeploy(ByVal remove as Boolean) As Boolean
@@ -124,11 +124,13 @@ Public Class PluginIeDeployer
 					' delete toolbar registration
 					Dim regKey As RegistryKey = Registry.LocalMachine.OpenSubKey(RegPathIeToolbar, True)
 					regKey.DeleteValue(clsid)
+					regKey.Close()
 				End If
 				If Not bhoClsid Is Nothing And Util.RegKeyExists(RegistryHive.LocalMachine, RegPathIeBho & "\" & bhoClsid) Then
 					' delete BHO registration
 					Dim regKey As RegistryKey = Registry.LocalMachine.OpenSubKey(RegPathIeBho, True)
 					regKey.DeleteSubKeyTree(bhoClsid)
+					regKey.Close()
 				End If
 				Return True
 
@@ -145,8 +147,13 @@ Public Class PluginIeDeployer
 				Try
 					Dim regKey As RegistryKey = Registry.ClassesRoot.OpenSubKey("CLSID\" & COMInterop.GetClsidFromProgId(IeProgId), True)
 					regKey.SetValue(vbNullString, PluginDeployerMain.InternalGetString("PluginIEToolbarTitle", Nothing, Nothing))
+					regKey.Close()
 				Catch ex As Exception
 				End Try
+			End If
+
+			If String.IsNullOrEmpty(clsid) OrElse String.IsNullOrEmpty(bhoClsid) Then
+				Return False
 			End If
 
 			Dim key As RegistryKey = Util.GetRegKey(Microsoft.Win32.Registry.LocalMachine, RegPathIeToolbar, True, True, Nothing)
@@ -156,6 +163,9 @@ Public Class PluginIeDeployer
 			Try
 				key.SetValue(clsid, PluginDeployerMain.InternalGetString("PluginIEToolbarTitle", Nothing, Nothing))
 			Catch ex As Exception
+				Return False
+			Finally
+				key.Close()
 			End Try
 
 			key = Util.GetRegKey(Microsoft.Win32.Registry.LocalMachine, RegPathIeBho & "\" & bhoClsid, True, True, Nothing)
@@ -168,7 +178,7 @@ Public Class PluginIeDeployer
 			End Try
 
 			Try
-				Return key.GetValue(clsid) = PluginDeployerMain.InternalGetString("PluginIEToolbarTitle", Nothing, Nothing)
+				Return key.GetValue(vbNullString) = PluginDeployerMain.InternalGetString("PluginIEToolbarTitle", Nothing, Nothing)
 			Finally
 				If Not key Is Nothing Then key.Close()
 			End Try
