@@ -104,6 +104,8 @@ Public Class PluginOfficeDeployer
 			key = Util.GetRegKey(Registry.LocalMachine, subKey, False, False, Nothing)
 			loadBehavior = key.GetValue("LoadBehavior")
 		Catch ex As Exception
+		Finally
+			If key IsNot Nothing Then key.Close()
 		End Try
 
 		' Both low bits must be set. For example, 3 and 11 pass, while 2 and 1 fail.
@@ -116,11 +118,11 @@ Public Class PluginOfficeDeployer
 	End Function
 
 	Public Overrides Function Install() As Boolean
-		InternalDeploy(False, False)
+		Return InternalDeploy(False, False)
 	End Function
 
 	Public Overrides Function Remove() As Boolean
-		InternalDeploy(True, False)
+		Return InternalDeploy(True, False)
 	End Function
 
 	''' <summary>
