@@ -52,6 +52,8 @@ Public Class PluginShellDeployer
 			Try
 				key.SetValue(Nothing, "")
 			Catch ex As Exception
+			Finally
+				key.Close()
 			End Try
 		ElseIf Util.RegKeyExists(RegistryHive.CurrentUser, RegPathShellExClassesU) Then
 			' Reached only after the existence check, because DeleteSubKeyTree throws on an absent
@@ -96,11 +98,11 @@ Public Class PluginShellDeployer
 	End Function
 
 	Public Overrides Function Install() As Boolean
-		InternalDeploy(False)
+		Return InternalDeploy(False)
 	End Function
 
 	Public Overrides Function Remove() As Boolean
-		InternalDeploy(True)
+		Return InternalDeploy(True)
 	End Function
 
 	Protected Function InternalDeploy(ByVal remove as Boolean) As Boolean
@@ -120,7 +122,11 @@ Public Class PluginShellDeployer
 				key = Util.GetRegKey(Registry.LocalMachine, RegPathShellExMachine, True, False, Nothing)
 				If Not key Is Nothing Then
 					' Passing False makes an absent value a no-op instead of an exception.
-					key.DeleteValue(clsid, False)
+					Try
+						key.DeleteValue(clsid, False)
+					Finally
+						key.Close()
+					End Try
 				End If
 				Return True
 
@@ -142,7 +148,13 @@ Public Class PluginShellDeployer
 						' handler.
 						key.SetValue(Nothing, clsid)
 					Catch ex As Exception
+						AlertAdminRights(ex)
+						Return False
+					Finally
+						key.Close()
 					End Try
+				Else
+					Return False
 				End If
 
 				key = Util.GetRegKey(Registry.LocalMachine, RegPathShellExMachine, True, True, Nothing)
@@ -151,9 +163,16 @@ Public Class PluginShellDeployer
 					Try
 						key.SetValue(clsid, title)
 					Catch ex As Exception
+						key.Close()
+						AlertAdminRights(ex)
+						Return False
 					End Try
+				Else
+					Return False
 				End If
 
+			Else
+				Return False
 			End If
 			If Not key Is Nothing Then
 				key.Close()
