@@ -207,7 +207,13 @@ Friend Partial Class AttachForm
             Editor.HandleEvent(New NfEvent(NfEvent.EventTypeEnum.StartDB, mm, Nothing, Nothing))
 
             If originalDi IsNot Nothing Then
-                Editor.SetPlainText(originalDi.AddComment)
+                If originalDi.AddTextFormat = TextFormatEnum.TextHTML Then
+                    Editor.SetHtml(originalDi.AddComment, False)
+                ElseIf originalDi.AddTextFormat = TextFormatEnum.TextHTMLWithWebPages Then
+                    Editor.SetHtml(originalDi.AddComment, True)
+                Else
+                    Editor.SetPlainText(originalDi.AddComment)
+                End If
             End If
         End If
 
