@@ -37,7 +37,7 @@ NEUTRAL(PostMessageA) NEUTRAL(ReleaseCapture) NEUTRAL(SendMessage) NEUTRAL(SendM
 NEUTRAL(SetFocus) NEUTRAL(SetWindowLongA) NEUTRAL(SetWindowPos) NEUTRAL(ShowWindow)
 NEUTRAL(WindowFromPoint) NEUTRAL(CreateToolhelp32Snapshot)
 NEUTRAL(LoadLibrary) NEUTRAL(LoadLibraryA) NEUTRAL(FreeLibrary) NEUTRAL(GetProcAddress)
-NEUTRAL(ReleaseStgMedium) NEUTRAL(CreateDCA)
+NEUTRAL(ReleaseStgMedium) NEUTRAL(CreateDCA) NEUTRAL(DestroyIcon)
 /* COM class objects: registering answers S_OK and registers nothing (there is no COM here). */
 NEUTRAL(CoRegisterClassObject) NEUTRAL(CoRevokeClassObject)
 

@@ -25,6 +25,8 @@ Friend Class HoverButton
     Protected WithEvents NotifyHoverTimer As New Timer
     Protected WithEvents NotifyRenewTimer As New Timer
 
+    Private Declare Function DestroyIcon Lib "user32.dll" (ByVal hIcon As IntPtr) As Boolean
+
 #Region "Overrides"
     ''' <summary>
     ''' The position saved here is read back in HoverButton_Load.
@@ -138,7 +140,12 @@ Friend Class HoverButton
         Me.NotifyIcon.Icon = Images.IconElvobex
         Dim Ic As Bitmap = Me.NotifyIcon.Icon.ToBitmap
         Ic.MakeTransparent(Color.FromArgb(0, 0, 255, 0))
-        Me.NotifyIcon.Icon = Icon.FromHandle(Ic.GetHicon)
+        Dim hIc As IntPtr = Ic.GetHicon
+        Using tmpIc As Icon = Icon.FromHandle(hIc)
+            Me.NotifyIcon.Icon = CType(tmpIc.Clone(), Icon)
+        End Using
+        DestroyIcon(hIc)
+        Ic.Dispose()
 
         LoadStrings()
         ShowNormalImage()
