@@ -144,16 +144,16 @@ Namespace forms
             Next
 
 
-            ' No types hides both the type combo and the target box. One type shows the drop-down
-            ' button fully opaque, more than one makes it fully transparent.
+            ' No types hides both the type combo and the target box. One type makes the drop-down
+            ' button fully transparent, more than one shows it fully opaque.
             If TargetTypeArray.Length = 0 Then
                 TargetTypeCombo.Visible = False
                 TargetBox.Visible = False
             Else
                 If TargetTypeArray.Length = 1 Then
-                    TargetTypeCombo.ButtonAppearance.AlphaLevel = 255
-                Else
                     TargetTypeCombo.ButtonAppearance.AlphaLevel = 0
+                Else
+                    TargetTypeCombo.ButtonAppearance.AlphaLevel = 255
                 End If
 
                 TargetTypeCombo.Visible = True
@@ -194,7 +194,7 @@ Namespace forms
 
             ' TargetBox_Changed must skip the text set here.
             IgnoreEvents = True
-            SetTargetBox(AttachUiManager.CurrentDoc.DisplayName)
+            SetTargetBox(AttachUiManager.CurrentDoc.Target)
             IgnoreEvents = False
         End Sub
 
@@ -236,7 +236,10 @@ Namespace forms
             ' TextChanged and AfterCloseUp can both fire for one pick. The stored value makes the
             ' second call a no-op.
             If TargetTypeCombo.Value = oldTargetTypeVal Then Return
-            If IgnoreEvents Then Return
+            If IgnoreEvents Then
+                oldTargetTypeVal = CStr(TargetTypeCombo.Value)
+                Return
+            End If
 
             ' An empty text means nothing is picked, so no type is passed on.
             If TargetTypeCombo.Text <> "" Then
