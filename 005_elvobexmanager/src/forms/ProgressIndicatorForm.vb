@@ -54,8 +54,6 @@ Partial Friend Class ProgressIndicatorForm
     End Sub
 
     Private Sub Monitor_EndProgressUI()
-        ' Activates the owner's modal child before hiding, so focus goes back to that window.
-        AppServices.GetModalChild(OwnerForm).Activate()
         SetParentRect()
         Dim d As New Util.ParameterlessDelegate(AddressOf FinishUI)
         If Me.IsHandleCreated Then
@@ -75,6 +73,7 @@ Partial Friend Class ProgressIndicatorForm
         If Not Me.IsHandleCreated Then Return
         Dim d As New Util.ParameterlessDelegate(AddressOf CenterForm)
         With OwnerForm
+            SetParentRect()
             Me.Invoke(d)
         End With
     End Sub
@@ -129,6 +128,8 @@ Partial Friend Class ProgressIndicatorForm
     End Sub
 
     Private Sub FinishUI()
+        ' Activates the owner's modal child before hiding, so focus goes back to that window.
+        AppServices.GetModalChild(OwnerForm).Activate()
         Me.Hide()
         Timer.Enabled = False
     End Sub
