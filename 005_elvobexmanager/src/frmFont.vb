@@ -72,7 +72,9 @@ Friend Class frmFont
         With e.Graphics
             .FillRectangle(colorBrush, rect)
             .DrawRectangle(Pens.Black, rect)
-            .DrawString(itemColor.Name, e.Font, New SolidBrush(e.ForeColor), rect.Width + 5, rect.Y + 1)
+            Using textBrush As New SolidBrush(e.ForeColor)
+                .DrawString(itemColor.Name, e.Font, textBrush, rect.Width + 5, rect.Y + 1)
+            End Using
         End With
         colorBrush.Dispose()
         colorBrush = Nothing
@@ -102,9 +104,12 @@ Friend Class frmFont
 
         fontBrush = New SolidBrush(e.ForeColor)
 
-        e.Graphics.DrawString(lstFont.Items.Item(e.Index).ToString(), _
-                              New Font(lstFont.Items.Item(e.Index).ToString(), 10), _
-                              fontBrush, e.Bounds)
+        Using itemFont As New Font(lstFont.Items.Item(e.Index).ToString(), 10)
+            e.Graphics.DrawString(lstFont.Items.Item(e.Index).ToString(), _
+                                  itemFont, _
+                                  fontBrush, e.Bounds)
+        End Using
+        fontBrush.Dispose()
     End Sub
 
     Private Sub IntitFontsizeListBox()
@@ -177,15 +182,15 @@ Friend Class frmFont
         fontName = lstFont.SelectedItem.ToString
         style = lstFontStyle.SelectedItem.ToString.ToLower
 
-        ' Option Compare Text makes these comparisons case-insensitive. A caption matching none of
-        ' them leaves newStyle at its default, Regular.
-        If style = "bold" Then
+        ' The list index follows the order the captions were added in, whatever their language.
+        ' No selection leaves newStyle at its default, Regular.
+        If lstFontStyle.SelectedIndex = 1 Then
             newStyle = FontStyle.Bold
-        ElseIf style = "italic" Then
+        ElseIf lstFontStyle.SelectedIndex = 2 Then
             newStyle = FontStyle.Italic
-        ElseIf style = "bold italic" Then
+        ElseIf lstFontStyle.SelectedIndex = 3 Then
             newStyle = FontStyle.Bold Or FontStyle.Italic
-        ElseIf style = "normal" Then
+        ElseIf lstFontStyle.SelectedIndex = 0 Then
             newStyle = FontStyle.Regular
         End If
 
