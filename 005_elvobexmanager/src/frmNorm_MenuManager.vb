@@ -53,7 +53,7 @@ Partial Friend Class MenuManager
         ElseIf IsKeyCombo(e, Keys.L, mk.Ctrl Or mk.Shift Or mk.Alt) Then
             mm.StructureOperations.DoLockNodeForDebug()
 
-        ElseIf IsKeyCombo(e, Keys.Delete, mk.None) AndAlso (mm.Form.ListTabControl.ContainsFocus And Not mm.Form.ActiveListControl.IsEditing And Not mm.UserAccess.ReadOnly) Then
+        ElseIf IsKeyCombo(e, Keys.Delete, mk.None) AndAlso (mm.Form.ListTabControl.ContainsFocus AndAlso mm.Form.ActiveListControl IsNot Nothing AndAlso Not mm.Form.ActiveListControl.IsEditing AndAlso Not mm.UserAccess.ReadOnly) Then
             mm.Form.ActiveListControl.DoDelete()
             ' After deleting in a search list the key is still reported as unhandled.
             If TypeOf mm.Form.ActiveListControl Is SearchListControl Then Return False
@@ -132,7 +132,7 @@ Partial Friend Class MenuManager
                 End If
 
             ElseIf e.KeyCode = Keys.B OrElse e.KeyCode = Keys.M OrElse e.KeyCode = Keys.V OrElse e.KeyCode = Keys.Q Then
-                If (e.Modifiers And e.Control) = e.Control Then UpdatePasteMenu(False, mm.IsFocusOnList())
+                If (e.Modifiers And Keys.Control) = Keys.Control Then UpdatePasteMenu(False, mm.IsFocusOnList())
 
             ElseIf IsKeyCombo(e, Keys.Left, mk.Ctrl Or mk.Alt) OrElse IsKeyCombo(e, Keys.Left, mk.Ctrl Or mk.Shift Or mk.Alt) Then
                 DoCommand("ID_Multilink", True)
