@@ -77,7 +77,9 @@ Friend Class SqlServerLoginForm
             PictureBox1.Visible = False
             TableLayoutPanel1.ColumnStyles(0).Width = 0
         Else
-            PictureBox1.Image = New Icon(SystemIcons.Warning, 16, 16).ToBitmap
+            Using warnIcon As New Icon(SystemIcons.Warning, 16, 16)
+                PictureBox1.Image = warnIcon.ToBitmap
+            End Using
             PictureBox1.SizeMode = PictureBoxSizeMode.StretchImage
             PictureBox1.Size = New Size(24, 24)
         End If
