@@ -579,7 +579,7 @@ autoerror:
         End Property
 
         Public Function LocateInBrowser(di As DocInfoManagerBase) As Boolean Implements IBrowser.LocateInBrowser
-            Open(di)
+            Return Open(di)
         End Function
     End Class
 
