@@ -139,16 +139,16 @@ Public Class COMDataTransfer
             strDisplayName = Util.MakeStringFileSystemCompatible(strDisplayName, True)
 
             ' The storage is requested back so extra elements can be added to the written file.
-            Dim ddd As olelib.IStorage = SaveStgToFile(stgNested, IO.Path.Combine(targetPath, strDisplayName), True)
+            Dim stgWritten As olelib.IStorage = SaveStgToFile(stgNested, IO.Path.Combine(targetPath, strDisplayName), True)
 
-            If Not ddd Is Nothing Then
-                ddd.RenameElement("__substg1.0_8003001F", "__substg1.0_8000001F")
+            If Not stgWritten Is Nothing Then
+                stgWritten.RenameElement("__substg1.0_8003001F", "__substg1.0_8000001F")
 
                 Dim strgSource As olelib.IStorage = rootStg
 
                 'copy the named property storage into the written message
                 Dim stgInvisibleMsgProps As olelib.IStorage = strgSource.OpenStorage("__nameid_version1.0", 0, STGM_Read, 0, 0)
-                Dim stgMsgProps As olelib.IStorage = ddd.CreateStorage("__nameid_version1.0", STGM_Write, 0, 0)
+                Dim stgMsgProps As olelib.IStorage = stgWritten.CreateStorage("__nameid_version1.0", STGM_Write, 0, 0)
                 stgInvisibleMsgProps.CopyTo(0, IntPtr.Zero, Nothing, stgMsgProps)
                 stgMsgProps = Nothing
                 stgInvisibleMsgProps = Nothing
@@ -157,7 +157,7 @@ Public Class COMDataTransfer
 
             ' Dropping the reference and collecting lets the runtime release the COM storage so
             ' the file handle is closed.
-            ddd = Nothing
+            stgWritten = Nothing
             GC.Collect()
 
 
@@ -485,7 +485,7 @@ Public Class COMDataTransfer
     End Sub
 
     Public Shared Function TryPasteFromClipboardHelper2() As String()
-        Dim ugly As Boolean = False
+        Dim isUnicode As Boolean = False
 
         ' OPEN THE CLIPBOARD...
         If OpenClipboard(IntPtr.Zero) = 0 Then
@@ -504,7 +504,7 @@ Public Class COMDataTransfer
             Dim cfFD As Integer = RegisterClipboardFormat(strFD)
             Dim hMem As IntPtr
 
-            ' The Unicode descriptor is tried first. ugly is set only when it was found, and it
+            ' The Unicode descriptor is tried first. isUnicode is set only when it was found, and it
             ' picks the name width below.
             hMem = GetClipboardData(cfFD)
             If hMem = 0 Then
@@ -512,7 +512,7 @@ Public Class COMDataTransfer
                 cfFD = RegisterClipboardFormat(strFD)
                 hMem = GetClipboardData(cfFD)
             Else
-                ugly = True
+                isUnicode = True
             End If
 
             ' CHECK THAT YOU CAN GET HARDWARE DATA FOR THE FORMAT QUERIED...
@@ -523,7 +523,7 @@ Public Class COMDataTransfer
             ' NATURALLY, YOU'LL NEED A BUFFER FOR XFER PURPOSES...
             Dim lngBufLen As Integer
             Dim strTemp As String
-            Dim HardwareBuffer2 As IntPtr
+            Dim bufferPtr As IntPtr
             Dim arrHardMemClipboardPointer(0) As Integer
 
             ' try to get the total length of the global memory descriptor
@@ -535,13 +535,13 @@ Public Class COMDataTransfer
             If lngBufLen < 4 Then Return Nothing
 
             ' LOCK THE HARDWARE MEMORY (AND GET A POINTER TO THE ARRAY)...
-            HardwareBuffer2 = GlobalLock(hMem)
-            System.Runtime.InteropServices.Marshal.Copy(HardwareBuffer2, arrHardMemClipboardPointer, 0, 1)
+            bufferPtr = GlobalLock(hMem)
+            System.Runtime.InteropServices.Marshal.Copy(bufferPtr, arrHardMemClipboardPointer, 0, 1)
             maxDi = arrHardMemClipboardPointer(0)
 
             ' each entry is a descriptor followed by a fixed-size name
             Dim nameLen As Integer
-            If ugly Then
+            If isUnicode Then
                 ' The Unicode name field is 260 UTF-16 characters, so 520 bytes, against 260 bytes
                 ' for the ANSI one.
                 nameLen = 520
@@ -557,7 +557,7 @@ Public Class COMDataTransfer
                 Return Nothing
             End If
 
-            HardwareBuffer2 = CType(HardwareBuffer2.ToInt64 + 4, System.IntPtr)
+            bufferPtr = CType(bufferPtr.ToInt64 + 4, System.IntPtr)
 
             g_ClipFormatInfo = New WinAPI.FileDescriptor(maxDi - 1) {}
             g_ClipFormatNames = New String(maxDi - 1) {}
@@ -569,18 +569,18 @@ Public Class COMDataTransfer
             For i As Integer = 0 To maxDi - 1
 
                 g_ClipFormatInfo(i) = New WinAPI.FileDescriptor
-                System.Runtime.InteropServices.Marshal.PtrToStructure(HardwareBuffer2, g_ClipFormatInfo(i))
-                HardwareBuffer2 = CType(HardwareBuffer2.ToInt64 + System.Runtime.InteropServices.Marshal.SizeOf(GetType(WinAPI.FileDescriptor)), System.IntPtr)
+                System.Runtime.InteropServices.Marshal.PtrToStructure(bufferPtr, g_ClipFormatInfo(i))
+                bufferPtr = CType(bufferPtr.ToInt64 + System.Runtime.InteropServices.Marshal.SizeOf(GetType(WinAPI.FileDescriptor)), System.IntPtr)
 
                 ' GET THE FILE NAME THAT FOLLOWS THE DESCRIPTOR...
-                If ugly Then
+                If isUnicode Then
                     ' Read up to 260 characters and cut at the first NUL. The pointer always
                     ' advances by the full field width, so the next descriptor stays aligned.
-                    strTemp = System.Runtime.InteropServices.Marshal.PtrToStringUni(HardwareBuffer2, 260)
-                    HardwareBuffer2 = CType(HardwareBuffer2.ToInt64 + 520, System.IntPtr)
+                    strTemp = System.Runtime.InteropServices.Marshal.PtrToStringUni(bufferPtr, 260)
+                    bufferPtr = CType(bufferPtr.ToInt64 + 520, System.IntPtr)
                 Else
-                    strTemp = System.Runtime.InteropServices.Marshal.PtrToStringAnsi(HardwareBuffer2, 260)
-                    HardwareBuffer2 = CType(HardwareBuffer2.ToInt64 + 260, System.IntPtr)
+                    strTemp = System.Runtime.InteropServices.Marshal.PtrToStringAnsi(bufferPtr, 260)
+                    bufferPtr = CType(bufferPtr.ToInt64 + 260, System.IntPtr)
                 End If
                 Dim nulPos As Integer = strTemp.IndexOf(ChrW(0))
                 If nulPos >= 0 Then strTemp = strTemp.Substring(0, nulPos)

@@ -47,15 +47,15 @@ Public Class InfragisticsHelper
             If ic IsNot Nothing Then
                 bmp = ic.ToBitmap
             End If
-            Dim sctip As New ButtonTool("ID_SendToItem" & i)
-            sctip.SharedProps.AppearancesSmall.Appearance.Image = bmp
-            sctip.SharedProps.Caption = ShellFolders.GetDisplayName(fn)
+            Dim sendToTool As New ButtonTool("ID_SendToItem" & i)
+            sendToTool.SharedProps.AppearancesSmall.Appearance.Image = bmp
+            sendToTool.SharedProps.Caption = ShellFolders.GetDisplayName(fn)
             ' Tag keeps the full file path for whoever handles the click.
-            sctip.Tag = fn
+            sendToTool.Tag = fn
             ' The tool goes into the Tools of the manager first, because the menu can only
             ' refer to it by key. The menu must already belong to a toolbars manager.
-            menuTool.ToolbarsManager.Tools.Add(sctip)
-            menuTool.Tools.AddTool(sctip.Key)
+            menuTool.ToolbarsManager.Tools.Add(sendToTool)
+            menuTool.Tools.AddTool(sendToTool.Key)
         Next
     End Sub
 

@@ -333,7 +333,7 @@ Public Class ProgressMonitor
 
     End Function
 
-    Protected Function GetMaxProgerss() As Integer
+    Protected Function GetMaxProgress() As Integer
 
         Return Me.MyMaxProgress
 
@@ -341,7 +341,7 @@ Public Class ProgressMonitor
 
     Private Function IProgressUI_GetMaxProgress() As Integer Implements IProgressUI.GetMaxProgress
 
-        Return Me.GetMaxProgerss
+        Return Me.GetMaxProgress
 
     End Function
 

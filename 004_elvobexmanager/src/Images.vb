@@ -450,12 +450,12 @@ Public Module Images
         ' the cursor file is located in the sub-directory resources\Cursors
         Dim exePath As String = System.IO.Path.GetDirectoryName(System.IO.Path.GetDirectoryName( _
                 System.Reflection.Assembly.GetExecutingAssembly().Location))
-        Dim cheatPath As String = Util.ConcatPaths(exePath, "resources\Cursors")
-        cheatPath = Util.ConcatPaths(cheatPath, fileName)
+        Dim cursorPath As String = Util.ConcatPaths(exePath, "resources\Cursors")
+        cursorPath = Util.ConcatPaths(cursorPath, fileName)
 
         Try
             Dim h As IntPtr
-            h = WinAPI.LoadCursorFromFile(cheatPath)
+            h = WinAPI.LoadCursorFromFile(cursorPath)
             Return h
         Catch ex As Exception
             ' Exceptions and a failed load both end as IntPtr.Zero, which the overload below

@@ -1005,14 +1005,14 @@ Friend Class DocOperations
                 di.SpecialDisplayName = jur
                 DoAttachDialog = True
             Case ProviderEnum.url
-                Dim drag_rem As String = InputBox(Languages.GetString("DlgAttachURL"), Languages.GetString(351))
-                If Not drag_rem = "" Then
-                    If drag_rem.StartsWith("www") Then drag_rem = "http://" & drag_rem
+                Dim enteredUrl As String = InputBox(Languages.GetString("DlgAttachURL"), Languages.GetString(351))
+                If Not enteredUrl = "" Then
+                    If enteredUrl.StartsWith("www") Then enteredUrl = "http://" & enteredUrl
 
                     di.ProviderID = ProviderEnum.url
                     di.DocType = DocTypeEnum.None
-                    di.DocPath = drag_rem
-                    di.SpecialDisplayName = drag_rem
+                    di.DocPath = enteredUrl
+                    di.SpecialDisplayName = enteredUrl
                     DoAttachDialog = True
                 Else
                     Return False

@@ -614,7 +614,7 @@ Friend Class SqlServerManagerForm
 
         ' MainManager availability
         ui = mm.Form.ProgressUI
-        success = Me.mySam.ConvetrDB(Me.mySoi.DatabaseName, Me.mySoi.OleDbProvider, ui)
+        success = Me.mySam.ConvertDB(Me.mySoi.DatabaseName, Me.mySoi.OleDbProvider, ui)
 
         If success Then
             AppServices.MsgBox2(Me, Languages.GetString("SqlServerMgrUpgradeDlgSuccess"), MsgBoxStyle.Information, Languages.GetString("SqlServerMgrUpgradeDlgTitle"))

@@ -295,13 +295,13 @@ Friend Class Structure2Word
 
 
     Private Function GetStyles(ByVal format As ExportFormatEnum, ByVal exportStyle As Boolean) As String
-        Dim selnenixCSS As String
+        Dim cssPath As String
         Dim appPath As String = AppServices.GetAppFolder()
 
-        selnenixCSS = appPath & "\resources\htmlExport.css"
+        cssPath = appPath & "\resources\htmlExport.css"
         ' The stylesheet file under resources must exist. StreamReader throws otherwise, and
         ' Export shows the error.
-        Using r As New IO.StreamReader(selnenixCSS)
+        Using r As New IO.StreamReader(cssPath)
             GetStyles = r.ReadToEnd
         End Using
 

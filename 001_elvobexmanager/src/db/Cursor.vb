@@ -894,7 +894,7 @@ L0:
                                  , Optional ByVal withoutItems As Boolean = False _
                                  , Optional ByVal structElemsFirst As Boolean = False)
         Dim strSQL As String
-        Dim orG As String
+        Dim orParentCondition As String
         Dim posS As String
         Dim hint As String
         Dim oneCond As String
@@ -907,10 +907,10 @@ L0:
             Else
                 Me.FixedSortString = "iif(Nodes.ID = " & nodeID & ",-1,0) ASC, "
             End If
-            orG = " OR Nodes.ID = " & nodeID
+            orParentCondition = " OR Nodes.ID = " & nodeID
         Else
             Me.FixedSortString = ""
-            orG = ""
+            orParentCondition = ""
         End If
         If structElemsFirst Then
             If DB.IsServerConnection Then
@@ -952,7 +952,7 @@ L0:
         If noStructure Then
             strSQL &= " AND (ListElem = " & oneCond & ")"
         End If
-        strSQL &= ")" & orG
+        strSQL &= ")" & orParentCondition
         If sorted Then
             strSQL &= posS & " ORDER BY "
             strSQL &= DefaultSortString

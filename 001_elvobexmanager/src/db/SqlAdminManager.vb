@@ -437,7 +437,7 @@ Exit_Function:
         Return True
     End Function
 
-    Public Function ConvetrDB(ByVal DatabaseName As String, ByVal Provider As String, ByVal progressUI As IProgressUI) As Boolean
+    Public Function ConvertDB(ByVal DatabaseName As String, ByVal Provider As String, ByVal progressUI As IProgressUI) As Boolean
         myDB = New DbMain(myWindow, False)
         Dim upgradeOk As Boolean = False
 
@@ -526,7 +526,7 @@ Exit_Function:
         Return (Not (newUser Is Nothing))
     End Function
     Protected Function EnsureExistsLogin(ByVal login As String) As Boolean
-        Dim zb As Login = Nothing
+        Dim sqlLogin As Login = Nothing
         Try
             Dim qryResults As QueryResults
             Dim rows, i As Integer
@@ -538,7 +538,7 @@ Exit_Function:
                 ' Login names are matched case-insensitively against the first column of the
                 ' account list.
                 If String.Compare(login.ToUpper, val.ToUpper) = 0 Then
-                    zb = mySqlServer.Logins.Item(login)
+                    sqlLogin = mySqlServer.Logins.Item(login)
                     Exit For
                 End If
             Next
@@ -549,12 +549,12 @@ Exit_Function:
 
 
         'Create the login if it does not exist yet.
-        If zb Is Nothing Then
-            zb = New Login
-            zb.Name = login
+        If sqlLogin Is Nothing Then
+            sqlLogin = New Login
+            sqlLogin.Name = login
             ' New logins default to a Windows user and become a Windows group only when their name
             ' matches a domain group.
-            zb.Type = SQLDMO_LOGIN_TYPE.SQLDMOLogin_NTUser
+            sqlLogin.Type = SQLDMO_LOGIN_TYPE.SQLDMOLogin_NTUser
 
             ' Takes the text after the backslash, e.g. "CORP\Writers" gives "Writers"; without a
             ' backslash IndexOf returns -1 and the whole name is used.
@@ -569,17 +569,17 @@ Exit_Function:
             For i = 1 To rows
                 val = qryResults.GetColumnString(i, 1)
                 If String.Compare(domain.ToUpper, val.ToUpper) = 0 Then
-                    zb.Type = SQLDMO_LOGIN_TYPE.SQLDMOLogin_NTGroup
+                    sqlLogin.Type = SQLDMO_LOGIN_TYPE.SQLDMOLogin_NTGroup
                     Exit For
                 End If
             Next
 
-            mySqlServer.Logins.Add(zb)
+            mySqlServer.Logins.Add(sqlLogin)
         End If
 
         ' Members of sysadmin are refused: the exception is stored in LastException and False
         ' returned.
-        If zb.IsMember("sysadmin") Then
+        If sqlLogin.IsMember("sysadmin") Then
             Try
                 Throw New Exception("Administrator can not be modified")
             Catch exp As Exception

@@ -1142,7 +1142,7 @@ ByVal ParentID As Integer, Optional ByVal bReverse As Boolean = False) As Boolea
       Dim guid As GuidString
       Dim nodeID As Integer
       Dim db As DbMain = trans.db
-      Dim melda As New UndoAction(UndoActionModeEnum.DeleteBranch)
+      Dim deleteBranchAction As New UndoAction(UndoActionModeEnum.DeleteBranch)
 
       nodeRec.TryLock(ReadWriteEnum.Update, False)
       nodeID = nodeRec.NodeID
@@ -1194,7 +1194,7 @@ ByVal ParentID As Integer, Optional ByVal bReverse As Boolean = False) As Boolea
               Return Nothing
 
             End If
-            melda.GetChildList.Add(subAction)
+            deleteBranchAction.GetChildList.Add(subAction)
           Next
         Finally
           If subNodesCursor.IsOpen Then subNodesCursor.Close()
@@ -1217,8 +1217,8 @@ ByVal ParentID As Integer, Optional ByVal bReverse As Boolean = False) As Boolea
         parentRecLastUndoAction = .StructureRec.LastUndoAction.GetMergedAction(parentRecLastUndoAction)
       End With
 
-      If melda.HasChildren Then
-        parentRecLastUndoAction.SetChildList(melda.GetChildList)
+      If deleteBranchAction.HasChildren Then
+        parentRecLastUndoAction.SetChildList(deleteBranchAction.GetChildList)
       End If
 
       Return parentRecLastUndoAction

@@ -300,7 +300,7 @@ Public Class UndoRedo
 
 			If CurrentAction.UndoActionMode = UndoActionModeEnum.UndoEndTrans Then
 				'nested undo
-				Dim mupi As IProgressUI
+				Dim progressUi As IProgressUI
 				trans.Begin()
 				Try
 					BeginTrans = ActionList.Count - 1
@@ -310,14 +310,14 @@ Public Class UndoRedo
 
 					ActionIndex = ActionList.Count - 2
 
-					mupi = myDB.GetProgressUI
-					mupi.SetInfo(elvobex.manager.languages.Languages.GetString("DoUndoMethod"))
-					mupi.BeginUI(True)
-					mupi.SetMaxProgress(ActionIndex - BeginTrans, True)
+					progressUi = myDB.GetProgressUI
+					progressUi.SetInfo(elvobex.manager.languages.Languages.GetString("DoUndoMethod"))
+					progressUi.BeginUI(True)
+					progressUi.SetMaxProgress(ActionIndex - BeginTrans, True)
 					Do While ActionIndex > BeginTrans
 						CurrentAction = ActionList(ActionIndex)
 
-						mupi.UpdateProgress(1)
+						progressUi.UpdateProgress(1)
 						Dim title As String
 						title = Nothing
 						If CurrentAction.OriginalValues IsNot Nothing And CurrentAction.OriginalValues.Contains("title") Then
@@ -326,12 +326,12 @@ Public Class UndoRedo
 						If Util.IsBlank(title) AndAlso CurrentAction.NewValues IsNot Nothing And CurrentAction.NewValues.Contains("title") Then
 							title = Util.CStr2(CurrentAction.NewValues("title"))
 						End If
-						mupi.SetInfo(title)
+						progressUi.SetInfo(title)
 
 						MyInternalUndo()
 
-						If mupi.QueryCancel Then
-							mupi.EndUI()
+						If progressUi.QueryCancel Then
+							progressUi.EndUI()
 							trans.Rollback()
 							Exit Function
 						End If
@@ -341,12 +341,12 @@ Public Class UndoRedo
 					If trans.Running Then trans.Rollback()
 					cancelled = True
 				Catch ex As Exception
-					mupi.EndUI()
+					progressUi.EndUI()
 					ex = myDB.ConvertException("", ex, Nothing)
 					If trans.Running Then trans.Rollback()
 					Throw (ex)
 				End Try
-				mupi.EndUI()
+				progressUi.EndUI()
 			Else
 				'single undo action
 				trans.Begin()

@@ -647,16 +647,16 @@ Friend Class DbListControl
     End Sub
 
     Overrides Sub HandleEvent(ByVal ev As NfEvent)
-        Dim stinks As Boolean
+        Dim callBaseFirst As Boolean
 
         If ev.Type = NfEvent.EventTypeEnum.StartApp Or ev.Type = NfEvent.EventTypeEnum.StartDB Then
             ' These two events go to the base class before this class handles them.
-            stinks = True
+            callBaseFirst = True
         End If
 
         ' StartApp and StartDB reach the base class before this class handles them; every other
         ' event reaches it afterwards.
-        If stinks Then
+        If callBaseFirst Then
             MyBase.HandleEvent(ev)
         End If
 
@@ -712,7 +712,7 @@ Friend Class DbListControl
         End Select
 
 
-        If Not stinks Then
+        If Not callBaseFirst Then
             MyBase.HandleEvent(ev)
         End If
     End Sub

@@ -202,24 +202,24 @@ Namespace forms
             cmbSrcBookmarks.Enabled = False
             cmbSrcBookmarks.Items.Clear()
             rbtnSrcBookmark.Enabled = False
-            Dim oAppWrd As Object = Nothing
+            Dim wordDoc As Object = Nothing
             Dim oBookmarks As Object = Nothing
             Try
                 ' Documents.Open with a file path binds to the document through Word COM automation.
                 ' Every member call on these Object variables is late-bound.
-                oAppWrd = CreateObject("Word.Application").Documents.Open(filename)
-                oBookmarks = CType(oAppWrd, Object).Bookmarks
+                wordDoc = CreateObject("Word.Application").Documents.Open(filename)
+                oBookmarks = CType(wordDoc, Object).Bookmarks
                 For Each b As Object In CType(oBookmarks, IEnumerable)
                     cmbSrcBookmarks.Items.Add(b.Name)
                 Next
                 ' The selection is only read when the document's window is active. Start and End
                 ' below are Word character positions of that range.
-                If oAppWrd.ActiveWindow.Active And Not oAppWrd.Application.Selection Is Nothing Then
-                    If Not oAppWrd.Application.Selection Is Nothing AndAlso Not String.IsNullOrEmpty(oAppWrd.Application.Selection.Range.Text) Then
+                If wordDoc.ActiveWindow.Active And Not wordDoc.Application.Selection Is Nothing Then
+                    If Not wordDoc.Application.Selection Is Nothing AndAlso Not String.IsNullOrEmpty(wordDoc.Application.Selection.Range.Text) Then
                         rbtnSrcSelection.Enabled = True
                         mSelection = New TextSelection
-                        mSelection.Start = oAppWrd.Application.Selection.Range.Start
-                        mSelection.End = oAppWrd.Application.Selection.Range.End
+                        mSelection.Start = wordDoc.Application.Selection.Range.Start
+                        mSelection.End = wordDoc.Application.Selection.Range.End
                         mContainsSelection = True
                     Else
                         mSelection = Nothing
@@ -238,9 +238,9 @@ Namespace forms
                 oBookmarks = Nothing
                 ' A document whose window is active is left open in Word. Any other document bound
                 ' by Documents.Open is closed without saving, so the file itself is not changed.
-                If oAppWrd IsNot Nothing AndAlso Not oAppWrd.ActiveWindow.Active Then
-                    oAppWrd.Close(Word97.WdSaveOptions.wdDoNotSaveChanges)
-                    oAppWrd = Nothing
+                If wordDoc IsNot Nothing AndAlso Not wordDoc.ActiveWindow.Active Then
+                    wordDoc.Close(Word97.WdSaveOptions.wdDoNotSaveChanges)
+                    wordDoc = Nothing
                 End If
                 ' Forces a collection so the late-bound COM references dropped above are released.
                 GC.Collect()
