@@ -1,6 +1,53 @@
 Partial Class OptionsForm
     Inherits System.Windows.Forms.Form
 
+    Friend WithEvents UltraTabStripControl1 As Infragistics.Win.UltraWinTabControl.UltraTabStripControl
+    Friend WithEvents PropertiesSectionsTree As Infragistics.Win.UltraWinTree.UltraTree
+    Friend WithEvents PropertiesTabs As Infragistics.Win.UltraWinTabControl.UltraTabControl
+    Friend WithEvents UltraTabSharedControlsPage1 As Infragistics.Win.UltraWinTabControl.UltraTabSharedControlsPage
+    Friend WithEvents PathsAndFoldersPage As Infragistics.Win.UltraWinTabControl.UltraTabPageControl
+    Friend WithEvents LanguagePage As Infragistics.Win.UltraWinTabControl.UltraTabPageControl
+    Friend WithEvents StructurePropsPage As Infragistics.Win.UltraWinTabControl.UltraTabPageControl
+    Friend WithEvents StructurePropsGroupBox As Infragistics.Win.Misc.UltraGroupBox
+    Friend WithEvents DocsFolderSelectButton As Infragistics.Win.Misc.UltraButton
+    Friend WithEvents DocsFolderPath As Infragistics.Win.UltraWinEditors.UltraTextEditor
+    Friend WithEvents DocsFolderLabel As Infragistics.Win.Misc.UltraLabel
+    Friend WithEvents DocsFolderOptions As Infragistics.Win.UltraWinEditors.UltraOptionSet
+    Friend WithEvents BackupCopyByExitLabel As Infragistics.Win.UltraWinEditors.UltraCheckEditor
+    Friend WithEvents LanguageGroupBox As Infragistics.Win.Misc.UltraGroupBox
+    Friend WithEvents LanguagesSet As Infragistics.Win.UltraWinEditors.UltraOptionSet
+    Friend WithEvents LanguageAsSystem As Infragistics.Win.UltraWinEditors.UltraCheckEditor
+    Friend WithEvents OkButton As Infragistics.Win.Misc.UltraButton
+    Friend WithEvents CancelButton As Infragistics.Win.Misc.UltraButton
+    Friend WithEvents PathsAndFoldersGroupBox As Infragistics.Win.Misc.UltraGroupBox
+    Friend WithEvents MailInboxFolderSelectButton As Infragistics.Win.Misc.UltraButton
+    Friend WithEvents MailInboxFolderPath As Infragistics.Win.UltraWinEditors.UltraTextEditor
+    Friend WithEvents MailInboxFolderLabel As Infragistics.Win.Misc.UltraLabel
+    Friend WithEvents BackupFolderSelectButton As Infragistics.Win.Misc.UltraButton
+    Friend WithEvents BackupFolderPath As Infragistics.Win.UltraWinEditors.UltraTextEditor
+    Friend WithEvents BackupFolderLabel As Infragistics.Win.Misc.UltraLabel
+    Friend WithEvents BackupFolderOptions As Infragistics.Win.UltraWinEditors.UltraOptionSet
+    Friend WithEvents ExportFolderSelectButton As Infragistics.Win.Misc.UltraButton
+    Friend WithEvents ExportFolderPath As Infragistics.Win.UltraWinEditors.UltraTextEditor
+    Friend WithEvents ExportFolderLabel As Infragistics.Win.Misc.UltraLabel
+    Friend WithEvents FileInboxFolderSelectButton As Infragistics.Win.Misc.UltraButton
+    Friend WithEvents FileInboxFolderPath As Infragistics.Win.UltraWinEditors.UltraTextEditor
+    Friend WithEvents FileInboxFolderLabel As Infragistics.Win.Misc.UltraLabel
+    Friend WithEvents ExportFolderKeepDaysLabel2 As Infragistics.Win.Misc.UltraLabel
+    Friend WithEvents ExportFolderKeepDaysLabel1 As Infragistics.Win.Misc.UltraLabel
+    Friend WithEvents ExportFolderKeepDaysValue As System.Windows.Forms.NumericUpDown
+    Friend WithEvents WarningsAndQuestionsPage As Infragistics.Win.UltraWinTabControl.UltraTabPageControl
+    Friend WithEvents MessagesAndRecallsPageGroupBox As Infragistics.Win.Misc.UltraGroupBox
+    Friend WithEvents EmptyPage As Infragistics.Win.UltraWinTabControl.UltraTabPageControl
+    Friend WithEvents ApplyButton As Infragistics.Win.Misc.UltraButton
+    Friend WithEvents OtherOptionsPage As Infragistics.Win.UltraWinTabControl.UltraTabPageControl
+    Friend WithEvents OtherOptionsGroupBox As Infragistics.Win.Misc.UltraGroupBox
+    Friend WithEvents MailInboxFolderActivate As Infragistics.Win.UltraWinEditors.UltraCheckEditor
+    Friend WithEvents UseFileInboxFolder As Infragistics.Win.UltraWinEditors.UltraCheckEditor
+    Friend WithEvents MessageRecallsGrid As System.Windows.Forms.DataGridView
+    Friend WithEvents MessageColumn As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents MsgShow_Column As System.Windows.Forms.DataGridViewCheckBoxColumn
+    Friend WithEvents ShowDialogsTooltips As Infragistics.Win.UltraWinEditors.UltraCheckEditor
     Friend WithEvents ShowMenusTooltips As Infragistics.Win.UltraWinEditors.UltraCheckEditor
     Friend WithEvents ToolTipsLabel As Infragistics.Win.Misc.UltraLabel
     Friend WithEvents StrucDefSettingsWarningLabel As Infragistics.Win.Misc.UltraLabel
