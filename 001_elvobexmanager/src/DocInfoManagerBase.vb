@@ -173,15 +173,13 @@ Public MustInherit Class DocInfoManagerBase
 
   Public ReadOnly Property ListElem() As Boolean
     Get
-      Dim ret As Boolean = myListElem
-      Return ret
+      Return myListElem
     End Get
   End Property
 
   Public ReadOnly Property StructElem() As Boolean
     Get
-      Dim ret As Boolean = myStructElem
-      Return ret
+      Return myStructElem
     End Get
   End Property
 
@@ -213,8 +211,7 @@ Public MustInherit Class DocInfoManagerBase
 
   Public Property AbsolutePath() As Boolean
     Get
-      Dim ret As Boolean = MyAbsolutePath
-      Return ret
+      Return MyAbsolutePath
     End Get
     Set(ByVal Value As Boolean)
       ' This must be set before any path. A converter may depend on it when deriving the other
@@ -476,8 +473,7 @@ Public MustInherit Class DocInfoManagerBase
 
   Public ReadOnly Property Fertile() As Boolean
     Get
-      Dim ret As Boolean = MyFertile
-      Return ret
+      Return MyFertile
     End Get
   End Property
 
@@ -531,8 +527,7 @@ Public MustInherit Class DocInfoManagerBase
 
   Public Property DocType() As manager.GlobalDeclarations.DocTypeEnum
     Get
-      Dim ret As manager.GlobalDeclarations.DocTypeEnum = MyDocType
-      Return ret
+      Return MyDocType
     End Get
     Set(ByVal Value As manager.GlobalDeclarations.DocTypeEnum)
       ' A new type drops DocApplication so the application is created again for that type.
@@ -558,8 +553,7 @@ Public MustInherit Class DocInfoManagerBase
 
   Public Property ProviderID() As manager.GlobalDeclarations.ProviderEnum
     Get
-      Dim ret As manager.GlobalDeclarations.ProviderEnum = MyProviderID
-      Return ret
+      Return MyProviderID
     End Get
     Set(ByVal Value As manager.GlobalDeclarations.ProviderEnum)
       ' A new provider drops ProviderBrowser so the next access gets the browser for that

@@ -193,8 +193,7 @@ Public Class COMDataTransfer
         ' The copy leaves the position at the end, so rewind it before reading.
         netStream.Seek(0, SeekOrigin.Begin)
         Dim srdr As New StreamReader(netStream, enc)
-        Dim rv As String = srdr.ReadToEnd
-        Return rv
+        Return srdr.ReadToEnd
     End Function
 
     Private Shared Function CopyCom2NetStream(ByVal stream As System.Runtime.InteropServices.ComTypes.IStream) As MemoryStream

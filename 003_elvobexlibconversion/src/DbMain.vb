@@ -122,7 +122,7 @@ Public Class DbMain
             If IsDBNull(v) Then
                 s = ""
             Else
-                s = Trim(CStr(CStr(v)))
+                s = Trim(CStr(v))
             End If
 
             Return s

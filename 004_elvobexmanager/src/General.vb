@@ -137,8 +137,7 @@ Public Class HtmlPasteHelper
         'replace all nbsp by space, where the nbsp is not in another nbsp's and not at the begin of a line
         '(e.g. after a <BR> or in an empty <P>)
         Dim p As String = "&nbsp;(?!&nbsp;)(?!\s)(?<!&nbsp;&nbsp;)(?<!\s&nbsp;)(?<!\<BR\>&nbsp;)(?<!\<P[^>]*\>&nbsp;)(?!\s*</P>)"
-        Dim ret As String = Regex.Replace(html, p, " ", RegexOptions.IgnoreCase Or RegexOptions.Singleline Or RegexOptions.Compiled)
-        Return ret
+        Return Regex.Replace(html, p, " ", RegexOptions.IgnoreCase Or RegexOptions.Singleline Or RegexOptions.Compiled)
     End Function
 
     Public Shared Function PrepareHtml(ByVal html As String) As String
@@ -292,8 +291,7 @@ Public Class HyperlinkInfo
     End Function
 
     Public Function ToRtfFragment() As String
-        Dim ret As String = elvobex.lib.Util.CreateRtfLink(Me.ToUrl, GetTitle)
-        Return ret
+        Return elvobex.lib.Util.CreateRtfLink(Me.ToUrl, GetTitle)
     End Function
 
     Public Function ToRtf() As String

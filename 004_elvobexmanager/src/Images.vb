@@ -454,9 +454,7 @@ Public Module Images
         cursorPath = Util.ConcatPaths(cursorPath, fileName)
 
         Try
-            Dim h As IntPtr
-            h = WinAPI.LoadCursorFromFile(cursorPath)
-            Return h
+            Return WinAPI.LoadCursorFromFile(cursorPath)
         Catch ex As Exception
             ' Exceptions and a failed load both end as IntPtr.Zero, which the overload below
             ' treats as "use the alternative".

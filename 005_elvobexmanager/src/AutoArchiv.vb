@@ -46,7 +46,7 @@ Class AutoArchiv
         ' compared by prefix ignoring case.
         If Options.LinkFolder = "" Then
             Options.LinkFolder = mm.DocOperations.DocFolder
-        ElseIf Not LCase(Left(Options.LinkFolder, Len(mm.DocOperations.DocFolder))) = LCase(CStr(mm.DocOperations.DocFolder)) Then
+        ElseIf Not LCase(Left(Options.LinkFolder, Len(mm.DocOperations.DocFolder))) = LCase(mm.DocOperations.DocFolder) Then
             Options.LinkFolder = mm.DocOperations.DocFolder
         End If
 

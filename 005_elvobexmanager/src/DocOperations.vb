@@ -132,23 +132,20 @@ Friend Class DocOperations
 
     ReadOnly Property MailInboxFolder() As String
         Get
-            Dim value As String = Options.MailInboxFolder
-            Return value
+            Return Options.MailInboxFolder
         End Get
     End Property
 
     ReadOnly Property ExportFolder() As String
         Get
 
-            Dim value As String = Options.ExportFolder
-            Return value
+            Return Options.ExportFolder
         End Get
     End Property
     ReadOnly Property IndexFolder() As String
         Get
 
-            Dim value As String = Me.myIndexFolder
-            Return value
+            Return Me.myIndexFolder
         End Get
     End Property
 #End Region
@@ -945,9 +942,9 @@ Friend Class DocOperations
             If multipleFiles Then
                 .Title = Languages.GetString("DlgAttachFiles")
             Else
-                .Title = CStr(Languages.GetString(787))
+                .Title = Languages.GetString(787)
             End If
-            .Filter = CStr(Languages.GetString(369))
+            .Filter = Languages.GetString(369)
             .CheckFileExists = True
             .CheckPathExists = True
             .Multiselect = multipleFiles

@@ -425,7 +425,7 @@ Partial Friend Class MenuManager
 
 			' "CB_7" looks up built-in category 7. Short.Parse throws for a non-numeric suffix or
 			' one above 32767; when called from DoQueuedCommand, that exception reaches its Catch.
-			c = CType(AppMain.BuiltinCategories, CategoriesClass).ById(Short.Parse(cmd.Substring(3)))
+			c = AppMain.BuiltinCategories.ById(Short.Parse(cmd.Substring(3)))
 		Else
 			' Anything not starting with "CB_" is read as a user category key after its
 			' three-character prefix, so "CC_Urgent" looks up the key "Urgent".

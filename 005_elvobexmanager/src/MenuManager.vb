@@ -197,11 +197,11 @@ Partial Friend Class MenuManager
         InitTool("ID_SendToZip", Languages.Languages.GetString("CmdZip"), Images.IconExportZip, EnableReasonEnum.reDocument, EnableReasonEnum.reList)
         InitTool("ID_SendToMenu", Languages.Languages.GetString("MenuSendTo"), Nothing, EnableReasonEnum.reDocument, EnableReasonEnum.reList)
 
-        InitTool("ID_ShowSharedItems", Languages.Languages.GetString("RefShowSharedItems"), CType(Images.IconSharedRowIcon, Drawing.Icon), EnableReasonEnum.reDocument)
+        InitTool("ID_ShowSharedItems", Languages.Languages.GetString("RefShowSharedItems"), Images.IconSharedRowIcon, EnableReasonEnum.reDocument)
         ' Hidden through SharedProps after InitTool, so every placement of the tool stays
         ' hidden while it keeps its caption and enable reasons.
         Toolbars.Tools("ID_ShowSharedItems").SharedProps.Visible = False
-        InitTool("ID_ShowSoftlinkTarget", Languages.Languages.GetString("RefShowSoftlinkTarget"), CType(Images.IconShortcut, Drawing.Icon), EnableReasonEnum.reDocument, EnableReasonEnum.reIsManagerNode, EnableReasonEnum.reIsSoftlink)
+        InitTool("ID_ShowSoftlinkTarget", Languages.Languages.GetString("RefShowSoftlinkTarget"), Images.IconShortcut, EnableReasonEnum.reDocument, EnableReasonEnum.reIsManagerNode, EnableReasonEnum.reIsSoftlink)
         InitTool("ID_GotoThis", Languages.Languages.GetString("CmdGotoThis"), Images.IconGotoResult, EnableReasonEnum.reDocument, EnableReasonEnum.reHasOriginal, EnableReasonEnum.reIsManagerNode)
 
         InitTool("ID_HideList", Languages.Languages.GetString("CmdHideList"), Images.IconClearList, EnableReasonEnum.reDocument)

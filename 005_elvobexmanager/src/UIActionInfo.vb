@@ -46,8 +46,7 @@ Friend Class UIActionInfo
     ''' Return Name
     ''' </summary>
     Public Overrides Function ToString() As String
-        Dim s As String = Name
-        Return s
+        Return Name
     End Function
 
     Public Sub New(ByVal name As String, ByVal origin As controls.NfControl)

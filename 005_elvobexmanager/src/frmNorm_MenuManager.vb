@@ -300,8 +300,7 @@ Friend Class MRUManager
         Return res
     End Function
     Public Function GetMRUMax() As Integer
-        Dim ret As Integer = MRUMax
-        Return ret
+        Return MRUMax
     End Function
     Public Sub HandleEvent(ByVal ev As NfEvent)
         Select Case ev.Type

@@ -35,8 +35,7 @@ Namespace db
 				If TypeOf Me.InnerException Is DBAccessException Then
 					Return Me.InnerException.Message
 				End If
-				Dim ret As String = MyBase.Message
-				Return ret
+				Return MyBase.Message
 			End Get
 		End Property
 	End Class

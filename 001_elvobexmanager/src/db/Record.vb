@@ -51,8 +51,7 @@ Namespace db
 
         Public ReadOnly Property Cursor() As Cursor
             Get
-                Dim Res As Cursor = Me.MyCursor
-                Return Res
+                Return Me.MyCursor
             End Get
         End Property
 
@@ -321,8 +320,7 @@ Namespace db
         End Property
 
         Friend Function GetRS() As ADODB.Recordset
-            Dim res As ADODB.Recordset = Me.RS
-            Return res
+            Return Me.RS
         End Function
 
         Protected Overridable Function TestForResync(ByVal dict As IDictionary) As Boolean
@@ -341,8 +339,7 @@ Namespace db
         End Function
 
         Public Function GetDB() As DbMain
-            Dim Res As DbMain = Me.DB
-            Return Res
+            Return Me.DB
         End Function
 
         Public Overridable Sub CancelLock()
@@ -513,13 +510,11 @@ Namespace db
         End Property
 
         Public Function IsLockedForWrite() As Boolean
-            Dim Res As Boolean = Me.LockedForWrite
-            Return Res
+            Return Me.LockedForWrite
         End Function
 
         Public Function IsLockedForRead() As Boolean
-            Dim Res As Boolean = Me.LockedForRead
-            Return Res
+            Return Me.LockedForRead
         End Function
 
         Public Sub ReadOnlyUnlock()
@@ -626,8 +621,7 @@ Namespace db
 
         Public ReadOnly Property Count() As Integer Implements IDictionary.Count
             Get
-                Dim Res As Integer = Me.FieldList.Count
-                Return Res
+                Return Me.FieldList.Count
             End Get
         End Property
 
@@ -644,15 +638,13 @@ Namespace db
 
             Public ReadOnly Property Entry() As System.Collections.DictionaryEntry Implements System.Collections.IDictionaryEnumerator.Entry
                 Get
-                    Dim Res As System.Collections.DictionaryEntry = New System.Collections.DictionaryEntry(Key, Value)
-                    Return Res
+                    Return New System.Collections.DictionaryEntry(Key, Value)
                 End Get
             End Property
 
             Public ReadOnly Property Key() As Object Implements System.Collections.IDictionaryEnumerator.Key
                 Get
-                    Dim Res As Object = Me.Outer.FieldList.Item(pos)
-                    Return Res
+                    Return Me.Outer.FieldList.Item(pos)
                 End Get
             End Property
 
@@ -660,8 +652,7 @@ Namespace db
                 Get
                     ' Values are read through FieldValue on every access, so enumeration sees the
                     ' current row.
-                    Dim Res As Object = Me.Outer.FieldValue(CStr(Me.Outer.FieldList.Item(pos)))
-                    Return Res
+                    Return Me.Outer.FieldValue(CStr(Me.Outer.FieldList.Item(pos)))
                 End Get
             End Property
 
@@ -728,8 +719,7 @@ Namespace db
         Public ReadOnly Property Keys() As System.Collections.ICollection Implements IDictionary.Keys
             Get
                 ' Returns a copy of the lower-case field names.
-                Dim Res As System.Collections.ICollection = Me.FieldList.ToArray()
-                Return Res
+                Return Me.FieldList.ToArray()
             End Get
         End Property
 

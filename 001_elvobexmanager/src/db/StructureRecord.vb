@@ -1041,7 +1041,7 @@ Public Class StructureRecord
             Else
                 '  value contains a string. Try a DTNull cast
                 Try
-                    RefDateNull = CType(CDate(value), Object)
+                    RefDateNull = CDate(value)
                 Catch
                 End Try
                 If Not RefDateNull Is Nothing Then WriteValue(ItemRS, "RefDate", RefDateNull)

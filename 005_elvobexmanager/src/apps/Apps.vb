@@ -263,8 +263,7 @@ Friend Class BrowserFileSystem
     End Function
 
     Public Function GetLocalFSPath(ByVal basePath As String, ByVal originalPath As String) As String
-        Dim LocalPath As String = Util.ConcatPaths(basePath, originalPath)
-        Return LocalPath
+        Return Util.ConcatPaths(basePath, originalPath)
     End Function
 
     Public Function GetGlobalFSPath(ByVal basePath As String, ByVal LocalPath As String) As String

@@ -1017,22 +1017,19 @@ Namespace controls
         Public ReadOnly Property IsExternal() As Boolean
             Get
                 ' The inbox counts as external as well as the external history.
-                Dim res As Boolean = (myListType = ListEnum.ExtHistory Or myListType = ListEnum.Inbox)
-                Return res
+                Return (myListType = ListEnum.ExtHistory Or myListType = ListEnum.Inbox)
             End Get
         End Property
 
         Public ReadOnly Property IsHistory() As Boolean
             Get
-                Dim res As Boolean = (myListType = ListEnum.IntHistory Or myListType = ListEnum.ExtHistory)
-                Return res
+                Return (myListType = ListEnum.IntHistory Or myListType = ListEnum.ExtHistory)
             End Get
         End Property
 
         Public ReadOnly Property IsInbox() As Boolean
             Get
-                Dim res As Boolean = (myListType = ListEnum.Inbox)
-                Return res
+                Return (myListType = ListEnum.Inbox)
             End Get
         End Property
 

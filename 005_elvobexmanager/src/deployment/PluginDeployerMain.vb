@@ -56,10 +56,10 @@ Public Class PluginDeployerMain
 	Public Shared Sub InitClass()
 		If bClassInitialized Then Return
 		bClassInitialized = True
-		Deployers.Add(CType(AcrobatDeployer, PluginDeployerBase))
-		Deployers.Add(CType(OfficeDeployer, PluginDeployerBase))
-		Deployers.Add(CType(IeDeployer, PluginDeployerBase))
-		Deployers.Add(CType(ShellDeployer, PluginDeployerBase))
+		Deployers.Add(AcrobatDeployer)
+		Deployers.Add(OfficeDeployer)
+		Deployers.Add(IeDeployer)
+		Deployers.Add(ShellDeployer)
     End Sub
 #End Region
 

@@ -208,7 +208,7 @@ Namespace forms
                 ' Documents.Open with a file path binds to the document through Word COM automation.
                 ' Every member call on these Object variables is late-bound.
                 wordDoc = CreateObject("Word.Application").Documents.Open(filename)
-                oBookmarks = CType(wordDoc, Object).Bookmarks
+                oBookmarks = wordDoc.Bookmarks
                 For Each b As Object In CType(oBookmarks, IEnumerable)
                     cmbSrcBookmarks.Items.Add(b.Name)
                 Next
