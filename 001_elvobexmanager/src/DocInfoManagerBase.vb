@@ -19,7 +19,7 @@ Public MustInherit Class DocInfoManagerBase
   Protected myStructElem, myListElem As Boolean
   Protected myComment As String
   Public SourcePath As String
-  Public SourceProviderID As manager.GlobalDeclarations.ProviderEnum = 0
+  Public SourceProviderID As manager.GlobalDeclarations.ProviderEnum = manager.GlobalDeclarations.ProviderEnum.NoProvider
 
   ' the following objects are created through a property on demand.
   Protected myApplication As apps.IApplication
@@ -129,7 +129,7 @@ Public MustInherit Class DocInfoManagerBase
   Public Function CreateSourceClone(Optional ByVal bFlat As Boolean = True) As DocInfoManagerBase
     Dim ndi As DocInfoManagerBase = CreateClone(bFlat)
     'copy the source provider and path over the provider and path
-    If Not elvobex.lib.Util.IsBlank(ndi.SourcePath) AndAlso ndi.SourceProviderID <> 0 Then
+    If Not elvobex.lib.Util.IsBlank(ndi.SourcePath) AndAlso ndi.SourceProviderID <> manager.GlobalDeclarations.ProviderEnum.NoProvider Then
       ' The field is set directly, because assigning ProviderID would also reset ProviderBrowser.
       ndi.MyProviderID = ndi.SourceProviderID
       ndi.DocPath = ndi.SourcePath
@@ -138,7 +138,7 @@ Public MustInherit Class DocInfoManagerBase
       ' a path exists.
       ndi.MyAbsolutePath = True
       ' The source is cleared so the clone is not treated as having a source again.
-      ndi.SourceProviderID = 0
+      ndi.SourceProviderID = manager.GlobalDeclarations.ProviderEnum.NoProvider
       ndi.SourcePath = vbNullString
     End If
     Return ndi
@@ -265,11 +265,11 @@ Public MustInherit Class DocInfoManagerBase
     Dim di As DocInfoManagerBase
     ' When the source provider says icons come from the original path, the icon of the source
     ' clone is used.
-    If SourceProviderID <> 0 Then
+    If SourceProviderID <> manager.GlobalDeclarations.ProviderEnum.NoProvider Then
       If SourceProviderBrowser.IconSource(Me) = apps.DocSource.OriginalPath Then
         di = CreateSourceClone()
         ' SourceProviderID is reset so the recursive call cannot re-enter this branch.
-        di.SourceProviderID = 0
+        di.SourceProviderID = manager.GlobalDeclarations.ProviderEnum.NoProvider
         Return di.CreateIcon()
       End If
     End If

@@ -79,7 +79,7 @@ Partial Friend Class DocListControl : Inherits elvobex.manager.controls.DbListCo
 
         ' The resolved DocInfo is kept instead of the one passed in. Later path and DocType checks
         ' use it.
-        Me.myDocInfo = CType(di.GetResolvedDi(), DocInfoManager)  ' #7939
+        Me.myDocInfo = CType(di.GetResolvedDi(), DocInfoManager)
         DoLoadGridData()
         myItemGUID = guid
         ' sort by guid
@@ -138,7 +138,7 @@ Partial Friend Class DocListControl : Inherits elvobex.manager.controls.DbListCo
     End Sub
 
     Protected Overrides Function GetAllowedDropEffects() As System.Windows.Forms.DragDropEffects
-        Return DragDropEffects.Copy Or CType(16, DragDropEffects)
+        Return DragDropEffects.Copy Or CType(ClipboardClass.DropEffectInto, DragDropEffects)
     End Function
 
 #End Region
@@ -254,7 +254,7 @@ Partial Friend Class DocListControl : Inherits elvobex.manager.controls.DbListCo
 
         ' Deleting the file and editing files exclude each other, depending on DocType. myDocInfo
         ' must be set before any row is activated.
-        mm.Menus.EnableTools(EnableReasonEnum.CanDelFile, Not myDocInfo.DocType = DocTypeEnum.Single)  ' #6305
+        mm.Menus.EnableTools(EnableReasonEnum.CanDelFile, Not myDocInfo.DocType = DocTypeEnum.Single)
         mm.Menus.EnableTools(EnableReasonEnum.CanEditFiles, myDocInfo.DocType = DocTypeEnum.Single)
     End Sub
 

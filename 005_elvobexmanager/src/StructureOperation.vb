@@ -552,7 +552,6 @@ Friend Class StructureOperation
                 End If
             End If
 
-            ' Bug 00034
             If TypeOf ex IsNot [lib].ex.CancelException Then StructureOperations.HandleDBException(ex2, pr)
             If showProgressUi Then ui.EndUI()
             If RollBack Then

@@ -21,9 +21,9 @@ Friend Class WinFormUtils
             tl = False
             ' In beta builds, holding Shift shows the raw key instead of hiding the tooltip.
             If GlobalDeclarations.IsBeta AndAlso (Control.ModifierKeys And Keys.Shift) = Keys.Shift Then
-                tt = key 'HT 24311, zusätzlich tt-key lesen beta geht nicht mehr kombinieren müssen ok
+                tt = key 'zusätzlich tt-key lesen beta geht nicht mehr kombinieren müssen ok
             Else
-                tt = "" 'HT20-23
+                tt = ""
             End If
         End If
 

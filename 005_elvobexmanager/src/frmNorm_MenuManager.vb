@@ -311,7 +311,7 @@ Friend Class MRUManager
                 ' options and keeps MRUMax.
                 mm = ev.MainManager
                 SetListString(Options.MRU)
-                MRUMax = 5
+                MRUMax = AppOptions.MruMax
 
             Case NfEvent.EventTypeEnum.ConfigChange
                 SetListString(Options.MRU)

@@ -160,7 +160,7 @@ Namespace db
          ByRef guid As GuidString, _
          ByVal appendUndoList As Boolean)
       Dim newID As Integer
-      Dim nodeCursor As Cursor = db.Nodes.CreateClone(DataFeaturesEnum.SuppressNodeSecurity, False, CType(256, GlobalDeclarations.CursorType))
+      Dim nodeCursor As Cursor = db.Nodes.CreateClone(DataFeaturesEnum.SuppressNodeSecurity, False, GlobalDeclarations.CursorType.ctDefault)
       'transaction needed for undo
       trans.AssertRunning()
 
@@ -168,7 +168,7 @@ Namespace db
       ' nodes exist.
       If guid.Equals(ZeroGUID) Then
         Dim itemCursor As Cursor
-        itemCursor = db.Items.CreateClone(GlobalDeclarations.DataFeaturesEnum.None, False, CType(256, GlobalDeclarations.CursorType))
+        itemCursor = db.Items.CreateClone(GlobalDeclarations.DataFeaturesEnum.None, False, GlobalDeclarations.CursorType.ctDefault)
         guid = itemCursor.AddNewItem(0, Nothing)
         itemCursor.Close()
       End If
@@ -329,7 +329,7 @@ Namespace db
       If (ancestorID = 0) Or (ancestorID = nodeID) Then
         Throw New CircularNodeChainException
       End If
-      Dim cAncestors As Cursor = db.Nodes.CreateClone(DataFeaturesEnum.None, False, CType(256, GlobalDeclarations.CursorType))
+      Dim cAncestors As Cursor = db.Nodes.CreateClone(DataFeaturesEnum.None, False, GlobalDeclarations.CursorType.ctDefault)
       cAncestors.Seek(ancestorID)
       Dim grandId As Integer
       With cAncestors.StructureRec

@@ -1747,7 +1747,7 @@ Friend Class DbListControl
     ''' </summary>
     Protected Overrides Function GetAllowedDropEffects() As System.Windows.Forms.DragDropEffects
         ' Move, Link and Copy plus bit 16, which makes 23.
-        Const cBaseFlagValue As Integer = System.Windows.Forms.DragDropEffects.Move + System.Windows.Forms.DragDropEffects.Link + System.Windows.Forms.DragDropEffects.Copy + 16
+        Const cBaseFlagValue As Integer = System.Windows.Forms.DragDropEffects.Move + System.Windows.Forms.DragDropEffects.Link + System.Windows.Forms.DragDropEffects.Copy + ClipboardClass.DropEffectInto
 
         Return CType(cBaseFlagValue, System.Windows.Forms.DragDropEffects)
     End Function
