@@ -10,7 +10,6 @@ Public Class DocInfoList
 	Public Shared Function TestForSameFolder(ByVal dil As DocInfoList) As Boolean
 		If dil Is Nothing Then Return True
 		If dil.Count < 2 Then Return True
-		Dim dim0 As DocInfoManagerBase = dil.Item(0)
 		' The reference folder comes from the first file-system entry; only
 		' file-system entries are compared with it, ignoring case.
 		Dim dir0 As String = Nothing
