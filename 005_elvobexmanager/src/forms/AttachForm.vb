@@ -172,17 +172,20 @@ Friend Partial Class AttachForm
 
         ' If the editor is not yet initialized, the comment is loaded later in AttachForm_Shown
         ' from originalDi.
-        If Editor.IsInitialized Then
-            If di.AddTextFormat = TextFormatEnum.TextHTML Then
-                Editor.SetHtml(di.AddComment, False)
-            ElseIf di.AddTextFormat = TextFormatEnum.TextHTMLWithWebPages Then
-                Editor.SetHtml(di.AddComment, True)
-            Else
-                Editor.SetPlainText(di.AddComment)
-            End If
-        End If
+        If Editor.IsInitialized Then ShowComment(di)
 
         originalDi = di
+    End Sub
+
+    ''' <summary>Shows the document's comment in the editor, in its stored text format.</summary>
+    Private Sub ShowComment(ByVal di As DocInfoManagerBase)
+        If di.AddTextFormat = TextFormatEnum.TextHTML Then
+            Editor.SetHtml(di.AddComment, False)
+        ElseIf di.AddTextFormat = TextFormatEnum.TextHTMLWithWebPages Then
+            Editor.SetHtml(di.AddComment, True)
+        Else
+            Editor.SetPlainText(di.AddComment)
+        End If
     End Sub
 
     Private Sub AttachForm_ResizeBegin(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.ResizeBegin
@@ -206,15 +209,7 @@ Friend Partial Class AttachForm
             Application.DoEvents()
             Editor.HandleEvent(New NfEvent(NfEvent.EventTypeEnum.StartDB, mm, Nothing, Nothing))
 
-            If originalDi IsNot Nothing Then
-                If originalDi.AddTextFormat = TextFormatEnum.TextHTML Then
-                    Editor.SetHtml(originalDi.AddComment, False)
-                ElseIf originalDi.AddTextFormat = TextFormatEnum.TextHTMLWithWebPages Then
-                    Editor.SetHtml(originalDi.AddComment, True)
-                Else
-                    Editor.SetPlainText(originalDi.AddComment)
-                End If
-            End If
+            If originalDi IsNot Nothing Then ShowComment(originalDi)
         End If
 
     End Sub
