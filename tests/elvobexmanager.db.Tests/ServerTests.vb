@@ -53,7 +53,7 @@ Public Class ServerTests
             Assert.Equal("Jones", ChildTitles(server, smith))
             Dim exported As String = NewStructure("Export")
             Dim target As DbMain = Open(exported)
-            DBUtil.CopyNodesAndItemsTables(server.CreateCursor(DataFeaturesEnum.searchByIndex, CursorType.dynaCursor), target.CreateCursor(DataFeaturesEnum.searchByIndex, CursorType.smallCursor), New EmptyProgressUI)
+            Assert.True(DBUtil.CopyNodesAndItemsTables(server.CreateCursor(DataFeaturesEnum.searchByIndex, CursorType.dynaCursor), target.CreateCursor(DataFeaturesEnum.searchByIndex, CursorType.smallCursor)))
             target.Properties.RootNode = server.Properties.RootNode
             target.CloseStructure()
             target = Open(exported)

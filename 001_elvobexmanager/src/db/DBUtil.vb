@@ -755,8 +755,8 @@ errhandler:
                     Return False
                 End If
                 progUI.EndUI()
-                Return True
             End If
+            Return True
 
         Catch ex As Exception
             ' whatever went wrong.... rollback and pass the exception
