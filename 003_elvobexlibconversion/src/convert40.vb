@@ -757,9 +757,8 @@ RTMOK:
             FWriter.Close()
         End Using
 
-        rs.MoveFirst()
-
         Try
+            If Not (rs.EOF And rs.BOF) Then rs.MoveFirst()
             Do Until rs.EOF Or rs.BOF
                 Dim RTFText As String
                 If Not IsDBNull(rs.Fields("Text").Value) Then
@@ -1208,8 +1207,8 @@ ErrMain:
             ' pasting.
             System.Windows.Forms.Application.DoEvents()
 
-            ' If the page is not loaded yet, nothing is pasted and the returned body is the
-            ' placeholder paragraph from InitBrowser.
+            ' If the page is not loaded yet, nothing is pasted and "" makes the caller take the
+            ' note's plain text, not the placeholder paragraph from InitBrowser.
             If WebBr.ReadyState = Windows.Forms.WebBrowserReadyState.Complete Then
 
                 ' VistaProblemOccurred is handed to the helper, and ConvertTextFormats checks it
@@ -1220,8 +1219,9 @@ ErrMain:
                 ' Applies the base font from mStyle to the whole pasted content.
                 WebBr.Document.ExecCommand("FontName", False, mStyle.FontFamily)
                 WebBr.Document.ExecCommand("FontSize", False, mStyle.FontSize)
+                Return WebBr.Document.Body.InnerHtml
             End If
-            Return WebBr.Document.Body.InnerHtml
+            Return ""
         End Using
 
     End Function

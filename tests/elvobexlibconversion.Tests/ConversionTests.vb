@@ -106,4 +106,14 @@ Public Class ConversionTests
         Assert.False(File.Exists(Path.Combine(Folder, "Letters.nf4")))
     End Sub
 
+    <Fact>
+    Public Sub LayoutWithoutItemsIsConverted()
+        OldLayouts.Create(OldFile, "3.5.0.1")
+        Dim c As ADODB.Connection = OldLayouts.Open(OldFile)
+        c.Execute("DELETE FROM Items")
+        c.Close()
+
+        Assert.Equal(Path.Combine(Folder, "Letters.nf4"), Convert(OldFile))
+    End Sub
+
 End Class
