@@ -156,9 +156,9 @@ Public Class COMInterop
         ' get clsid from Extension.  
         hRes = COMDefs.GetClassFile(targetPath, clsId)
         ' Fallback when GetClassFile fails. It reads the default value of the extension's key
-        ' under HKEY_CLASSES_ROOT, and a value longer than 10 characters is parsed as a GUID
-        ' after "CLSID\" is removed. Shorter values are ignored, and a longer value that is
-        ' not a GUID makes New Guid throw FormatException.
+        ' under HKEY_CLASSES_ROOT. A value longer than 10 characters is a program id, whose
+        ' CLSID key names the class, or a GUID after "CLSID\" is removed. Shorter values are
+        ' ignored, and a longer value that gives no GUID leaves clsId empty.
         If hRes <> 0 Then
             ' COM files aren't always registered 
             Dim reg As Microsoft.Win32.RegistryKey = Nothing
@@ -169,7 +169,12 @@ Public Class COMInterop
                     Dim spi As String = CStr(reg.GetValue(Nothing))
                     If spi IsNot Nothing AndAlso spi.Length > 10 Then
                         spi = spi.Replace("CLSID\", "")
-                        clsId = New Guid(spi)
+                        Dim progIdKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(spi & "\CLSID")
+                        If progIdKey IsNot Nothing Then
+                            spi = CStr(progIdKey.GetValue(Nothing))
+                            progIdKey.Close()
+                        End If
+                        Guid.TryParse(spi, clsId)
                     End If
                     reg.Close()
                 End If
