@@ -352,11 +352,12 @@ Public Class COMDefs
             ByRef ppv As Object _
             ) As Integer
 
+        ''' <summary>pName points to a STRRET (264 bytes) that the caller allocates.</summary>
         <PreserveSig()> _
         Function GetDisplayNameOf( _
             ByVal pidl As IntPtr, _
             ByVal uFlags As Integer, _
-            ByRef pName As IntPtr _
+            ByVal pName As IntPtr _
             ) As Integer
 
         <PreserveSig()> _

@@ -59,7 +59,7 @@ Namespace Shell32
             Return E_NOTIMPL
         End Function
 
-        Public Function GetDisplayNameOf(ByVal pidl As IntPtr, ByVal uFlags As Integer, ByRef pName As IntPtr) As Integer Implements COMDefs.IShellFolder.GetDisplayNameOf
+        Public Function GetDisplayNameOf(ByVal pidl As IntPtr, ByVal uFlags As Integer, ByVal pName As IntPtr) As Integer Implements COMDefs.IShellFolder.GetDisplayNameOf
             Return E_NOTIMPL
         End Function
 
