@@ -285,13 +285,13 @@ Partial Friend Class DocListControl : Inherits elvobex.manager.controls.DbListCo
             Next
         Next
 
-        ' no entries found -> remove empty doc
+        ' no entries found -> remove empty doc, if asked to
         If nodes.Count = 0 Then
             ' this commands deletes only the file system entry,
             ' so no node has to be removed
             Dim dlc As New DocInfoList
             dlc.Add(Me.myDocInfo)
-            mm.DocOperations.DeleteFiles(dlc, False, False)
+            If removeDoc Then mm.DocOperations.DeleteFiles(dlc, False, False)
             Exit Sub
         End If
 
@@ -323,6 +323,9 @@ Partial Friend Class DocListControl : Inherits elvobex.manager.controls.DbListCo
                       MsgBoxStyle.Exclamation, languages.Languages.GetString2("CmdFileDelete", False, False))
                     trans.Rollback()
                     Exit Sub
+                Catch
+                    trans.Rollback()
+                    Throw
                 End Try
 
             End If

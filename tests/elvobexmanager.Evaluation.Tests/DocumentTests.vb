@@ -360,6 +360,19 @@ Public Class DocumentTests
     End Sub
 
     <Fact>
+    Public Sub RemovingTheSharedEntriesOfAnUnattachedDocumentKeepsItsFile()
+        NewStructure()
+        Dim inboxFile As String = NewFile("loose.txt")
+        Program.UseFileInbox(Path.GetDirectoryName(inboxFile))
+        Program.ShowListTab("FileInbox")
+        Program.SelectListRows("loose.txt")
+        Program.DoCommand("ID_ManageDocument")
+        Assert.True(Program.IsEnabled("ListMultilinkRemove"))
+        Program.DoCommandAnswering("ListMultilinkRemove", "Yes")
+        Assert.True(File.Exists(inboxFile))
+    End Sub
+
+    <Fact>
     Public Sub TheQuickAttachPanelOffersTheRecentDocumentAndLinksIt()
         NewStructure()
         Program.DoCommand("ID_ItemFileAttach", NewFile("quick.txt"))
