@@ -152,6 +152,17 @@ Public Class SearchImportExportTests
     End Sub
 
     <Fact>
+    Public Sub ExportDialogOffersTheLastBrowsedDocumentsBookmarksAndStartsANewDocumentAgain()
+        NewStructureFromWord()
+        Dim first As String = Path.Combine(Folder, "first.doc"), second As String = Path.Combine(Folder, "second.doc")
+        File.WriteAllLines(first, {"1" & vbTab & "Terms", "bookmark" & vbTab & "terms" & vbTab & "0" & vbTab & "5"})
+        File.WriteAllLines(second, {"1" & vbTab & "Costs", "bookmark" & vbTab & "costs" & vbTab & "0" & vbTab & "5"})
+        Dim shown As Tuple(Of String(), Boolean) = Program.ExportToBrowsedDocuments(first, second)
+        Assert.Equal({"costs"}, shown.Item1)
+        Assert.True(shown.Item2)
+    End Sub
+
+    <Fact>
     Public Sub AFolderOfTwoSubfoldersBecomesTheSameTreeWithTheFilesAttached()
         Dim tree As String = Directory.CreateDirectory(Path.Combine(Folder, "papers")).FullName
         File.WriteAllText(Path.Combine(Directory.CreateDirectory(Path.Combine(tree, "letters")).FullName, "letter.txt"), "a letter")

@@ -111,6 +111,30 @@ Partial Public Class ProgramDriver
             End Sub, filePath)
     End Sub
 
+    ''' <summary>
+    ''' File > Export to Word with an existing document as target, each of docPaths browsed in turn,
+    ''' then the new document as target again: the bookmarks offered after the browsing and whether
+    ''' OK is enabled at the end. The dialog is cancelled.
+    ''' </summary>
+    Public Function ExportToBrowsedDocuments(ByVal ParamArray docPaths As String()) As Tuple(Of String(), Boolean)
+        Dim offered As String() = Nothing
+        Dim canStart As Boolean
+        DoCommandAnswering("ID_ExportHTML", "frmExport",
+            Sub(f)
+                Check(f, "rbtnWord")
+                Check(f, "rbtnExistingDoc")
+                For Each docPath As String In docPaths
+                    myFileAnswer = docPath
+                    Click(f, "btnBrowse")
+                Next
+                offered = CType(f.Controls.Find("cmbExistingBookmarks", True)(0), ComboBox).Items.Cast(Of String).ToArray()
+                Check(f, "rbtnNewDoc")
+                canStart = CType(f.Controls.Find("btnOK", True)(0), Button).Enabled
+                Click(f, "btnCancel")
+            End Sub)
+        Return Tuple.Create(offered, canStart)
+    End Function
+
     Private Shared Sub Check(ByVal f As Form, ByVal name As String)
         CType(f.Controls.Find(name, True)(0), RadioButton).Checked = True
     End Sub

@@ -181,10 +181,10 @@ Friend Class frmExport
                     Me.wordDocAlreadyOpen = True
                 Else
                     ' The document is bound late through COM, so Bookmarks and Name are resolved
-                    ' at run time. New names are appended; the list is emptied only when a target
-                    ' radio button changes.
+                    ' at run time. Its names replace those of a document browsed before.
                     doc = CreateObject("Word.Application").Documents.Open(filename)
                     Me.wordDocAlreadyOpen = False
+                    Me.cmbExistingBookmarks.Items.Clear()
 
                     docbook = doc.Bookmarks
                     For Each bk In docbook
@@ -514,13 +514,13 @@ Friend Class frmExport
         Me.ToolTip1.SetToolTip(txtPath, txtPath.Text)
 
         'activate or deactivate the OK button according to 
-        'the existent of a path
+        'the existent of a path; OK asks for a new document's path
         If Not String.IsNullOrEmpty(txtPath.Text) Then
             Me.btnOK.Enabled = True
             ' The text is non-empty here, so Length - 1 is at least 0.
             txtPath.SelectionStart = txtPath.Text.Length - 1
         Else
-            Me.btnOK.Enabled = False
+            Me.btnOK.Enabled = rbtnNewDoc.Checked
         End If
     End Sub
 
