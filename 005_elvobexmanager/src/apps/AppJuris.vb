@@ -85,7 +85,7 @@ Namespace apps
             Else
                 juris = di.DocPath
             End If
-            OpenJurisDoc(juris)
+            Return OpenJurisDoc(juris)
         End Function
         Private Sub ResetIE(ByVal IE_Type As nfIETypeEnum)
             Select Case IE_Type
@@ -190,9 +190,9 @@ IEerror:
 
         End Function
         Public Sub GetCurrentURLInfo( _
-            ByVal url As String, _
-            ByVal Title As String, _
-            ByVal ErrMsg As String)
+            ByRef url As String, _
+            ByRef Title As String, _
+            ByRef ErrMsg As String)
 
             If Not Options.URLUseIE Then
                 ErrMsg = GetString(958)
@@ -214,19 +214,19 @@ IEerror:
         End Sub
 
         Public Sub GetCurrentJurisInfo( _
-            ByVal DBID As String, _
-            ByVal docId As String, _
-            ByVal Title As String, _
-            ByVal ErrMsg As String)
+            ByRef DBID As String, _
+            ByRef docId As String, _
+            ByRef Title As String, _
+            ByRef ErrMsg As String)
 
             GetCurrentJurisNewSystemInfo(DBID, docId, Title, ErrMsg)
 
         End Sub
         Public Sub GetCurrentJurisNewSystemInfo( _
-           ByVal DBID As String, _
-           ByVal docId As String, _
-           ByVal Title As String, _
-           ByVal ErrMsg As String)
+           ByRef DBID As String, _
+           ByRef docId As String, _
+           ByRef Title As String, _
+           ByRef ErrMsg As String)
 
             Dim url As String
             If Not Options.JurisUseIE Then
@@ -257,7 +257,7 @@ IEerror:
                     If Mid(url, CInt(X), 1) = "&" Then Exit For
                 Next X
 
-                If X <= Len(url) Then
+                If X <= Len(url) + 1 Then
                     If X - i > 0 Then
                         docId = Mid$(url, CInt(i), CInt(X - i))
                         DBID = ""
@@ -293,7 +293,7 @@ IEerror:
         '  - Wenn keine gültige Referenz existiert, dann neu erzeugen
         '
         Private Function GetIESingleton(ByVal IE_Type As nfIETypeEnum, ByVal bActivate As Boolean, _
-            ByVal bIsNew As Boolean, ByVal bForceNew As Boolean) As SHDocVw.InternetExplorer
+            ByRef bIsNew As Boolean, ByVal bForceNew As Boolean) As SHDocVw.InternetExplorer
             bIsNew = False
 
             If bUnconnectable Then Return Nothing
@@ -362,7 +362,7 @@ nichtverfügbar:
             Dim byteArray() As Byte
 
             header = "Content-Type: application/x-www-form-urlencoded" & vbCrLf & headerData
-            byteArray = Encoding.Unicode.GetBytes(Data)
+            byteArray = Encoding.ASCII.GetBytes(Data)
             Browser.Navigate(url, 0, Frame, byteArray, header)
 
         End Function
