@@ -923,12 +923,12 @@ Partial Friend Class DetailControlClass
         mm.Menus.EnableTools(GlobalDeclarations.EnableReasonEnum.toolEnableReasonReadOnly, Not _
            (WriteLocked And Not mm.UserAccess.EditReadOnly))
 
-        ' Precedence: a read-only user gets locked fields without gray. Write-locked records,
-        ' attachments and EditReadOnly users get locked fields, grayed only for attachments.
-        ' Everyone else can edit.
+        ' Precedence: a read-only user gets locked fields without gray. Write-locked records
+        ' (unless the user may edit read-only records) and attachments get locked fields, grayed
+        ' only for attachments. Everyone else can edit.
         If mm.UserAccess.ReadOnly() Then
             LockFields(True, False)
-        ElseIf WriteLocked OrElse Attachment OrElse mm.UserAccess.EditReadOnly Then
+        ElseIf (WriteLocked AndAlso Not mm.UserAccess.EditReadOnly) OrElse Attachment Then
             LockFields(True, Attachment)
         Else
             LockFields(False, False)
