@@ -46,8 +46,14 @@ Namespace db
    End Sub
 
    Public Sub PerformLogMaintenance(ByVal db As DbMain)
-    ' Removes every row of the log, not only aged entries.
-    db.Execute("DELETE FROM [Log];")
+    ' Removes the read entries older than ReadAccessLogAgingPeriod days and the write entries
+    ' older than WriteAccessLogAgingPeriod days.
+    If rs.EOF And rs.BOF Then Return
+    rs.MoveFirst()
+    Do While Not rs.EOF
+     If DateDiff(DateInterval.Day, CDate(rs.Fields("Date").Value), Now) > If(CInt(rs.Fields("Mode").Value) = LogModeEnum.Read, ReadAccessLogAgingPeriod, WriteAccessLogAgingPeriod) Then rs.Delete()
+     rs.MoveNext()
+    Loop
    End Sub
 
 End Class
