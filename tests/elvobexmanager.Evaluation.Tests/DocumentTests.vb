@@ -65,6 +65,15 @@ Public Class DocumentTests
         Return structurePath
     End Function
 
+    ''' <summary>A new file in a folder used as the file inbox, its row selected in the inbox list; its path.</summary>
+    Private Function FileInTheInboxList(ByVal name As String) As String
+        Dim inboxFile As String = NewFile(name)
+        Program.UseFileInbox(Path.GetDirectoryName(inboxFile))
+        Program.ShowListTab("FileInbox")
+        Program.SelectListRows(name)
+        Return inboxFile
+    End Function
+
     ''' <summary>
     ''' A new structure with a new file attached to its node and linked under its root too, the
     ''' document list of the file shown; the file's folder as the program has it.
@@ -141,10 +150,7 @@ Public Class DocumentTests
     <Fact>
     Public Sub AFileFromTheInboxIsMovedIntoTheStructureFolder()
         Dim structurePath As String = NewStructure()
-        Dim inboxFile As String = NewFile("scan.txt")
-        Program.UseFileInbox(Path.GetDirectoryName(inboxFile))
-        Program.ShowListTab("FileInbox")
-        Program.SelectListRows("scan.txt")
+        Dim inboxFile As String = FileInTheInboxList("scan.txt")
         Program.DoCommand("ListTransportMove")
         Assert.False(File.Exists(inboxFile))
         Program.SelectTreeNode("New node")
@@ -167,10 +173,7 @@ Public Class DocumentTests
     <Fact>
     Public Sub AFileThatNoLongerExistsIsRefusedWithAMessage()
         NewStructure()
-        Dim inboxFile As String = NewFile("gone.txt")
-        Program.UseFileInbox(Path.GetDirectoryName(inboxFile))
-        Program.ShowListTab("FileInbox")
-        Program.SelectListRows("gone.txt")
+        Dim inboxFile As String = FileInTheInboxList("gone.txt")
         File.Delete(inboxFile)
         Dim before As Integer = Program.Messages().Length
         Program.DoCommand("ListTransportCopy")
@@ -245,10 +248,7 @@ Public Class DocumentTests
     <Fact>
     Public Sub AFileDeletedInTheInboxIsGone()
         NewStructure()
-        Dim inboxFile As String = NewFile("draft.txt")
-        Program.UseFileInbox(Path.GetDirectoryName(inboxFile))
-        Program.ShowListTab("FileInbox")
-        Program.SelectListRows("draft.txt")
+        Dim inboxFile As String = FileInTheInboxList("draft.txt")
         Program.DoCommandAnswering("ListDocDelete", "Yes")
         Assert.False(File.Exists(inboxFile))
         Assert.DoesNotContain("draft.txt", Program.ListRows())
@@ -362,10 +362,7 @@ Public Class DocumentTests
     <Fact>
     Public Sub RemovingTheSharedEntriesOfAnUnattachedDocumentKeepsItsFile()
         NewStructure()
-        Dim inboxFile As String = NewFile("loose.txt")
-        Program.UseFileInbox(Path.GetDirectoryName(inboxFile))
-        Program.ShowListTab("FileInbox")
-        Program.SelectListRows("loose.txt")
+        Dim inboxFile As String = FileInTheInboxList("loose.txt")
         Program.DoCommand("ID_ManageDocument")
         Assert.True(Program.IsEnabled("ListMultilinkRemove"))
         Program.DoCommandAnswering("ListMultilinkRemove", "Yes")
