@@ -17,7 +17,8 @@ for dll in tests/*/bin/Debug/net48/*.Tests.dll; do
     # stays the base folder they find the program and Template.nf4 in.
     folder=$(dirname "$dll")
     cp "$(dirname "$runner")"/xunit.console.exe* "$(dirname "$runner")"/xunit.runner.*.dll "$folder/"
-    MONO_IOMAP=all timeout -k 10 900 xvfb-run -a mono "$folder/xunit.console.exe" "$dll" -noshadow -appdomains denied >"$log" 2>&1 &
+    # The program's evaluation tests run about 15 minutes, so an assembly is given 30.
+    MONO_IOMAP=all timeout -k 10 1800 xvfb-run -a mono "$folder/xunit.console.exe" "$dll" -noshadow -appdomains denied >"$log" 2>&1 &
     # Under Mono a runner that ran the program can hang while the process ends (the program's
     # window thread is aborted in a message): once the summary is out, it gets 30 s to end.
     while kill -0 $! 2>/dev/null && ! grep -q 'Total: [0-9]' "$log"; do sleep 1; done

@@ -119,9 +119,14 @@ Partial Public Class ProgramDriver
     ''' Runs the command of the tool key as a click on the tool does; a file dialog that it shows
     ''' is answered with fileAnswer. A structure that it opens has its recent documents read in
     ''' the background, which a user's next click comes after: a document opened while they are
-    ''' read is not kept in them.
+    ''' read is not kept in them. The click also comes after an open that DDE or COM started, which
+    ''' holds the commands: a command given meanwhile would wait in the queue for the next one.
     ''' </summary>
     Public Sub DoCommand(ByVal key As String, Optional ByVal fileAnswer As String = Nothing)
+        Dim opened As Date = Date.Now + Timeout
+        While OnWindowThread(Function() Manager.Menus.Lock.Active) AndAlso Date.Now < opened
+            Thread.Sleep(100)
+        End While
         myFileAnswer = fileAnswer
         OnWindowThread(Function()
                            Manager.Menus.DoCommand(key, True)
